@@ -1,0 +1,7 @@
+namespace ZalteRex.DWizard
+{
+	/// <summary>
+	/// Installation process has finished.
+	/// </summary>
+	public delegate void InstallFinishedEventHandler(object sender, InstallFinishedEventArgs e);
+}

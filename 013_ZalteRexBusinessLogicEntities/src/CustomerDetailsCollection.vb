@@ -1,0 +1,7 @@
+   ''' <summary>
+   ''' Represents a collection of all the customers.
+   ''' </summary>
+Public Class CustomerDetailsCollection
+	Inherits EntityCollection
+
+End Class
