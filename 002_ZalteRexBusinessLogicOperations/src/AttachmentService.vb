@@ -28,7 +28,7 @@ Public Class AttachmentService
                        'sad je prakticno isto
                        Dim parentTask As Task = CType(aobjParent, Task)
                        objAttach.ParentID = parentTask.TaskID
-                       objAttach.ParType = Attachment.ParentTypeEnum.fromTasks
+                       objAttach.ParType = Attachment.ParentTypeEnum.Task
 
                        ' For example, project 12 and task 40 give RootFolder &
                        ' "projects\12\tasks\40".
@@ -41,7 +41,7 @@ Public Class AttachmentService
                    ElseIf TypeOf aobjParent Is Project Then
                        Dim parentProject As Project = CType(aobjParent, Project)
                        objAttach.ParentID = parentProject.ProjectID
-                       objAttach.ParType = Attachment.ParentTypeEnum.FromProject
+                       objAttach.ParType = Attachment.ParentTypeEnum.Project
 
                        path = Common.Configuration.RootFolder & "projects\" & parentProject.ProjectID
 
@@ -70,7 +70,7 @@ Public Class AttachmentService
                    If TypeOf aobjParent Is Task Then
                        Dim parentTask As Task = CType(aobjParent, Task)
                        objAttach.ParentID = parentTask.TaskID
-                       objAttach.ParType = Attachment.ParentTypeEnum.fromTasks
+                       objAttach.ParType = Attachment.ParentTypeEnum.Task
                        path = Common.Configuration.RootFolder & "projects\" & parentTask.ProjectID & "\tasks\" & parentTask.TaskID
                        addFile = (parentTask.Attachments.GetAttachByFileName(objAttach.FileName) Is Nothing)
                    End If
@@ -105,17 +105,17 @@ Public Class AttachmentService
 		If Not (aobjAtt Is Nothing) AndAlso aobjAtt.ParentID <> 0 Then
                Dim path As String
                Dim parentProject As Project
-               If aobjAtt.ParType = Attachment.ParentTypeEnum.fromTasks Then
+               If aobjAtt.ParType = Attachment.ParentTypeEnum.Task Then
                    ' Task attachments live under the owning project's folder, so the project is
                    ' found through the task before the path can be built.
                    parentProject = CType(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(Task)).Find(aobjAtt.ParentID), Task).Project
                    path = Common.Configuration.RootFolder & "projects\" & parentProject.ProjectID & "\tasks\" & aobjAtt.ParentID
                    ' The workflow entry goes on the parent task or project, and it is written
                    ' before the file is removed.
-                   WorkflowService.AddWorkflowEntry(CType(TaskService.Mapper.Find(aobjAtt.ParentID), Entity), WorkflowEntry.ActionEnum.EditObject, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, 0)
-               ElseIf aobjAtt.ParType = Attachment.ParentTypeEnum.FromProject Then
+                   WorkflowService.AddWorkflowEntry(CType(TaskService.Mapper.Find(aobjAtt.ParentID), Entity), WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, 0)
+               ElseIf aobjAtt.ParType = Attachment.ParentTypeEnum.Project Then
                    path = Common.Configuration.RootFolder & "projects\" & aobjAtt.ParentID
-                   WorkflowService.AddWorkflowEntry(CType(ProjectService.Mapper.Find(aobjAtt.ParentID), Entity), WorkflowEntry.ActionEnum.EditObject, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, 0)
+                   WorkflowService.AddWorkflowEntry(CType(ProjectService.Mapper.Find(aobjAtt.ParentID), Entity), WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, 0)
                End If
 
                Mapper.Remove(aobjAtt, path)

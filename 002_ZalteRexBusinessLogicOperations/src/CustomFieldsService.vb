@@ -25,17 +25,17 @@ Public Class CustomFieldsService
 		dsField.DatasourceID = dsID
 		Select Case fd.DataType
 			Case Solvetix.Core.Metadata.DataTypeEnum.Bool
-				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.Bool
+				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.Boolean
 				dsField.Width = 10
 			Case Solvetix.Core.Metadata.DataTypeEnum.DateTime
 				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.DateTime
 				dsField.Width = 15
 				dsField.DataFormat = "{0:d}"
 			Case Solvetix.Core.Metadata.DataTypeEnum.Number
-				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.Number
+				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.Decimal
 				dsField.Width = 15
 			Case Solvetix.Core.Metadata.DataTypeEnum.Text
-				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.Text
+				dsField.Datatype = ReportGenerator.Entities.DataTypeEnum.String
 				dsField.Width = 30
 		End Select
 		dsField.DisplayName = fd.DisplayName

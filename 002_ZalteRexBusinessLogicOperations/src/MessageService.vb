@@ -31,7 +31,7 @@ Public Class MessageService
     Public Shared Sub PostMessage(ByVal loggedUser As User, ByRef msg As Message)
         Try
 
-            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Inserted Then Throw New MessageServiceException
+            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Insert Then Throw New MessageServiceException
 
             ' The notification only runs after a confirmed insert. Passing Nothing as the old
             ' value marks the change as a creation.
@@ -43,7 +43,7 @@ Public Class MessageService
 
     Public Shared Sub PostMessageToLinkedObject(ByVal loggedUser As User, ByRef msg As Message)
         Try
-            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Inserted Then Throw New MessageServiceException
+            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Insert Then Throw New MessageServiceException
             Common.Link.Instance.OnChanged(loggedUser, Nothing, msg)
         Catch e As Exception
             Throw New MessageServiceException(e)
@@ -58,7 +58,7 @@ Public Class MessageService
 
         Try
 
-            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Updated Then Throw New MessageServiceException
+            If MessageService.Mapper.Save(msg) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Update Then Throw New MessageServiceException
             Common.Link.Instance.OnChanged(loggedUser, old_msg, msg)
 
         Catch e As Exception

@@ -337,7 +337,7 @@ Public Class NotificationService
             Mapper.AddNotificationDetails(n, n.Actions)
             Mapper.AddNotificationUsers(n.NotificationID, n.Respondents)
             ' Cached items are cleared only after all writes have succeeded.
-            Configuration.CacheProvider.CleanupCachedItems()
+            Common.Configuration.CacheProvider.CleanupCachedItems()
             Return n
         Catch ex As Exception
             Throw New NotificationServiceException(ex)
@@ -386,7 +386,7 @@ Public Class NotificationService
             Mapper.DeleteNotificationUsers(notificationID, n.Respondents)
             ' A False result is raised here and then wrapped once more by the Catch below.
             If Mapper.Delete(n) Then
-                Configuration.CacheProvider.CleanupCachedItems()
+                Common.Configuration.CacheProvider.CleanupCachedItems()
             Else
                 Throw New NotificationServiceException()
             End If

@@ -159,7 +159,7 @@ Public Class ProjectService
 
             ' The project must be saved first. Its new ProjectID is stamped on members,
             ' categories, expenses and payments below.
-            If Mapper.Save(project) <> MapperBase.SaveResultEnum.Created Then
+            If Mapper.Save(project) <> MapperBase.SaveResultEnum.Insert Then
                 Throw New ProjectServiceException()
             End If
 
@@ -170,7 +170,7 @@ Public Class ProjectService
             Dim member As ProjectMember
             For Each member In CType(members, ArrayList)
                 member.ProjectID = project.ProjectID
-                If MapperRegistry.GetMapper(GetType(ProjectMember)).Save(member) <> MapperBase.SaveResultEnum.Created Then
+                If MapperRegistry.GetMapper(GetType(ProjectMember)).Save(member) <> MapperBase.SaveResultEnum.Insert Then
                     Throw New ProjectServiceException()
                 End If
             Next
@@ -210,7 +210,7 @@ Public Class ProjectService
             For Each categ1 In CType(categs, ArrayList)
                 categ1.ProjectID = project.ProjectID
 
-                If CategoryService.Mapper.Save(categ1) <> MapperBase.SaveResultEnum.Created Then
+                If CategoryService.Mapper.Save(categ1) <> MapperBase.SaveResultEnum.Insert Then
                     Throw New ProjectServiceException()
                 End If
             Next
@@ -233,7 +233,7 @@ Public Class ProjectService
                 Dim exp As Expense
                 For Each exp In CType(expenses, ArrayList)
                     exp.ProjectID = project.ProjectID
-                    If mapperExpense.Save(exp) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Created Then
+                    If mapperExpense.Save(exp) <> Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Insert Then
                         Throw New ProjectServiceException()
                     End If
                 Next
@@ -244,14 +244,14 @@ Public Class ProjectService
                 Dim pmnt As Payment
                 For Each pmnt In CType(payments, ArrayList)
                     pmnt.ProjectID = project.ProjectID
-                    If mapperPayment.Save(pmnt) <> MapperBase.SaveResultEnum.Created Then
+                    If mapperPayment.Save(pmnt) <> MapperBase.SaveResultEnum.Insert Then
                         Throw New ProjectServiceException()
                     End If
                 Next
             End If
             Dim cname As IResourceProvider = Configuration.ResourceProvider
 
-            WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.AddedProject, 0, cname.GetResourceString("wfl_NewProject"), loggedUser.UserID, loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Add, 0, cname.GetResourceString("wfl_NewProject"), loggedUser.UserID, loggedUser.UserID)
             ' Cache cleanup runs only after every write has succeeded.
             Configuration.CacheProvider.CleanupCachedItems()
 
@@ -264,7 +264,7 @@ Public Class ProjectService
 
     ''' <summary>
     ''' Makes the stored rows match newCol. An entity whose ID has no match in oldCol must save
-    ''' as Created, a matched one as Updated, and any other result throws. Old entities missing
+    ''' as Insert, a matched one as Update, and any other result throws. Old entities missing
     ''' from newCol are deleted afterwards. Example: old IDs 1,2 and new IDs 2,5 give 2 updated,
     ''' 5 created and 1 deleted. Neither collection may be Nothing.
     ''' </summary>
@@ -276,11 +276,11 @@ Public Class ProjectService
             Dim oldEnt As Entity
             oldEnt = CType(oldCol.FindByID(ent.ID), Entity)
             If oldEnt Is Nothing Then
-                If entityMapper.Save(ent) <> MapperBase.SaveResultEnum.Created Then
+                If entityMapper.Save(ent) <> MapperBase.SaveResultEnum.Insert Then
                     Throw New ProjectServiceException()
                 End If
             Else
-                If entityMapper.Save(ent) <> MapperBase.SaveResultEnum.Updated Then
+                If entityMapper.Save(ent) <> MapperBase.SaveResultEnum.Update Then
                     Throw New ProjectServiceException()
                 End If
             End If
@@ -356,26 +356,26 @@ Public Class ProjectService
             Dim cname As IResourceProvider = Configuration.ResourceProvider
             'check workflow changes:
             If project.Attachments.Count < attaches.Count Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_AttachAdded"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_AttachAdded"), loggedUser.UserID, loggedUser.UserID)
             ElseIf project.Attachments.Count > attaches.Count Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID, loggedUser.UserID)
             End If
             If project.StatusNumber <> oldProject.StatusNumber Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_StatusChanged") & "'" & project.StatusName & "'", loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_StatusChanged") & "'" & project.StatusName & "'", loggedUser.UserID, loggedUser.UserID)
             End If
             If project.Priority <> oldProject.Priority Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
             If project.Description <> oldProject.Description Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
             If project.Name <> oldProject.Name Then
-                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Changed, 0, cname.GetResourceString("wfl_NameChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(project, WorkflowEntry.ActionEnum.Update, 0, cname.GetResourceString("wfl_NameChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
 
             RaiseEvent OnSaveCustomFields(project)
 
-            If Mapper.Save(project) <> MapperBase.SaveResultEnum.Updated Then
+            If Mapper.Save(project) <> MapperBase.SaveResultEnum.Update Then
                 Throw New ProjectServiceException()
             End If
             AttachmentService.SaveAttachments(attaches, project, loggedUser)
@@ -493,7 +493,7 @@ Public Class ProjectService
         Dim pmNew As New ProjectMemberCollection
         For Each pm As ProjectMember In CType(pmOld, ArrayList)
             ' MemberID is cleared on the source project's own member objects so AddNewProject
-            ' saves them as new rows. It requires Created for every member.
+            ' saves them as new rows. It requires Insert for every member.
             pm.MemberID = 0
             pmNew.Add(pm)
         Next
@@ -520,7 +520,7 @@ Public Class ProjectService
         Dim categsNew As New CategoryCollection
         For Each categ As Category In CType(categsOld, ArrayList)
             ' CategoryID is cleared for the same reason: AddNewProject throws unless each
-            ' category save returns Created.
+            ' category save returns Insert.
             categ.CategoryID = 0
             categsNew.Add(categ)
         Next

@@ -22,9 +22,9 @@ End Class
 
 Public Class RoleService
 
-    Public Shared ReadOnly Property Mapper() As Operations.DACRoles
+    Public Shared ReadOnly Property Mapper() As DataFacade.Operations.DACRoles
         Get
-            Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(Role)), Operations.DACRoles)
+            Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(Role)), DataFacade.Operations.DACRoles)
         End Get
     End Property
 
@@ -49,7 +49,7 @@ Public Class RoleService
         End With
 
 ' Anything but Inserted throws, so a returned role is always newly saved.
-If Mapper.Save(rl) = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Inserted Then
+If Mapper.Save(rl) = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Insert Then
 Return rl
 End If
 
@@ -66,7 +66,7 @@ End If
         End With
 
 ' Anything but Updated throws, so a returned role is always the saved one.
-If Mapper.Save(rl) = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Updated Then
+If Mapper.Save(rl) = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Update Then
 Return rl
 End If
 
@@ -85,8 +85,8 @@ End If
             Return RoleRemovalAbilityEnum.RoleIsBuiltin
         End If
 
-        Dim usersCount As Integer = Operations.DACRoles.GetUserCountByRole(roleID)
-        Dim pMembersCount As Integer = Operations.DACRoles.GetProjectMembersByRole(roleID)
+        Dim usersCount As Integer = DataFacade.Operations.DACRoles.GetUserCountByRole(roleID)
+        Dim pMembersCount As Integer = DataFacade.Operations.DACRoles.GetProjectMembersByRole(roleID)
         ' A count above zero in either query blocks removal.
         If usersCount > 0 Or pMembersCount > 0 Then
             Return RoleRemovalAbilityEnum.RoleHasUsers

@@ -13,9 +13,9 @@ Public Class StatusService
        ''' DirectCast throws InvalidCastException if the mapper registered for Status is not a
        ''' DACStatuses.
        ''' </summary>
-       Public Shared ReadOnly Property Mapper() As Operations.DACStatuses
+       Public Shared ReadOnly Property Mapper() As DataFacade.Operations.DACStatuses
            Get
-               Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(Status)), Operations.DACStatuses)
+               Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(Status)), DataFacade.Operations.DACStatuses)
            End Get
        End Property
 

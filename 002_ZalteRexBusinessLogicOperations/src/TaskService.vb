@@ -12,7 +12,7 @@ Imports ZalteRex.Common
 Imports Solvetix.QueryBuilder
 
 Public Class TaskService
-    Private Shared RM As IResourceProvider
+    Private Shared RM As IResourceProvider = Common.Configuration.ResourceProvider
     Private Shared IsNotificationError As Boolean
     Private Shared caughtEx As Exception
 
@@ -86,10 +86,10 @@ Public Class TaskService
                 End If
             Next
 
-            wflEntry = WorkflowService.AddWorkflowEntry(newTask, WorkflowEntry.ActionEnum.Type, 0, RM.GetResourceString("wfl_TaskNew"), loggedUser.UserID, loggedUser.UserID)
+            wflEntry = WorkflowService.AddWorkflowEntry(newTask, WorkflowEntry.ActionEnum.Add, 0, RM.GetResourceString("wfl_TaskNew"), loggedUser.UserID, loggedUser.UserID)
 
             If assignedTo.Trim <> "" Then
-                WorkflowService.AddWorkflowEntry(newTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & assignedTo & "'", loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(newTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & assignedTo & "'", loggedUser.UserID)
             End If
 
             AttachmentService.SaveAttachments(newTask.Attachments, newTask, loggedUser)
@@ -111,40 +111,40 @@ Public Class TaskService
             Next
 
             If taskAfterEdit.Attachments.Count > taskBeforeEdit.Attachments.Count Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_AttachAdded"), loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachAdded"), loggedUser.UserID)
             ElseIf taskAfterEdit.Attachments.Count < taskBeforeEdit.Attachments.Count Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID)
             End If
 
             AttachmentService.SaveAttachments(taskAfterEdit.Attachments, taskAfterEdit, loggedUser)
 
-            If Mapper.Save(taskAfterEdit) <> DACTasks.SaveResultEnum.ObjectSaved Then
+            If Mapper.Save(taskAfterEdit) <> DACTasks.SaveResultEnum.Update Then
                 Throw New TaskServiceException
             End If
 
             '' if changed assigned users
             If taskBeforeEdit.Assignees.Count <> taskAfterEdit.Assignees.Count And taskAfterEdit.Assignees.Count <> 0 Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & assignedTo & "'", loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & assignedTo & "'", loggedUser.UserID)
             End If
             '' ...unassigned
             If taskBeforeEdit.Assignees.Count <> 0 And taskAfterEdit.Assignees.Count = 0 Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskUnAssigned"), loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskUnAssigned"), loggedUser.UserID)
             End If
             '' if changed the status
             If taskBeforeEdit.Status <> taskAfterEdit.Status Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & taskAfterEdit.StatusName & "'", loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & taskAfterEdit.StatusName & "'", loggedUser.UserID)
             End If
             '' if changed the priority
             If taskBeforeEdit.Priority <> taskAfterEdit.Priority Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
             '' if changed the description
             If taskBeforeEdit.Description <> taskAfterEdit.Description Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
             '' if changed the title
             If taskBeforeEdit.Title <> taskAfterEdit.Title Then
-                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TitleChanged"), loggedUser.UserID, loggedUser.UserID)
+                WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TitleChanged"), loggedUser.UserID, loggedUser.UserID)
             End If
 
             If taskAfterEdit.TaskStatus.TreatAsCompleted Then
@@ -215,14 +215,14 @@ Public Class TaskService
 
         '' save task in database
 
-        If Mapper.Save(objTask) <> DACTasks.SaveResultEnum.ObjectCreated Then
+        If Mapper.Save(objTask) <> DACTasks.SaveResultEnum.Insert Then
             Throw New TaskServiceException
         End If
 
-        objWorkflowEntry = WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Type, 0, RM.GetResourceString("wfl_TaskNew"), loggedUser.UserID, loggedUser.UserID)
+        objWorkflowEntry = WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Add, 0, RM.GetResourceString("wfl_TaskNew"), loggedUser.UserID, loggedUser.UserID)
 
         If strAssignedTo.Trim <> "" Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & strAssignedTo & "'", loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & strAssignedTo & "'", loggedUser.UserID)
         End If
 
         ' now we add the attachments
@@ -304,41 +304,41 @@ Public Class TaskService
 
         ' now we add or remove the attachments
         If objTask.Attachments.Count < acolAttaches.Count Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_AttachAdded"), loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachAdded"), loggedUser.UserID)
         ElseIf objTask.Attachments.Count > acolAttaches.Count Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachRemoved"), loggedUser.UserID)
         End If
 
         AttachmentService.SaveAttachments(acolAttaches, objTask, loggedUser)
 
         ' save task in database
-        If Mapper.Save(objTask) <> DACTasks.SaveResultEnum.ObjectSaved Then
+        If Mapper.Save(objTask) <> DACTasks.SaveResultEnum.Update Then
             Throw New TaskServiceException
         End If
 
         ' if changed assigned users 
         If clonedTask.Assignees.Count <> objTask.Assignees.Count And objTask.Assignees.Count <> 0 Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & strAssignedTo & "'", loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & strAssignedTo & "'", loggedUser.UserID)
         End If
         ' ...unassigned
         If clonedTask.Assignees.Count <> 0 And objTask.Assignees.Count = 0 Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TaskUnAssigned"), loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskUnAssigned"), loggedUser.UserID)
         End If
         ' if changed the status
         If clonedTask.Status <> objTask.Status Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & objTask.StatusName & "'", loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & objTask.StatusName & "'", loggedUser.UserID)
         End If
         ' if changed the priority
         If clonedTask.Priority <> objTask.Priority Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_PriorityChanged"), loggedUser.UserID, loggedUser.UserID)
         End If
         ' if changed the description
         If clonedTask.Description <> objTask.Description Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_DescriptionChanged"), loggedUser.UserID, loggedUser.UserID)
         End If
         ' if changed the title
         If clonedTask.Title <> objTask.Title Then
-            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_TitleChanged"), loggedUser.UserID, loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TitleChanged"), loggedUser.UserID, loggedUser.UserID)
         End If
 
         Link.Instance.OnChanged(loggedUser, clonedTask, objTask)
@@ -351,9 +351,9 @@ Public Class TaskService
             Dim clonedTask As Task = t.Clone
 
             t.Status = GetDefaultCompletedStatus(t.TaskType)
-            WorkflowService.AddWorkflowEntry(t, WorkflowEntry.ActionEnum.PropertyChanged, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & t.StatusName & "'", loggedUser.UserID, loggedUser.UserID)
+            WorkflowService.AddWorkflowEntry(t, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_StatusChanged") & "'" & t.StatusName & "'", loggedUser.UserID, loggedUser.UserID)
 
-            If Mapper.Save(t) <> DACTasks.SaveResultEnum.ObjectSaved Then
+            If Mapper.Save(t) <> DACTasks.SaveResultEnum.Update Then
                 Throw New TaskServiceException
             End If
 
@@ -420,7 +420,7 @@ Public Class TaskService
                         End If
                     Next
                 Else
-                    row("AssignedTo") = Configuration.ResourceProvider.GetResourceString("msgTaskNotAssigned")
+                    row("AssignedTo") = Common.Configuration.ResourceProvider.GetResourceString("msgTaskNotAssigned")
                 End If
             Else
                 row("AssignedTo") = ""
@@ -683,7 +683,7 @@ Public Class TaskService
             "", "", proj.ProjectID, 0, _
             TaskStatus.DefaultStatuses.Available, cat.CategoryID, _
             assigneeIDs, Nothing, True, Task.BillingTypeEnum.None, Decimal.Zero, "", 0, _
-            Task.PriorityEnum.Normal, False, createException, taskType)
+            Task.TaskPriorityEnum.Medium, False, createException, taskType)
 
         If Not newTask Is Nothing And createException Is Nothing Then
             Link.Instance.OnChanged(users, Nothing, newTask)

@@ -13,9 +13,9 @@ Imports Solvetix.Core.Interfaces
 
 Public Class TimeEntryService
 
-       Public Shared ReadOnly Property Mapper() As Operations.DACTimeEntries
+       Public Shared ReadOnly Property Mapper() As DataFacade.Operations.DACTimeEntries
            Get
-               Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(TimeEntry)), Operations.DACTimeEntries)
+               Return DirectCast(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(TimeEntry)), DataFacade.Operations.DACTimeEntries)
            End Get
        End Property
 
@@ -28,7 +28,7 @@ Public Class TimeEntryService
        ''' matches and both ByRef dates stay unchanged.
        ''' </summary>
        Public Shared Sub FillCorrectStartEndDates(ByVal selectedDate As DateTime, ByRef startDate As DateTime, ByRef endDate As DateTime)
-           Dim _FistWeekDay As Integer = Convert.ToInt32(Configuration.FirstWeekDay)
+           Dim _FistWeekDay As Integer = Convert.ToInt32(Common.Configuration.FirstWeekDay)
            For i As Integer = 0 To 6
 
                Dim dt As DateTime = selectedDate.AddDays(i)
@@ -84,7 +84,7 @@ Public Class TimeEntryService
                .Billable = billable
            End With
            ' Any save result other than Updated throws, so this method never returns False.
-           If Mapper.Save(te) = Operations.DACTimeEntries.SaveResultEnum.Updated Then
+           If Mapper.Save(te) = DataFacade.Operations.DACTimeEntries.SaveResultEnum.Update Then
                Return True
            End If
 
@@ -108,7 +108,7 @@ Public Class TimeEntryService
                .Duration = adDuration
                .Billable = True
            End With
-		If Mapper.Save(te) = Operations.DACTimeEntries.SaveResultEnum.Inserted Then
+		If Mapper.Save(te) = DataFacade.Operations.DACTimeEntries.SaveResultEnum.Insert Then
 
                Dim tsk As Task = CType(TaskService.Mapper.Find(aiTaskID), Task)
                ' The clone is taken after PercentCompleted is set, so old already carries the new

@@ -53,7 +53,7 @@ Public Class UserService
       .PermissionXML = locRole.PermissionXML
     End With
     Dim res As MapperBase.SaveResultEnum = Mapper.Save(locUser)
-    If res = MapperBase.SaveResultEnum.Created Then
+    If res = MapperBase.SaveResultEnum.Insert Then
       Dim locOps As New UserOptions
       locOps.ShowCompletedPjs = True
       locOps.Tooltips = True
@@ -101,7 +101,7 @@ Public Class UserService
           End If
         End With
         Dim res As MapperBase.SaveResultEnum = Mapper.Save(locUser)
-        If res = MapperBase.SaveResultEnum.Updated Then
+        If res = MapperBase.SaveResultEnum.Update Then
         Else
           Throw New UserServiceException
         End If
@@ -134,7 +134,7 @@ Public Class UserService
     End With
     Dim res As MapperBase.SaveResultEnum = _
         MapperRegistry.GetMapper(GetType(CustomerDetails)).Save(locUser)
-    If res = MapperBase.SaveResultEnum.Created Then
+    If res = MapperBase.SaveResultEnum.Insert Then
       Return locUser
     Else
       Throw New UserServiceException
@@ -163,7 +163,7 @@ Public Class UserService
 
     Dim res As MapperBase.SaveResultEnum = _
         MapperRegistry.GetMapper(GetType(CustomerDetails)).Save(locUser)
-    If res = MapperBase.SaveResultEnum.Updated Then
+    If res = MapperBase.SaveResultEnum.Update Then
       Return
     Else
       Throw New UserServiceException

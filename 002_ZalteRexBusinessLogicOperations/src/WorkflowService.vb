@@ -52,10 +52,10 @@ Public Class WorkflowService
 				.ObjectType = WorkflowEntry.ObjectTypeEnum.Project
 			End With
 		End If
-		' Any result other than Success throws, so callers never get back an entry that was
+		' Any result other than Insert throws, so callers never get back an entry that was
 		' not saved.
 		Dim saveResult As MapperBase.SaveResultEnum = Mapper.Save(entry)
-		If saveResult = MapperBase.SaveResultEnum.Success Then
+		If saveResult = MapperBase.SaveResultEnum.Insert Then
 			Return entry
 		Else
 			Throw New WorkflowServiceException()

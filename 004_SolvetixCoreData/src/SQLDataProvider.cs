@@ -58,6 +58,15 @@ namespace Solvetix.Core.Data
 			}
 		}
 
+		/// <summary>
+		/// Wires the licence post-processing of 011 into every ExecuteDataset.
+		/// </summary>
+		public SQLDataProvider()
+		{
+			handler = new PostProcessHandler1();
+			attachPostProcessHandler(handler.PostProcessDataSet);
+		}
+
 		#region IDataProvider methods
 		/// <summary>
 		/// Method denotes object creator behavior ensuring that all IDataProvider inheritants
@@ -986,15 +995,15 @@ namespace Solvetix.Core.Data
 			
 			switch(field.DataType)
 			{
-				case DataTypeEnum.Decimal:
+				case DataTypeEnum.Number:
 					strCommand += " DECIMAL(10,2)";
 					break;
 
-				case DataTypeEnum.Datetime:
+				case DataTypeEnum.DateTime:
 					strCommand += " DATETIME";
 					break;
 
-				case DataTypeEnum.String:
+				case DataTypeEnum.Text:
 					strCommand += " NVARCHAR(50)";			
 					break;
 

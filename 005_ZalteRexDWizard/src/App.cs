@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using ZalteRex.DWizard;
 using ZalteRex.DWizard.Helpers;
 using ZalteRex.DWizard.Helpers.Database;
+using ZalteRex.DWizard.Database;
 using RenmeVio;
 
 namespace ZalteRex.DWizard
@@ -23,6 +24,12 @@ namespace ZalteRex.DWizard
         public static int result = 0;
 
         public static bool AppClosing = false;
+
+        public enum TroubleModeEnum { Blank, Error }
+        /// <summary>
+        /// The troubleshooting forms' choice: a blank page or an error page.
+        /// </summary>
+        public static TroubleModeEnum TroubleMode = TroubleModeEnum.Blank;
 
         /// <summary>
         /// if user goes back or Install.
@@ -116,7 +123,7 @@ namespace ZalteRex.DWizard
 
                 // The package must sit next to the executable; returning 1 reports failure to the
                 // caller.
-                if (!File.Exists(Path.GetDirectoryName(Application.ExecutablePath) + @"\ZalteRex.zip"))
+                if (!File.Exists(Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "ZalteRex.zip")))
                 {
                     MessageBox.Show(
                         "Can't locate ZalteRex.zip. Aborting... in " + EnvironmentHelper.ApplicationFolder,
@@ -161,7 +168,7 @@ namespace ZalteRex.DWizard
             {
                 // Uses the assembly location rather than Application.ExecutablePath so the check
                 // also works when this code is called as a library.
-                if (!File.Exists(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\ZalteRex.zip"))
+                if (!File.Exists(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ZalteRex.zip")))
                 {
                     SilentHelper.WriteError("No ZalteRex.zip file in installer dir");
                     return 1;
@@ -331,7 +338,7 @@ namespace ZalteRex.DWizard
         {
             try
             {
-                if (!File.Exists(Path.GetDirectoryName(ApplicationExecutablePath) + @"\ZalteRex.zip"))
+                if (!File.Exists(Path.Combine(Path.GetDirectoryName(ApplicationExecutablePath), "ZalteRex.zip")))
                 {
                     SilentHelper.WriteError("No ZalteRex.zip file in installer dir");
                     // Unlike the newer path, the result of Install is ignored here, so 0 is

@@ -17,7 +17,7 @@ namespace ZalteRex.DWizard
 	/// Static holder for every choice the installer makes; all pages read and write the same
 	/// values, so nothing here is per-instance.
 	/// </summary>
-	internal class Selection
+	internal partial class Selection
 	{
 		#region Variables
 		private static IDbInstaller _installer = null;
@@ -69,7 +69,7 @@ namespace ZalteRex.DWizard
 		}
 
 		public static IDbInstaller DBInstaller {get{return _installer;}set{_installer=value;}}
-        public static AttachmentSaveModeID AttachmentSaveMode { get { return attachmentSaveMode; } set { attachmentSaveMode = value; } }
+        public static AttachmentSaveModeID AttachmentSaveMode { get { return attachmentSaveMode; } set { attachmentSaveMode = value; if (AttachmentModeChanged != null) AttachmentModeChanged(null, EventArgs.Empty); } }
         /// <summary>
         /// Set-only. Enum.Parse is case-sensitive and throws ArgumentException for a name that is
         /// not an AttachmentSaveModeID member.

@@ -166,7 +166,7 @@ Public Class BillRepPrint
         detailedGrid.Columns(1).HeaderStyle.Width = System.Web.UI.WebControls.Unit.Percentage(25)
         detailedGrid.Columns(2).HeaderStyle.Width = System.Web.UI.WebControls.Unit.Percentage(45)
         Select Case prj.BillingType
-            Case Project.BillingTypeEnum.FixedRate
+            Case Project.BillingTypeEnum.ProjectFixedCost
                 lbPrjType.Text = "(Fixed Rate)"
                 ' Only the fixed-rate branch sets the title visibility here. The hourly
                 ' branches pass lbTitle to BindProjectHourlyReport.
@@ -174,7 +174,7 @@ Public Class BillRepPrint
                 ' The fixed report uses neither the date range, the summary flag nor the
                 ' customer.
                 BillingListMaker.BindFixedReport(prj, bUseTaxe, TaxRate, summFixedGrid, formatter)
-            Case Project.BillingTypeEnum.CustomerHour
+            Case Project.BillingTypeEnum.CustomerHourly
                 lbPrjType.Text = "(Customer Hourly)"
                 If Not bSummary Then
                     ' groupformater and hider are created only for the detailed layout. The
@@ -187,14 +187,14 @@ Public Class BillRepPrint
                 ' The other types pass -1.
                 BillingListMaker.BindProjectHourlyReport(prj, FromDate, ToDate, bSummary, bUseTaxe, _
                 TaxRate, summOtherGrid, detailedGrid, formatter, lbTitle, lblNoData, CustID)
-            Case Project.BillingTypeEnum.ProjectHour
+            Case Project.BillingTypeEnum.ProjectHourly
                 lbPrjType.Text = "(Project Hourly)"
                 If Not bSummary Then
                     groupformater = New ZalteRex.Common.GroupFormatter(detailedGrid, 0, 1, 2)
                 End If
                 BillingListMaker.BindProjectHourlyReport(prj, FromDate, ToDate, bSummary, bUseTaxe, _
                 TaxRate, summOtherGrid, detailedGrid, formatter, lbTitle, lblNoData, -1)
-            Case Project.BillingTypeEnum.ResourceHour
+            Case Project.BillingTypeEnum.ResourceHourly
                 lbPrjType.Text = " (Resource Hourly)"
                 If Not bSummary Then
                     groupformater = New ZalteRex.Common.GroupFormatter(detailedGrid, 0, 1, 2)

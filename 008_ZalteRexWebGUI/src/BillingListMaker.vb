@@ -251,13 +251,13 @@ Class BillingListMaker
 
         ' An empty report ends early except for milestone billing, because fixed-rate tasks are
         ' billed whether or not time was logged.
-        If reportList.Count = 0 And prj.BillingType <> Project.BillingTypeEnum.MilestoneBased Then
+        If reportList.Count = 0 And prj.BillingType <> Project.BillingTypeEnum.TaskRate Then
             Return entries
         End If
         Dim amount As Decimal = Decimal.Zero
         Dim duration As Decimal = Decimal.Zero
         Select Case prj.BillingType
-            Case Project.BillingTypeEnum.FixedRate, Project.BillingTypeEnum.TotalTime
+            Case Project.BillingTypeEnum.ProjectHourly, Project.BillingTypeEnum.CustomerHourly
                 Dim hours As Decimal = Decimal.Zero
                 ' -1 means use the project's Amount as the hourly rate.
                 If CustAmount = -1 Then
@@ -297,7 +297,7 @@ Class BillingListMaker
                     Next
                 End If
 
-            Case Project.BillingTypeEnum.PerMember
+            Case Project.BillingTypeEnum.ResourceHourly
                 Dim User As User
                 Dim members As UserCollection
                 Dim users As New Hashtable
@@ -366,7 +366,7 @@ Class BillingListMaker
                     End If
                 End If
 
-            Case Project.BillingTypeEnum.MilestoneBased
+            Case Project.BillingTypeEnum.TaskRate
                 Dim t As Task
                 Dim Tasks As TaskCollection = TaskService.Mapper.GetAllProjectTasks(prj.ProjectID)
                 Dim time As Decimal
@@ -399,7 +399,7 @@ Class BillingListMaker
                                     End If
                                 ' A fixed-rate task adds its full Amount once, whatever time was
                                 ' logged against it.
-                                Case Task.BillingTypeEnum.FixedRate
+                                Case Task.BillingTypeEnum.FixedCost
                                     amount = p.Amount
                                     sum = sum + amount
                                     entries.Add(New BillingListEntry("", p.Title, "", "-", "Fixed Rate", amount))
@@ -437,7 +437,7 @@ Class BillingListMaker
                     ' Fixed-rate tasks are added after all dated rows, with the title in the Task
                     ' column.
                     For Each p As Task In i_tasks.Values()
-                        If p.Billable And p.BillingType = Task.BillingTypeEnum.FixedRate Then
+                        If p.Billable And p.BillingType = Task.BillingTypeEnum.FixedCost Then
                             amount = p.Amount
                             sum = sum + amount
                             entries.Add(New BillingListEntry("", "", p.Title, "-", "Fixed Rate", amount))

@@ -237,7 +237,7 @@ Public Class BillingRep
         dtgDetailed.Columns(2).HeaderStyle.Width = Unit.Percentage(45)
 
         Select Case prj.BillingType
-            Case Project.BillingTypeEnum.Fixed
+            Case Project.BillingTypeEnum.ProjectFixedCost
                 labelProjectType.Text = " (Fixed Rate)"
                 labelTitle.Visible = True
                 BillingListMaker.BindFixedReport(prj, bUseTaxe.Checked, TaxRate.Text, dtg, formatter)
@@ -267,7 +267,7 @@ Public Class BillingRep
                 BillingListMaker.BindProjectHourlyReport(prj, fromDate.Date, toDate.Date, bSummary, bUseTaxe.Checked, TaxRate.Text, _
                                        dtgHourly, dtgDetailed, formatter, labelTitle, tableNoData, -1)
 
-            Case Project.BillingTypeEnum.Assignee
+            Case Project.BillingTypeEnum.ResourceHourly
                 labelProjectType.Text = " (Resource Hourly)"
                 If Not bSummary Then
                     groupformater = New ZalteRex.Common.GroupFormatter(dtgDetailed, New Integer() {0, 1, 2})

@@ -292,7 +292,7 @@ Public Class CustomReportEdit
             CurrentTemplate.Name = textBoxReportTitle.Text
             Dim res As Solvetix.Core.Mapping.MapperBase.SaveResultEnum = TemplateService.Mapper.Save(CurrentTemplate)
 
-            If (res = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.SaveFailed) Then
+            If (res = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Failure) Then
                 Return False
             ElseIf Not DoSaveFields() Then
                 Return False

@@ -25,7 +25,7 @@ Partial Public MustInherit Class BulletLinkControl
 		End Get
 	End Property
 
-	Protected WithEvents ImageButton As ZalteRex.Common.MyImageButton
+	Protected WithEvents ImageButton As SharedControls.MyImageButton
 	Public Property ScriptParameter As String
 	Public Property ScriptParameter2 As String
 	Public Property ScriptParameter3 As String

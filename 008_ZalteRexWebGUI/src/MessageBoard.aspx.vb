@@ -95,7 +95,7 @@ Public Class MessageBoard
         Me.ParIDLbl.Text = parID
         Dim t As BusinessLogic.Entities.Task
         Select Case parType
-            Case Message.ParentTypeEnum.TaskBoard
+            Case Message.ParentTypeEnum.Task
                 t = CType(BusinessLogic.Operations.TaskService.Mapper.Find(parID), BusinessLogic.Entities.Task)
                 Me.Descr.Text = t.Title
                 Me.MsgBoard.ProjectID = t.ProjectID

@@ -82,10 +82,10 @@ Partial Public Class ProjectBilling
 
             Dim obj As Object = Session("_expSortField")
             If obj Is Nothing Then
-                Return ExpenseCollection.ExpenseFields.NAME
+                Return ExpenseCollection.ExpenseFields.Description
             Else
                 ' The session may hold the enum or its number, so the value goes through text to
-                ' an integer before the cast. With nothing stored, sorting is by NAME, ascending.
+                ' an integer before the cast. With nothing stored, sorting is by Description, ascending.
                 Return CType(CInt(CStr(obj)), ExpenseCollection.ExpenseFields)
             End If
 
@@ -122,7 +122,7 @@ Partial Public Class ProjectBilling
 
             Dim obj As Object = Session("_paySortField")
             If obj Is Nothing Then
-                Return PaymentCollection.PaymentFields.NAME
+                Return PaymentCollection.PaymentFields.Description
             Else
                 Return CType(CInt(CStr(obj)), PaymentCollection.PaymentFields)
             End If
@@ -145,15 +145,15 @@ Partial Public Class ProjectBilling
             Dim _type As Project.BillingTypeEnum
 
             If rbtnBillProjHourly.Checked Then
-                _type = Project.BillingTypeEnum.PROJECT_HOURLY_AVG
+                _type = Project.BillingTypeEnum.ProjectHourly
             ElseIf rbtnBillResHourly.Checked Then
-                _type = Project.BillingTypeEnum.RESOURCE_HOURLY
+                _type = Project.BillingTypeEnum.ResourceHourly
             ElseIf rbtnBillCustHourly.Checked Then
-                _type = Project.BillingTypeEnum.CUSTOMER_HOURLY
+                _type = Project.BillingTypeEnum.CustomerHourly
             ElseIf rbtnBillTaskRate.Checked Then
-                _type = Project.BillingTypeEnum.TASK_RATE
+                _type = Project.BillingTypeEnum.TaskRate
             ElseIf rbtnBillProjFixed.Checked Then
-                _type = Project.BillingTypeEnum.PROJECT_FIXED
+                _type = Project.BillingTypeEnum.ProjectFixedCost
             End If
 
             Return _type
@@ -163,15 +163,15 @@ Partial Public Class ProjectBilling
 
             Select Case Value
 
-                Case Project.BillingTypeEnum.PROJECT_HOURLY_AVG
+                Case Project.BillingTypeEnum.ProjectHourly
                     rbtnBillProjHourly.Checked = True
-                Case Project.BillingTypeEnum.RESOURCE_HOURLY
+                Case Project.BillingTypeEnum.ResourceHourly
                     rbtnBillResHourly.Checked = True
-                Case Project.BillingTypeEnum.CUSTOMER_HOURLY
+                Case Project.BillingTypeEnum.CustomerHourly
                     rbtnBillCustHourly.Checked = True
-                Case Project.BillingTypeEnum.TASK_RATE
+                Case Project.BillingTypeEnum.TaskRate
                     rbtnBillTaskRate.Checked = True
-                Case Project.BillingTypeEnum.PROJECT_FIXED
+                Case Project.BillingTypeEnum.ProjectFixedCost
                     rbtnBillProjFixed.Checked = True
 
             End Select
@@ -270,15 +270,15 @@ Partial Public Class ProjectBilling
 
             Select Case Project.BillingType
 
-                Case Project.BillingTypeEnum.PROJECT_HOURLY_AVG
+                Case Project.BillingTypeEnum.ProjectHourly
                     rbtnBillProjHourly.Checked = True
-                Case Project.BillingTypeEnum.RESOURCE_HOURLY
+                Case Project.BillingTypeEnum.ResourceHourly
                     rbtnBillResHourly.Checked = True
-                Case Project.BillingTypeEnum.CUSTOMER_HOURLY
+                Case Project.BillingTypeEnum.CustomerHourly
                     rbtnBillCustHourly.Checked = True
-                Case Project.BillingTypeEnum.TASK_RATE
+                Case Project.BillingTypeEnum.TaskRate
                     rbtnBillTaskRate.Checked = True
-                Case Project.BillingTypeEnum.PROJECT_FIXED
+                Case Project.BillingTypeEnum.ProjectFixedCost
                     rbtnBillProjFixed.Checked = True
 
             End Select
@@ -509,7 +509,7 @@ Partial Public Class ProjectBilling
                         .Amount = System.Convert.ToDecimal(txtAmountAdd.Text)
                         .Description = txtDescrAdd.Text
                         .ExpenseDate = DateAdd.Date
-                        .ExpenseType = RelatedObjectEnum.OBJECT_TYPE_PROJECT
+                        .ExpenseType = RelatedObjectEnum.Project
                         ' Without a Project, as in Add mode, new items get no project ID.
                         If Not Project Is Nothing Then .ProjectID = Project.ProjectID
 
@@ -528,7 +528,7 @@ Partial Public Class ProjectBilling
                         .Amount = Convert.ToDecimal(txtAmountAdd.Text)
                         .Description = txtDescrAdd.Text
                         .PaymentDate = DateAdd.Date
-                        .PaymentType = RelatedObjectEnum.OBJECT_TYPE_PROJECT
+                        .PaymentType = RelatedObjectEnum.Project
                         If Not Project Is Nothing Then .ProjectID = Project.ProjectID
 
                     End With

@@ -564,7 +564,7 @@ Public Class ProjectDetails
         If Not postBack Then
             Dim dtf As DataTable
 
-            dtf = ProjectService.StatusMapper.RequestStatusNamesList(Status.StatusFields.All)
+            dtf = ProjectService.StatusMapper.RequestStatusNamesList(Status.StatusFields.Project)
             ddlStatus.DataSource = dtf
             ddlStatus.DataTextField = "StatusName"
             ddlStatus.DataValueField = "Number"
@@ -680,9 +680,9 @@ Public Class ProjectDetails
                 ' Setting amount and billing type for given project
                 projectBilling.BillingType = CurrentProject.BillingType
                 Select Case CurrentProject.BillingType
-                    Case Project.BillingTypeEnum.FixedCost
+                    Case Project.BillingTypeEnum.ProjectFixedCost
                         projectBilling.ProjectFixedCost = CurrentProject.Amount
-                    Case Project.BillingTypeEnum.HourlyCost
+                    Case Project.BillingTypeEnum.ProjectHourly
                         projectBilling.ProjectHourlyRate = CurrentProject.Amount
                         Exit Select
                 End Select
@@ -1388,7 +1388,7 @@ Public Class ProjectDetails
             Case "Abbrev"
                 sortf = ZalteRex.BusinessLogic.Entities.CategoryCollection.CategoryFields.Abbreviation
             Case "Duration"
-                sortf = ZalteRex.BusinessLogic.Entities.CategoryCollection.CategoryFields.EstDuration
+                sortf = ZalteRex.BusinessLogic.Entities.CategoryCollection.CategoryFields.Duration
             Case Else
                 ' default
                 sortf = ZalteRex.BusinessLogic.Entities.CategoryCollection.CategoryFields.[Name]
@@ -1412,11 +1412,11 @@ Public Class ProjectDetails
 
         Select Case str
             Case "Name"
-                sortf = UserCollection.UserFields.LastName
+                sortf = UserCollection.UserFields.Name
             Case "RoleName"
                 sortf = UserCollection.UserFields.RoleName
             Case "Status"
-                sortf = UserCollection.UserFields.Enabled
+                sortf = UserCollection.UserFields.Status
         End Select
 
         list.Sort(sortf, asc)

@@ -224,7 +224,7 @@ Public Class ProjectMembers
             Dim sortByField As UserCollection.UserFields = 0
             Select Case fieldName
                 Case "DisplayName" : sortByField = UserCollection.UserFields.DisplayName
-                Case "Role" : sortByField = UserCollection.UserFields.Role
+                Case "Role" : sortByField = UserCollection.UserFields.RoleName
                 Case "Status" : sortByField = UserCollection.UserFields.Status
                 Case "Check" : sortByField = 0
             End Select

@@ -453,8 +453,8 @@ Rep:            x = 0
                 Me.taskType.SelectedValue = CInt(CurrentTask.TaskType)
                 Me.chkBillable.Checked = CurrentTask.Billable
                 Select Case CurrentTask.BillingType
-                    Case Task.BillingTypeEnum.Fixed : Me.rbtnFixed.Checked = True
-                    Case Task.BillingTypeEnum.Hourly : Me.rbtnHourly.Checked = True
+                    Case Task.BillingTypeEnum.FixedCost : Me.rbtnFixed.Checked = True
+                    Case Task.BillingTypeEnum.HourlyRate : Me.rbtnHourly.Checked = True
                 End Select
                 Tools.SetDecimal(CurrentTask.Amount, Me.Amount)
             Else
@@ -1152,15 +1152,15 @@ Rep:            x = 0
                 'We'll have to check each on the UI. It gets ugly...
                 .Billable = Me.chkBillable.Checked
                 If Me.rbtnFixed.Checked Then
-                    .BillingType = Task.BillingTypeEnum.Fixed
+                    .BillingType = Task.BillingTypeEnum.FixedCost
                 ElseIf Me.rbtnHourly.Checked Or .BillingType = Task.BillingTypeEnum.None Then
-                    .BillingType = Task.BillingTypeEnum.Hourly
+                    .BillingType = Task.BillingTypeEnum.HourlyRate
                 End If
                 .Amount = Convert.ToDecimal(Me.Amount.Text)
             Else
                 'Overall denial for starters
                 .Billable = True
-                .BillingType = Task.BillingTypeEnum.Hourly
+                .BillingType = Task.BillingTypeEnum.HourlyRate
                 .Amount = CurrentUser.HourlyRate
             End If
 

@@ -276,7 +276,7 @@ Public Class TaskImportCsv
             If Description = "" Then
                 Description = name
             End If
-            mTask = TaskService.AddNewTask(CurrentUser, Description, name, item.EndDate, item.Duration, ProjectID, ParentID, _pctgress, defaultCategoryID, assignedUsers, attachments, False, Task.BillingTypeEnum.DoNotServe, 0, item.StartDate, 0, Me.priority, False, caughtEx, Task.TaskTypeEnum.Task)
+            mTask = TaskService.AddNewTask(CurrentUser, Description, name, item.EndDate, item.Duration, ProjectID, ParentID, _pctgress, defaultCategoryID, assignedUsers, attachments, False, Task.BillingTypeEnum.None, 0, item.StartDate, 0, Me.priority, False, caughtEx, Task.TaskTypeEnum.Task)
             If Not mTask Is Nothing Then
                 IdList.Add(mTask.TaskID.ToString)
                 AddTasks(item.Tasks, mTask.TaskID, IdList)

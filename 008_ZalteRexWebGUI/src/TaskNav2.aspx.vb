@@ -494,7 +494,7 @@ Public Class TaskNav2
         ddlStatus.Items.Clear()
         ddlStatus.Items.Add(New ListItem(RM.GetResourceString("all_items"), ""))
         Dim dvsRow As DataRowView
-        For Each dvsRow In BusinessLogic.Operations.StatusService.Mapper.RequestStatusNamesList(BusinessLogic.Entities.Status.StatusFields.All).DefaultView
+        For Each dvsRow In BusinessLogic.Operations.StatusService.Mapper.RequestStatusNamesList(BusinessLogic.Entities.Status.StatusFields.Task).DefaultView
             ddlStatus.Items.Add(dvsRow("StatusName"))
         Next
         ' This item's text is fixed and not taken from resources.

@@ -84,7 +84,7 @@ Public Class TimeEntry
                 Next
                 tList = filteredTasks
             End If
-            tList.Sort(TaskCollection.TaskFields.Position, False)
+            tList.Sort(TaskCollection.TaskFields.TaskID, False)
             If tList.Count > 0 Then
                 Dim tasksText As String = ""
                 For Each t As Task In tList
@@ -408,7 +408,7 @@ Public Class TimeEntry
                 Next
                 ts = filteredTasks
             End If
-            ts.Sort(TaskCollection.TaskFields.Position, False)
+            ts.Sort(TaskCollection.TaskFields.TaskID, False)
             If ts.Count > 0 Then
                 Tools.PopulateTaskList(ts, TaskList.Items, False, "", Nothing, False, CurrentUser.UserOptions.ShowCompletedTasks)
                 TaskList.Enabled = True

@@ -354,7 +354,7 @@ Public MustInherit Class UploadControl
 		AttachmentService.SaveAttachments(acolAtt, AttachmentParent, CType(UserService.Mapper.Find(TTSecurity.GetUserID()), Entities.User))
 
            Dim ent As Entities.Entity = AttachmentParent
-           WorkflowService.AddWorkflowEntry(ent, Entities.WorkflowEntry.ActionEnum.Updated, 0, RM.GetResourceString("wfl_AttachAdded"), TTSecurity.GetUserID(), TTSecurity.GetUserID())
+           WorkflowService.AddWorkflowEntry(ent, Entities.WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachAdded"), TTSecurity.GetUserID(), TTSecurity.GetUserID())
            RaiseEvent AttachAdded()
 	End Sub
 

@@ -64,7 +64,7 @@ Public Class WflHistory
                 Else
 
                     If field = "Message" Then
-                        val = WorkflowEntry.ObjectTypeEnum.Message
+                        val = WorkflowEntry.ObjectTypeEnum.BoardMessage
                     Else
 
                         If field = "Request" Then

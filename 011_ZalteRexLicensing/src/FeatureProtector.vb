@@ -124,6 +124,7 @@ Public Class SerialNo
         Trial
         InitialTrial
         NinetyDayTrial
+        NotSerialized
     End Enum
 
 End Class

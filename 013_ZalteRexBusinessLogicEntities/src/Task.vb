@@ -20,6 +20,7 @@ Public Class Task
     ''' Stored through the BillType column, so existing rows hold these numbers.
     ''' </summary>
     Public Enum BillingTypeEnum
+        None = 0
         HourlyRate = 1
         FixedCost = 2
     End Enum
@@ -479,9 +480,11 @@ Public Class Task
     End Property
 
     Public Enum TaskTypeEnum
+        All = 0
         [Task] = 1
         Bug = 2
         Request = 3
+        TimeEntry = 4
     End Enum
 
     Private _taskType As TaskTypeEnum
@@ -535,6 +538,7 @@ Public Class Task
         Testing = 3
         Ready = 4
         Assigned = 5
+        Late = 6
     End Enum
     Public Enum TaskChangeStatusEnum
         Unchanged = 0

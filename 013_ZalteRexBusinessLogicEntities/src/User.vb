@@ -169,6 +169,50 @@ Public Class User : Inherits Entity
 
 #Region "Permission Set"
 
+    ''' <summary>
+    ''' Names of the rights in the permission XML (Role.ViewerRole lists them); demands read them
+    ''' through PermissionSet.GetPermission.
+    ''' </summary>
+    Public Const PermViewAllProjects As String = "ViewAllProjects"
+    Public Const PermViewOwnProjects As String = "ViewOwnProjects"
+    Public Const PermViewAllTasks As String = "ViewAllTasks"
+    Public Const PermViewAllBugs As String = "ViewAllBugs"
+    Public Const PermViewAllRequests As String = "ViewAllRequests"
+    Public Const PermViewAllTimeEntries As String = "ViewAllTimeEntries"
+    Public Const PermViewOwnTasks As String = "ViewOwnTasks"
+    Public Const PermViewOwnBugs As String = "ViewOwnBugs"
+    Public Const PermViewOwnRequests As String = "ViewOwnRequests"
+    Public Const PermViewOwnTimeEntries As String = "ViewOwnTimeEntries"
+    Public Const PermEditAllProjects As String = "EditAllProjects"
+    Public Const PermEditAllTasks As String = "EditAllTasks"
+    Public Const PermEditAllBugs As String = "EditAllBugs"
+    Public Const PermEditAllRequests As String = "EditAllRequests"
+    Public Const PermEditOwnProjects As String = "EditOwnProjects"
+    Public Const PermEditOwnTasks As String = "EditOwnTasks"
+    Public Const PermEditOwnBugs As String = "EditOwnBugs"
+    Public Const PermEditOwnRequests As String = "EditOwnRequests"
+    Public Const PermDeleteAllProjects As String = "DeleteAllProjects"
+    Public Const PermDeleteAllTasks As String = "DeleteAllTasks"
+    Public Const PermDeleteAllBugs As String = "DeleteAllBugs"
+    Public Const PermDeleteAllRequests As String = "DeleteAllRequests"
+    Public Const PermDeleteOwnProjects As String = "DeleteOwnProjects"
+    Public Const PermDeleteOwnTasks As String = "DeleteOwnTasks"
+    Public Const PermDeleteOwnBugs As String = "DeleteOwnBugs"
+    Public Const PermDeleteOwnRequests As String = "DeleteOwnRequests"
+    Public Const PermAddProjects As String = "AddProjects"
+    Public Const PermAddTasks As String = "AddTasks"
+    Public Const PermAddBugs As String = "AddBugs"
+    Public Const PermAddRequests As String = "AddRequests"
+    Public Const PermAddTimeEntries As String = "AddTimeEntries"
+    Public Const PermShowCustomerReport As String = "ShowCustomerReport"
+    Public Const PermShowSummaryReport As String = "ShowSummaryReport"
+    Public Const PermShowBugReport As String = "ShowBugReport"
+    Public Const PermShowRequestReport As String = "ShowRequestReport"
+    Public Const PermShowResourceReport As String = "ShowResourceReport"
+    Public Const PermShowProjectReport As String = "ShowProjectReport"
+    Public Const PermAssign As String = "Assign"
+    Public Const PermManageUsers As String = "ManageUsers"
+
     <SimpleFieldMapping("Security")> _
     Public Overridable Property PermissionXML() As String
         Get

@@ -10,6 +10,7 @@ Public Enum Operation
     Assign
     Complete
     Delete
+    AddComment
 End Enum
 
 ''' <summary>

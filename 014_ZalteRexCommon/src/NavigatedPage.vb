@@ -172,7 +172,7 @@ Public Class NavigatedPage
     Public Sub SetPageGrid(ByVal PageNumber As Integer, ByVal destGrid As DataGrid)
         Dim li As PageNumber
         li.GridId = destGrid.ID
-        li.PageNumber = PageNumber
+        li.Number = PageNumber
         PoolGrids.Add(li)
         ' The stored page is applied when the grid binds, which is when its DataSource and row
         ' count are known.

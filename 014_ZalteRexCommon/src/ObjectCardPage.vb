@@ -133,8 +133,8 @@ Partial Public Class ObjectCardPage
 
         RaiseEvent ObjectCardCommandCreated(Me, e)
 
-        Dim comm As IDbCommand = Configuration.Provider.GetGenericCommand(e.CommandText, CType(e.Parameters, Object()))
-        Dim dataSet As DataSet = Configuration.Provider.ExecuteDataset(comm)
+        Dim comm As IDbCommand = Solvetix.Core.Configuration.Provider.GetGenericCommand(e.CommandText, CType(e.Parameters, Object()))
+        Dim dataSet As DataSet = Solvetix.Core.Configuration.Provider.ExecuteDataset(comm)
 
         ' The first table is renamed so AfterReferenceUpdate handlers can tell which lookup
         ' list was refreshed.
@@ -168,7 +168,7 @@ Partial Public Class ObjectCardPage
         ' In Add mode there is no current record to step from, so all previous and next links
         ' are hidden.
         If PageMode = ObjectCardPageMode.Edit Then
-            InitObjectCardIterator(iteratorType, objectId, hlPrevs, hlNexts)
+            MyBase.InitObjectCardIterator(iteratorType, objectId, hlPrevs, hlNexts)
         Else
             For Each link As HyperLink In hlPrevs
                 link.Visible = False

@@ -47,14 +47,14 @@ Public Class PoolGrigPageNumber
         Return (List.Contains(value))
     End Function
     ''' <summary>
-    ''' Returns the PageNo of the first entry whose GridId equals Id, so a later entry with the same
+    ''' Returns the Number of the first entry whose GridId equals Id, so a later entry with the same
     ''' id is never read.
     ''' </summary>
     Public Function GetPageNumber(ByVal Id As String) As Integer
         Dim p As PageNumber
         For Each p In List
             If p.GridId = Id Then
-                Return p.PageNo
+                Return p.Number
             End If
         Next
         ' A grid with no entry gives 0, the same value an entry storing page 0 would give.

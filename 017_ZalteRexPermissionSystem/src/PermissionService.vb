@@ -141,29 +141,29 @@ Public Class PermissionService
         Dim pset As PermissionSet = PermissionSet.FromXml(permXml)
         Select Case aObjectType
             Case ObjectTypeEnum.Project
-                ' "All" is checked before "Own", so a set granting both reports AllObjects.
-                If pset.GetPermission(User.PermEditAllProjects) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermEditOwnProjects) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                ' "All" is checked before "Own", so a set granting both reports All.
+                If pset.GetPermission(User.PermEditAllProjects) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermEditOwnProjects) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Bug
-                If pset.GetPermission(User.PermEditAllBugs) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermEditOwnBugs) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermEditAllBugs) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermEditOwnBugs) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Task
-                If pset.GetPermission(User.PermEditAllTasks) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermEditOwnTasks) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermEditAllTasks) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermEditOwnTasks) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Request
-                If pset.GetPermission(User.PermEditAllRequests) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermEditOwnRequests) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermEditAllRequests) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermEditOwnRequests) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.User
                 ' Users have no owned subset; managing users is all or nothing.
-                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case Else
                 ' Time entries and reports fall here, so edit rights for them always come back
-                ' as NoObjects.
-                Return SecurityDemandListResultEnum.NoObjects
+                ' as Denied.
+                Return SecurityDemandListResultEnum.Denied
         End Select
     End Function
 
@@ -180,27 +180,27 @@ Public Class PermissionService
         Dim pset As PermissionSet = PermissionSet.FromXml(permXml)
         Select Case aObjectType
             Case ObjectTypeEnum.Project
-                If pset.GetPermission(User.PermDeleteAllProjects) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermDeleteOwnProjects) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermDeleteAllProjects) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermDeleteOwnProjects) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Bug
-                If pset.GetPermission(User.PermDeleteAllBugs) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermDeleteOwnBugs) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermDeleteAllBugs) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermDeleteOwnBugs) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Task
-                If pset.GetPermission(User.PermDeleteAllTasks) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermDeleteOwnTasks) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermDeleteAllTasks) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermDeleteOwnTasks) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Request
-                If pset.GetPermission(User.PermDeleteAllRequests) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermDeleteOwnRequests) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermDeleteAllRequests) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermDeleteOwnRequests) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.User
-                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case Else
                 ' Time entries fall here, so delete rights for them always come back as
-                ' NoObjects.
-                Return SecurityDemandListResultEnum.NoObjects
+                ' Denied.
+                Return SecurityDemandListResultEnum.Denied
         End Select
     End Function
 
@@ -252,46 +252,46 @@ Public Class PermissionService
         Dim freshUser As User = CType(MapperRegistry.GetMapper(GetType(User)).Find(aobjUsr.UserID), User)
         ' A time entry written by the user is always editable by that user, before any
         ' permission is looked at.
-        If entry.UserID = aobjUsr.UserID Then Return SecurityDemandObjectResultEnum.AllowModify
+        If entry.UserID = aobjUsr.UserID Then Return SecurityDemandObjectResultEnum.Edit
         Dim project As Project = entry.Project
-        If DemandProjectRight(freshUser, project) = SecurityDemandObjectResultEnum.AllowModify Then
-            Return SecurityDemandObjectResultEnum.AllowModify
+        If DemandProjectRight(freshUser, project) = SecurityDemandObjectResultEnum.Edit Then
+            Return SecurityDemandObjectResultEnum.Edit
         End If
         ' Either view permission is enough for read-only access to another user's entry.
         ' Ownership of the entry is not checked at this point.
         If aobjUsr.PermissionSet.GetPermission(User.PermViewAllTimeEntries) Or aobjUsr.PermissionSet.GetPermission(User.PermViewOwnTimeEntries) Then
-            Return SecurityDemandObjectResultEnum.ReadOnly
+            Return SecurityDemandObjectResultEnum.Read
         End If
-        Return SecurityDemandObjectResultEnum.NoAccess
+        Return SecurityDemandObjectResultEnum.Denied
     End Function
 
     Private Shared Function DemandProjectRight(ByRef aobjUsr As User, ByRef prj As Project) As SecurityDemandObjectResultEnum
         Dim pset As PermissionSet = aobjUsr.PermissionSet
 
         If pset.GetPermission(User.PermViewAllProjects) Then
-            If pset.GetPermission(User.PermEditAllProjects) Then Return SecurityDemandObjectResultEnum.AllowModify
+            If pset.GetPermission(User.PermEditAllProjects) Then Return SecurityDemandObjectResultEnum.Edit
             ' Edit-own only upgrades projects the user owns. Other projects seen through
             ' view-all stay read-only.
             If pset.GetPermission(User.PermEditOwnProjects) Then
                 ' Editeaza doar proiectele pe care le detine
-                If prj.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.AllowModify Else Return SecurityDemandObjectResultEnum.ReadOnly
+                If prj.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Edit Else Return SecurityDemandObjectResultEnum.Read
             Else
                 ' Without any edit permission, view-all alone gives read-only access only when
-                ' view-own is also set. Otherwise the result is NoAccess.
-                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandObjectResultEnum.ReadOnly
-                Return SecurityDemandObjectResultEnum.NoAccess
+                ' view-own is also set. Otherwise the result is Denied.
+                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandObjectResultEnum.Read
+                Return SecurityDemandObjectResultEnum.Denied
             End If
         Else
             ' Without view-all, access depends on view-own. The owner check is only reached
             ' when edit-own is also granted.
             If pset.GetPermission(User.PermViewOwnProjects) Then
                 If pset.GetPermission(User.PermEditOwnProjects) Then
-                    If prj.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.AllowModify Else Return SecurityDemandObjectResultEnum.ReadOnly
+                    If prj.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Edit Else Return SecurityDemandObjectResultEnum.Read
                 Else
-                    Return SecurityDemandObjectResultEnum.ReadOnly
+                    Return SecurityDemandObjectResultEnum.Read
                 End If
             Else
-                Return SecurityDemandObjectResultEnum.NoAccess
+                Return SecurityDemandObjectResultEnum.Denied
             End If
         End If
 
@@ -305,25 +305,25 @@ Public Class PermissionService
 
         ' Edit-all wins before any ownership or view check. Checking Own before All would
         ' wrongly limit users who have both.
-        If pset.GetPermission(User.PermEditAllTasks) Then Return SecurityDemandObjectResultEnum.AllowModify
+        If pset.GetPermission(User.PermEditAllTasks) Then Return SecurityDemandObjectResultEnum.Edit
 
         If pset.GetPermission(User.PermEditOwnTasks) Then
-            If ts.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.AllowModify
+            If ts.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Edit
             ' With edit-own, a task the user does not own is readable only through view-all.
             ' View-own is not consulted in this branch.
-            If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            Return SecurityDemandObjectResultEnum.NoAccess
+            If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandObjectResultEnum.Read
+            Return SecurityDemandObjectResultEnum.Denied
         End If
 
         'Can edit = false
-        If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandObjectResultEnum.ReadOnly
+        If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandObjectResultEnum.Read
         'permViewAllTasks = false
         If pset.GetPermission(User.PermViewOwnTasks) Then
             ' View-own allows reading a task only when the user owns it.
-            If ts.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            Return SecurityDemandObjectResultEnum.NoAccess
+            If ts.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Read
+            Return SecurityDemandObjectResultEnum.Denied
         End If
-        Return SecurityDemandObjectResultEnum.NoAccess
+        Return SecurityDemandObjectResultEnum.Denied
     End Function
 
     ''Se editeaza numai daca e owner si are v
@@ -331,22 +331,22 @@ Public Class PermissionService
     Private Shared Function DemandBugRight(ByRef aobjUsr As User, ByRef bg As Task) As SecurityDemandObjectResultEnum
         'Vizualizarea sarcinilor
         Dim pset As PermissionSet = aobjUsr.PermissionSet
-        If pset.GetPermission(User.PermEditAllBugs) Then Return SecurityDemandObjectResultEnum.AllowModify
+        If pset.GetPermission(User.PermEditAllBugs) Then Return SecurityDemandObjectResultEnum.Edit
 
         If pset.GetPermission(User.PermEditOwnBugs) Then
-            If bg.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.AllowModify
+            If bg.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Edit
             ' Unlike tasks, view-own here gives read-only access to a bug the user does not
             ' own, as long as edit-own is also set.
-            If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            Return SecurityDemandObjectResultEnum.NoAccess
+            If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandObjectResultEnum.Read
+            If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandObjectResultEnum.Read
+            Return SecurityDemandObjectResultEnum.Denied
         Else
-            If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandObjectResultEnum.ReadOnly
+            If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandObjectResultEnum.Read
             If pset.GetPermission(User.PermViewOwnBugs) Then
                 ' Without edit-own, view-own only covers bugs the user owns.
-                If bg.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.ReadOnly Else Return SecurityDemandObjectResultEnum.NoAccess
+                If bg.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Read Else Return SecurityDemandObjectResultEnum.Denied
             Else
-                Return SecurityDemandObjectResultEnum.NoAccess
+                Return SecurityDemandObjectResultEnum.Denied
             End If
         End If
     End Function
@@ -354,22 +354,22 @@ Public Class PermissionService
     Private Shared Function DemandRequestRight(ByRef aobjUsr As User, ByRef rq As Task) As SecurityDemandObjectResultEnum
         'Vizualizarea sarcinilor
         Dim pset As PermissionSet = aobjUsr.PermissionSet
-        If pset.GetPermission(User.PermEditAllRequests) Then Return SecurityDemandObjectResultEnum.AllowModify
+        If pset.GetPermission(User.PermEditAllRequests) Then Return SecurityDemandObjectResultEnum.Edit
 
         If pset.GetPermission(User.PermEditOwnRequests) Then
-            If rq.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.AllowModify
+            If rq.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Edit
             ' Same order as bugs: with edit-own, either view permission makes requests the
             ' user does not own readable.
-            If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandObjectResultEnum.ReadOnly
-            Return SecurityDemandObjectResultEnum.NoAccess
+            If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandObjectResultEnum.Read
+            If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandObjectResultEnum.Read
+            Return SecurityDemandObjectResultEnum.Denied
         Else
-            If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandObjectResultEnum.ReadOnly
+            If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandObjectResultEnum.Read
             If pset.GetPermission(User.PermViewOwnRequests) Then
                 ' Without edit-own, view-own only covers requests the user owns.
-                If rq.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.ReadOnly Else Return SecurityDemandObjectResultEnum.NoAccess
+                If rq.IsOwner(aobjUsr) Then Return SecurityDemandObjectResultEnum.Read Else Return SecurityDemandObjectResultEnum.Denied
             Else
-                Return SecurityDemandObjectResultEnum.NoAccess
+                Return SecurityDemandObjectResultEnum.Denied
             End If
         End If
     End Function
@@ -377,7 +377,7 @@ Public Class PermissionService
     Private Shared Function DemandUserRight(ByRef aobjUsr As User) As SecurityDemandObjectResultEnum
         ' User objects are either fully editable or not accessible; there is no read-only
         ' case.
-        If aobjUsr.PermissionSet.GetPermission(User.PermManageUsers) Then Return SecurityDemandObjectResultEnum.AllowModify Else Return SecurityDemandObjectResultEnum.NoAccess
+        If aobjUsr.PermissionSet.GetPermission(User.PermManageUsers) Then Return SecurityDemandObjectResultEnum.Edit Else Return SecurityDemandObjectResultEnum.Denied
     End Function
 
     ''Checks a single permission of the user in the given project
@@ -399,12 +399,12 @@ Public Class PermissionService
 
     Public Shared Function GetAllowedProjectsWithPermissions(ByVal queryUser As User) As DataSet
         Try
-            If Configuration.CacheProvider IsNot Nothing Then
+            If Common.Configuration.CacheProvider IsNot Nothing Then
                 ' Entries are keyed by the user object's hash code as text. Two users with the
                 ' same hash share an entry, and a changed hash misses the cache. Callers get
                 ' the cached DataSet instance itself, so any change they make to it is seen by
                 ' later callers.
-                GetAllowedProjectsWithPermissions = CType(Configuration.CacheProvider.GetItem(queryUser.GetHashCode.ToString), DataSet)
+                GetAllowedProjectsWithPermissions = CType(Common.Configuration.CacheProvider.GetItem(queryUser.GetHashCode.ToString), DataSet)
                 If GetAllowedProjectsWithPermissions IsNot Nothing Then Return GetAllowedProjectsWithPermissions
             End If
 
@@ -458,8 +458,8 @@ Public Class PermissionService
 
             ' Only the three query branches reach this point; the no-rights table is built
             ' again on every call and is never cached.
-            If Configuration.CacheProvider IsNot Nothing Then
-                Configuration.CacheProvider.AddItem(queryUser.GetHashCode.ToString, GetAllowedProjectsWithPermissions)
+            If Common.Configuration.CacheProvider IsNot Nothing Then
+                Common.Configuration.CacheProvider.AddItem(queryUser.GetHashCode.ToString, GetAllowedProjectsWithPermissions)
             End If
             Return GetAllowedProjectsWithPermissions
         Finally
@@ -742,10 +742,10 @@ Public Class PermissionService
             ' Users and projects are decided from the global XML. Other types are allowed if
             ' any single project row grants at least own-level listing.
             If aListType = ObjectTypeEnum.User Or aListType = ObjectTypeEnum.Project Then
-                Return CanList(aListType, aobjUser.PermissionXML) <> SecurityDemandListResultEnum.NoObjects
+                Return CanList(aListType, aobjUser.PermissionXML) <> SecurityDemandListResultEnum.Denied
             Else
                 For Each tdr In tds.Tables(0).Rows
-                    If CanList(aListType, CStr(tdr("Security"))) <> SecurityDemandListResultEnum.NoObjects Then
+                    If CanList(aListType, CStr(tdr("Security"))) <> SecurityDemandListResultEnum.Denied Then
                         Return True
                     End If
                 Next
@@ -759,38 +759,38 @@ Public Class PermissionService
         Dim pset As PermissionSet = PermissionSet.FromXml(permXml)
         Select Case aListType
             Case ObjectTypeEnum.Project
-                If pset.GetPermission(User.PermViewAllProjects) Then Return SecurityDemandListResultEnum.AllObjects
+                If pset.GetPermission(User.PermViewAllProjects) Then Return SecurityDemandListResultEnum.All
                 ' Project listing here is decided without requiring an item permission, unlike
                 ' the item cases in DemandListRight.
-                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.User
-                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Bug
-                If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Request
-                If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Task
-                If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermViewOwnTasks) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermViewOwnTasks) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.TimeEntry
-                If pset.GetPermission(User.PermViewAllTimeEntries) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermViewOwnTimeEntries) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewAllTimeEntries) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermViewOwnTimeEntries) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Report
                 ' Reports are listed if any one report permission is set; the report type is
                 ' not looked at.
                 If pset.GetPermission(User.PermShowCustomerReport) Or pset.GetPermission(User.PermShowSummaryReport) _
                 Or pset.GetPermission(User.PermShowRequestReport) Or pset.GetPermission(User.PermShowBugReport) _
-                Or pset.GetPermission(User.PermShowProjectReport) Or pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.AllObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                Or pset.GetPermission(User.PermShowProjectReport) Or pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.All
+                Return SecurityDemandListResultEnum.Denied
             Case Else
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
         End Select
     End Function
     ''Use this for security demand constraints from card views
@@ -808,83 +808,83 @@ Public Class PermissionService
         Dim pset As PermissionSet = PermissionSet.FromXml(permXml)
         Select Case aListType
             Case ObjectTypeEnum.Project
-                If pset.GetPermission(User.PermViewAllProjects) Then Return SecurityDemandListResultEnum.AllObjects
-                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermViewAllProjects) Then Return SecurityDemandListResultEnum.All
+                If pset.GetPermission(User.PermViewOwnProjects) Then Return SecurityDemandListResultEnum.Own
+                Return SecurityDemandListResultEnum.Denied
 
             Case ObjectTypeEnum.Bug
                 ' Listing items needs a project view permission as well as an item view
                 ' permission. Without either ViewAllProjects or ViewOwnProjects, the result is
-                ' NoObjects even when item view permissions are set.
+                ' Denied even when item view permissions are set.
                 If pset.GetPermission(User.PermViewAllProjects) Then
-                    If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandListResultEnum.AllObjects
-                    If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                    If pset.GetPermission(User.PermViewAllBugs) Then Return SecurityDemandListResultEnum.All
+                    If pset.GetPermission(User.PermViewOwnBugs) Then Return SecurityDemandListResultEnum.Own
                 Else
                     If pset.GetPermission(User.PermViewOwnProjects) Then
                         If pset.GetPermission(User.PermViewAllBugs) Then
 
-                            Return SecurityDemandListResultEnum.AllObjects
+                            Return SecurityDemandListResultEnum.All
                         End If
                         If pset.GetPermission(User.PermViewOwnBugs) Then
-                            Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                            Return SecurityDemandListResultEnum.Own
                         End If
                     End If
                 End If
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Request
                 If pset.GetPermission(User.PermViewAllProjects) Then
-                    If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandListResultEnum.AllObjects
-                    If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                    If pset.GetPermission(User.PermViewAllRequests) Then Return SecurityDemandListResultEnum.All
+                    If pset.GetPermission(User.PermViewOwnRequests) Then Return SecurityDemandListResultEnum.Own
                 Else
                     If pset.GetPermission(User.PermViewOwnProjects) Then
                         If pset.GetPermission(User.PermViewAllRequests) Then
 
-                            Return SecurityDemandListResultEnum.AllObjects
+                            Return SecurityDemandListResultEnum.All
                         End If
                         If pset.GetPermission(User.PermViewOwnRequests) Then
-                            Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                            Return SecurityDemandListResultEnum.Own
                         End If
                     End If
                 End If
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.Task
                 If pset.GetPermission(User.PermViewAllProjects) Then
-                    If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandListResultEnum.AllObjects
-                    If pset.GetPermission(User.PermViewOwnTasks) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                    If pset.GetPermission(User.PermViewAllTasks) Then Return SecurityDemandListResultEnum.All
+                    If pset.GetPermission(User.PermViewOwnTasks) Then Return SecurityDemandListResultEnum.Own
                 Else
                     If pset.GetPermission(User.PermViewOwnProjects) Then
                         If pset.GetPermission(User.PermViewAllTasks) Then
 
-                            Return SecurityDemandListResultEnum.AllObjects
+                            Return SecurityDemandListResultEnum.All
                         End If
                         If pset.GetPermission(User.PermViewOwnTasks) Then
-                            Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                            Return SecurityDemandListResultEnum.Own
                         End If
                     End If
                 End If
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.TimeEntry
                 If pset.GetPermission(User.PermViewAllProjects) Then
-                    If pset.GetPermission(User.PermViewAllTimeEntries) Then Return SecurityDemandListResultEnum.AllObjects
-                    If pset.GetPermission(User.PermViewOwnTimeEntries) Then Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                    If pset.GetPermission(User.PermViewAllTimeEntries) Then Return SecurityDemandListResultEnum.All
+                    If pset.GetPermission(User.PermViewOwnTimeEntries) Then Return SecurityDemandListResultEnum.Own
 
                 Else
                     If pset.GetPermission(User.PermViewOwnProjects) Then
                         If pset.GetPermission(User.PermViewAllTimeEntries) Then
 
-                            Return SecurityDemandListResultEnum.AllObjects
+                            Return SecurityDemandListResultEnum.All
                         End If
                         If pset.GetPermission(User.PermViewOwnTimeEntries) Then
-                            Return SecurityDemandListResultEnum.OnlyOwnedObjects
+                            Return SecurityDemandListResultEnum.Own
                         End If
                     End If
                 End If
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
             Case ObjectTypeEnum.User
-                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.AllObjects
-                Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermManageUsers) Then Return SecurityDemandListResultEnum.All
+                Return SecurityDemandListResultEnum.Denied
             Case Else
-                Return SecurityDemandListResultEnum.NoObjects
+                Return SecurityDemandListResultEnum.Denied
         End Select
     End Function
 #End Region
@@ -958,11 +958,11 @@ Public Class PermissionService
         tdp.UserID = queryUser.UserID
         tdp.ProjectID = queryProject.ProjectID
         tdp.PermissionXML = GetRawPermissionSetForProject(queryUser, queryProject)
-        ' AllObjects and NoObjects settle the answer straight away. Only OnlyOwnedObjects goes
+        ' All and Denied settle the answer straight away. Only Own goes
         ' on to the per-object ownership check below.
         Dim sr As SecurityDemandListResultEnum = CanDeleteRight(tdp, aobjType)
-        If sr = SecurityDemandListResultEnum.AllObjects Then Return True
-        If sr = SecurityDemandListResultEnum.NoObjects Then Return False
+        If sr = SecurityDemandListResultEnum.All Then Return True
+        If sr = SecurityDemandListResultEnum.Denied Then Return False
         Dim ts As Task
         Select Case aobjType
             Case ObjectTypeEnum.Task, ObjectTypeEnum.Bug, ObjectTypeEnum.Request
@@ -990,11 +990,11 @@ Public Class PermissionService
         tdp.UserID = queryUser.UserID
         tdp.ProjectID = queryProject.ProjectID
         tdp.PermissionXML = GetRawPermissionSetForProject(queryUser, queryProject)
-        ' Same three-way split as delete: only OnlyOwnedObjects needs the object itself.
+        ' Same three-way split as delete: only Own needs the object itself.
         Dim sr As SecurityDemandListResultEnum = CanEditRight(tdp, aobjType)
 
-        If sr = SecurityDemandListResultEnum.AllObjects Then Return True
-        If sr = SecurityDemandListResultEnum.NoObjects Then Return False
+        If sr = SecurityDemandListResultEnum.All Then Return True
+        If sr = SecurityDemandListResultEnum.Denied Then Return False
         Dim ts As Task
         Select Case aobjType
             Case ObjectTypeEnum.Task, ObjectTypeEnum.Bug, ObjectTypeEnum.Request
@@ -1061,14 +1061,14 @@ Public Class PermissionService
             For Each tdr In tds.Tables(0).Rows
                 ' Uses DemandListRight, so item listing also needs a project view permission
                 ' in that same row.
-                If DemandListRight(CStr(tdr("Security")), aobjType) <> SecurityDemandListResultEnum.NoObjects Then Return True
+                If DemandListRight(CStr(tdr("Security")), aobjType) <> SecurityDemandListResultEnum.Denied Then Return True
             Next
 
             Return False
         Else
             ' This fallback uses CanList, which, unlike DemandListRight, does not require a
             ' project view permission.
-            Return CanList(aobjType, queryUser.PermissionXML) <> SecurityDemandListResultEnum.NoObjects
+            Return CanList(aobjType, queryUser.PermissionXML) <> SecurityDemandListResultEnum.Denied
         End If
     End Function
 #End Region
@@ -1086,7 +1086,7 @@ Public Class PermissionService
                 reqSeclr = DemandListRight(aobjUsr, ObjectTypeEnum.Project)
                 ' Own-projects listing is not enough for a non-member. A non-member falls to
                 ' DenyAll unless the user can list all projects.
-                If reqSeclr = SecurityDemandListResultEnum.AllObjects Then
+                If reqSeclr = SecurityDemandListResultEnum.All Then
                     Return aobjUsr.PermissionSet
                 Else
                     Return DenyAll
@@ -1110,17 +1110,17 @@ Public Class PermissionService
         ' Report types without a Case return the enum's default value.
         Select Case aListType
             Case ReportTypeEnum.BugReport
-                If pset.GetPermission(User.PermShowBugReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowBugReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.CustomerReport
-                If pset.GetPermission(User.PermShowCustomerReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowCustomerReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.ProjectReport
-                If pset.GetPermission(User.PermShowProjectReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowProjectReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.RequestReport
-                If pset.GetPermission(User.PermShowRequestReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowRequestReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.ResourceReport
-                If pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.SummaryReport
-                If pset.GetPermission(User.PermShowSummaryReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowSummaryReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
         End Select
 
     End Function
@@ -1186,11 +1186,11 @@ Public Class PermissionService
         For Each pr In queryProjectList
             ' One project that allows the report is enough to grant it for the whole
             ' collection.
-            If ProjectDemandListReportRight(aobjUsr, aListType, pr) <> SecurityDemandListResultEnum.NoObjects Then
-                Return SecurityDemandListResultEnum.AllObjects
+            If ProjectDemandListReportRight(aobjUsr, aListType, pr) <> SecurityDemandListResultEnum.Denied Then
+                Return SecurityDemandListResultEnum.All
             End If
         Next
-        Return SecurityDemandListResultEnum.NoObjects
+        Return SecurityDemandListResultEnum.Denied
     End Function
     Public Shared Function DemandListReportRight(ByRef aobjUsr As User, ByVal aListType As ReportTypeEnum) As SecurityDemandListResultEnum
 
@@ -1198,17 +1198,17 @@ Public Class PermissionService
         Dim pset As PermissionSet = aobjUsr.PermissionSet
         Select Case aListType
             Case ReportTypeEnum.BugReport
-                If pset.GetPermission(User.PermShowBugReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowBugReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.CustomerReport
-                If pset.GetPermission(User.PermShowCustomerReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowCustomerReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.ProjectReport
-                If pset.GetPermission(User.PermShowProjectReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowProjectReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.RequestReport
-                If pset.GetPermission(User.PermShowRequestReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowRequestReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.ResourceReport
-                If pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowResourceReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
             Case ReportTypeEnum.SummaryReport
-                If pset.GetPermission(User.PermShowSummaryReport) Then Return SecurityDemandListResultEnum.AllObjects Else Return SecurityDemandListResultEnum.NoObjects
+                If pset.GetPermission(User.PermShowSummaryReport) Then Return SecurityDemandListResultEnum.All Else Return SecurityDemandListResultEnum.Denied
         End Select
     End Function
 

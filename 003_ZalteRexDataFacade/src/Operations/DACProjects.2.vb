@@ -217,7 +217,7 @@ Namespace Operations
         ''' file keeps at.FileName and overwrites any existing copy.
         ''' </summary>
         Public Sub Copy(ByVal at As Attachment, ByVal trgFile As String, ByVal destFile As String, ByRef aobjParent As Object)
-            If Configuration.UploadMode = "folder" Then
+            If Common.Configuration.UploadMode = "folder" Then
                 'In this case store the contents in a folder
                 With New System.IO.DirectoryInfo(trgFile)
                     'If it does not exist, create the root directory
@@ -241,7 +241,7 @@ Namespace Operations
                 attachment.Size = at.Size
                 If TypeOf aobjParent Is Task Then
                     attachment.ParentID = CType(aobjParent.TaskID, Integer)
-                    attachment.ParType = Attachment.ParentTypeEnum.TaskEntity
+                    attachment.ParType = Attachment.ParentTypeEnum.Task
                 End If
                 ' The row is inserted first so that its AttachID exists before the contents are
                 ' written under it.
@@ -263,25 +263,25 @@ Namespace Operations
         Public Function [Save](ByRef objAtt As Attachment, ByRef trgFile As String) As Solvetix.Core.Mapping.MapperBase.SaveResultEnum
             If objAtt.IsRemoved Then
                 Me.Remove(objAtt, trgFile)
-                Return SaveResultEnum.DeleteSuccess
+                Return SaveResultEnum.Update
             End If
             If objAtt.AttachID = 0 Then
                 If Insert(objAtt, trgFile) Then
-                    Return SaveResultEnum.InsertSucced
+                    Return SaveResultEnum.Insert
                 End If
-                Return SaveResultEnum.SaveFailed
+                Return SaveResultEnum.Failure
             End If
             If Update(objAtt, trgFile) Then
-                Return SaveResultEnum.UpdateSuccess
+                Return SaveResultEnum.Update
             End If
-            Return SaveResultEnum.SaveFailed
+            Return SaveResultEnum.Failure
         End Function
         Public Function Insert(ByRef objAtt As Attachment, ByRef RootFolder As String) As Boolean
             'Storing the contents in the database
             MyBase.Insert(objAtt)
 
             'Now store the attachment contents
-            Dim x As String = Configuration.UploadMode
+            Dim x As String = Common.Configuration.UploadMode
             ' The row is already inserted, so AttachID is set before the contents are written
             ' under it. Any UploadMode other than "db" or "folder" stores only the row.
             Select Case x
@@ -302,7 +302,7 @@ Namespace Operations
         End Function
         Public Function Update(ByRef objAtt As Attachment, ByRef trgFile As String) As Boolean
             'Storing the contents in the database
-            Dim x As String = Configuration.UploadMode
+            Dim x As String = Common.Configuration.UploadMode
             Select Case x
                 Case "db"
                     With objAtt
@@ -324,7 +324,7 @@ Namespace Operations
             Dim targetFileName As String
             Dim fInfo As System.IO.FileInfo
             Dim diCurrentDir As System.IO.DirectoryInfo
-            If Configuration.UploadMode = "folder" Then
+            If Common.Configuration.UploadMode = "folder" Then
                 targetFileName = PathInFolder(trgFile, aobjAtt.FileName)
                 fInfo = New System.IO.FileInfo(targetFileName)
                 diCurrentDir = New System.IO.DirectoryInfo(trgFile)
@@ -365,12 +365,12 @@ Namespace Operations
         Public Function GetAllAttachmentsForProject(ByVal projID As Integer, ByVal taskIDS() As Integer) As DataSet
             ' Task attachments are merged with the project's own attachments. If the task query
             ' returns Nothing, only the project's attachments are returned.
-            Dim resultTasks As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", taskIDS, Convert.ToInt32(Attachment.ParentTypeEnum.TaskEntity))
+            Dim resultTasks As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", taskIDS, Convert.ToInt32(Attachment.ParentTypeEnum.Task))
             If Not resultTasks Is Nothing Then
-                Dim resultProject As DataSet = storage.ExecuteCommand("sp_ReadObjectAttaches", projID, Convert.ToInt32(Attachment.ParentTypeEnum.ProjectEntity))
+                Dim resultProject As DataSet = storage.ExecuteCommand("sp_ReadObjectAttaches", projID, Convert.ToInt32(Attachment.ParentTypeEnum.Project))
                 resultTasks.Merge(resultProject)
             Else
-                Dim resultProject As DataSet = storage.ExecuteCommand("sp_ReadObjectAttaches", projID, Convert.ToInt32(Attachment.ParentTypeEnum.ProjectEntity))
+                Dim resultProject As DataSet = storage.ExecuteCommand("sp_ReadObjectAttaches", projID, Convert.ToInt32(Attachment.ParentTypeEnum.Project))
                 Return resultProject
             End If
             Return resultTasks
@@ -379,12 +379,12 @@ Namespace Operations
         'NB: This function returns all of the attachments for tasks
         Public Function GetAllAttachmentsForProjects(ByVal projIDS() As Integer, ByVal taskIDS() As Integer) As DataSet
             ' Same as above, but project attachments are read for every ID in projIDS.
-            Dim resultTasks As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", taskIDS, Convert.ToInt32(Attachment.ParentTypeEnum.TaskEntity))
+            Dim resultTasks As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", taskIDS, Convert.ToInt32(Attachment.ParentTypeEnum.Task))
             If Not resultTasks Is Nothing Then
-                Dim resultProject As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", projIDS, Convert.ToInt32(Attachment.ParentTypeEnum.ProjectEntity))
+                Dim resultProject As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", projIDS, Convert.ToInt32(Attachment.ParentTypeEnum.Project))
                 resultTasks.Merge(resultProject)
             Else
-                Dim resultProject As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", projIDS, Convert.ToInt32(Attachment.ParentTypeEnum.ProjectEntity))
+                Dim resultProject As DataSet = storage.ExecuteCommand("sp_GetAttachmentsForObjects", projIDS, Convert.ToInt32(Attachment.ParentTypeEnum.Project))
                 Return resultProject
             End If
             Return resultTasks

@@ -321,8 +321,8 @@ Namespace Operations
 
             Dim i As Integer
             For i = 0 To tasksColl.Count - 1
-                If Not subTasks.Contains(tasksColl(i)) Then
-                    subTasks.Add(tasksColl(i))
+                If Not subTasks.Contains(tasksColl.Item(i)) Then
+                    subTasks.Add(tasksColl.Item(i))
                 End If
                 subTasks.AddRange(DACTasks.GetAllSubTasks(tasksColl.Item(i)))
             Next

@@ -3,7 +3,7 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.IO;
-using ZalteRex.ObjectLibrary;
+using RenmeVio.ZalteRex.Service.Enums;
 
 namespace ZalteRex.DWizard.Controls
 {
@@ -30,8 +30,8 @@ namespace ZalteRex.DWizard.Controls
 		{
 			// This call is required by the Windows.Forms Designer.
 			InitializeComponent();
-			Selection.Instance.AttachToDbEnabledChanged += new EventHandler(Instance_AttachToDbEnabledChanged);
-			Selection.Instance.AttachmentModeChanged += new EventHandler(this.Instance_AttachmentModeChanged);
+			Selection.AttachToDbEnabledChanged += new EventHandler(Instance_AttachToDbEnabledChanged);
+			Selection.AttachmentModeChanged += new EventHandler(this.Instance_AttachmentModeChanged);
 			this.Validating += new CancelEventHandler(AttachControl_Validating);
 			this.Load += new EventHandler(AttachControl_Load);
 		}
@@ -161,40 +161,33 @@ namespace ZalteRex.DWizard.Controls
 		#region handlers
 		private void Instance_AttachToDbEnabledChanged(object sender, EventArgs e)
 		{
-			this.attachInDB.Enabled = Selection.Instance.AttachToDbEnabled;
+			this.attachInDB.Enabled = Selection.AttachToDbEnabled;
 			if(!this.attachInDB.Enabled)this.attachToFolder.Checked = true;
 		}
 
 		private void attachInDB_CheckedChanged(object sender, System.EventArgs e)
 		{
-			Selection.Instance.AttachmentMode = AttachMode.DB;
+			Selection.AttachmentSaveMode = AttachmentSaveModeID.Database;
 			this.attachFolderLoc.Enabled=false;
 			this.attachBrowseBtn.Enabled=false;
 		}
 
 		private void attachToFolder_CheckedChanged(object sender, System.EventArgs e)
 		{
-			Selection.Instance.AttachmentMode = AttachMode.Folder;
+			Selection.AttachmentSaveMode = AttachmentSaveModeID.File;
 			this.attachFolderLoc.Enabled=true;
 			this.attachBrowseBtn.Enabled=true;
 		}
 
-		private void attachDisable_CheckedChanged(object sender, System.EventArgs e)
-		{
-			Selection.Instance.AttachmentMode = AttachMode.Disabled;
-			this.attachFolderLoc.Enabled=false;
-			this.attachBrowseBtn.Enabled=false;
-		}
-
 		private void attachFolderLoc_TextChanged(object sender, System.EventArgs e)
 		{
-			Selection.Instance.AttachmentFolder = attachFolderLoc.Text.Trim();
+			Selection.DirectoryStorage = attachFolderLoc.Text.Trim();
 		}
 
 		private void attachBrowseBtn_Click(object sender, System.EventArgs e)
 		{
 			FolderBrowserDialog fd = new FolderBrowserDialog();
-			fd.SelectedPath = Selection.Instance.InstallDir;
+			fd.SelectedPath = Selection.InstallDir;
 			fd.ShowNewFolderButton = true;
 			fd.Description = MSG_CHOOSE_ATTACH_FOLDER;
 			if(fd.ShowDialog() == DialogResult.OK)
@@ -221,7 +214,7 @@ namespace ZalteRex.DWizard.Controls
 				return;
 			}
 			
-			if(Selection.Instance.AttachmentMode==AttachMode.Folder)
+			if(Selection.AttachmentSaveMode==AttachmentSaveModeID.File)
 			{
 				if(this.attachFolderLoc.Text.Trim()=="")
 				{
@@ -233,7 +226,7 @@ namespace ZalteRex.DWizard.Controls
 					msg = ERR_RELATIVE_PATH;
 					e.Cancel = true;
 				}
-				else if (InstallerFileHelper.ComparePath(Selection.Instance.InstallDir, this.attachFolderLoc.Text))
+				else if (InstallerFileHelper.ComparePath(Selection.InstallDir, this.attachFolderLoc.Text))
 				{
 					msg = ERR_APPLICATION_PATH;
 					e.Cancel = true;
@@ -259,14 +252,14 @@ namespace ZalteRex.DWizard.Controls
 
 		private void AttachControl_Load(object sender, System.EventArgs e)
 		{
-			switch (Selection.Instance.AttachmentMode)
+			switch (Selection.AttachmentSaveMode)
 			{
-				case AttachMode.DB:
+				case AttachmentSaveModeID.Database:
 					this.attachInDB.Checked = true;
 					break;
-				case AttachMode.Folder:
+				case AttachmentSaveModeID.File:
 					this.attachToFolder.Checked = true;
-					this.attachFolderLoc.Text = Selection.Instance.AttachmentFolder;
+					this.attachFolderLoc.Text = Selection.DirectoryStorage;
 					break;
 			}
 		}
@@ -287,14 +280,14 @@ namespace ZalteRex.DWizard.Controls
 			if(this._isInAMCHandler)return;
 
 			_isInAMCHandler = true;
-			switch (Selection.Instance.AttachmentMode)
+			switch (Selection.AttachmentSaveMode)
 			{
-				case AttachMode.DB:
+				case AttachmentSaveModeID.Database:
 					this.attachInDB.Checked = true;
 					break;
-				case AttachMode.Folder:
+				case AttachmentSaveModeID.File:
 					this.attachToFolder.Checked = true;
-					this.attachFolderLoc.Text = Selection.Instance.AttachmentFolder;
+					this.attachFolderLoc.Text = Selection.DirectoryStorage;
 					break;
 			}
 			_isInAMCHandler = false;

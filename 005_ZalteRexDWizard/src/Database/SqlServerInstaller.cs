@@ -2,10 +2,7 @@ using System;
 using System.Reflection;
 using System.Data;
 
-using Solvetix.Core.Mapping;
-using Solvetix.Core.Data;
-
-using ZalteRex.Web.Security;
+using ZalteRex.DWizard.Helpers.Database;
 
 namespace ZalteRex.DWizard.Database
 {
@@ -13,7 +10,7 @@ namespace ZalteRex.DWizard.Database
 	/// Installs, upgrades and seeds the SQL Server database. Methods report failure through their
 	/// return value and keep the cause in LastException.
 	/// </summary>
-	public class SqlServerInstaller : IDbInstaller, IDbDefValues
+	public partial class SqlServerInstaller : IDbInstaller, IDbDefValues
 	{
 		private System.Exception _lastEx = null;
 
@@ -52,10 +49,7 @@ namespace ZalteRex.DWizard.Database
 						s += ", using existing database";
 					else
 						s += ", create a new database";
-					if( ((SqlServerOptions)Options).TrustedConnection )
-						s += ", integrated Windows authentication";
-					else
-						s += ", SQL authentication"; 
+					s += ", SQL authentication"; 
 				}
 				return s;
 			}
@@ -81,10 +75,7 @@ namespace ZalteRex.DWizard.Database
 			try
 			{
 				if( !opt.UseExistingDatabase ) 
-					SqlHelper.CreateDatabase(opt , strCreate);
-                
-				// Runs for existing databases too, not only newly created ones.
-				SqlHelper.AddASPNetLogin(opt);
+					SqlHelper.CreateDatabase(opt , strCreate, Selection.AllowDuplicateTaskNames);
 
 				UpdateAdminPassword();
 				UpdateNotifSettings();
@@ -110,26 +101,12 @@ namespace ZalteRex.DWizard.Database
 				SqlHelper.ExecuteBatch(opt, s);
 
 				//=========UPDATING PASSWORDS for all users
-				initSolvetix();
-				IDataProvider provider = Solvetix.Core.Configuration.Provider; 
-
 				// Every demo user gets the same password, encrypted the same way as the admin
 				// password.
-				provider.ExecuteNonQuery(provider.GetGenericCommand("UPDATE TT_Users SET Password = ?", new object[] { ZalteRex.Web.Security.TTSecurity.Encrypt(Selection.Instance.DemoPassword)}));
+				SqlHelper.UpdatePasswords(opt, Selection.DemoPassword);
 
 				//==========SHIFT Time Entry dates to current
-				MapperBase m = MapperRegistry.GetMapper("ZalteRex.BusinessLogic.Entities.TimeEntry");
-				DataTable teData = m.RequestFullList();
-				foreach( DataRow dr in teData.Rows)
-				{
-					dr.BeginEdit();
-					DateTime dt = (DateTime)dr["EntryDate"];
-					TimeSpan ts = DateTime.Today - dt;
-					dt = dt.AddDays(ts.Days);
-					dr["EntryDate"] = dt;
-					dr.EndEdit();
-				}
-				m.UpdateList(teData.GetChanges());
+				RefreshDemoData(opt);
 
 
 				UpdateNotifSettings();
@@ -325,7 +302,7 @@ namespace ZalteRex.DWizard.Database
 			sOpt = (Options as SqlServerOptions); 
 			try
 			{
-				if( InstallerResult.Success != SqlHelper.ExecuteBatch( sOpt , s ))
+				if( SqlHelper.BatchOperationResult.Success != SqlHelper.ExecuteBatch( sOpt , s ))
 				{
 					_lastEx = SqlHelper.LastError;
 					return VersionEnum.Unknown;		
@@ -368,41 +345,19 @@ namespace ZalteRex.DWizard.Database
 			((SqlServerOptions)Options).UseExistingDatabase = true;
 			// The encrypted value is spliced into a SQL literal, so quotes are doubled. Only
 			// UserID 1 is changed.
-			SqlHelper.ExecuteBatch( ((SqlServerOptions)Options) , "UPDATE TT_Users SET [Password]= '" + ZalteRex.Web.Security.TTSecurity.Encrypt(Selection.Instance.AdminPassword).Replace("'", "''") +"' WHERE UserID = 1" );		}
-
-		private void initSolvetix()
-		{
-			// Runs once per instance. The connection string is taken on the first call, so later
-			// option changes are not picked up.
-			if( solvetixRunning ) 
-				return;
-			Solvetix.Core.Configuration.FileHelper = new InstallerFileHelper();
-			Solvetix.Core.Configuration.StorageMode = Solvetix.Core.Configuration.StorageModeEnum.Database;
-			// The application assemblies are loaded from InstallDir\bin, so they must be in place
-			// before this runs.
-			Solvetix.Core.Configuration.DataProviders.Add("SQL" , Assembly.LoadFrom(Selection.Instance.InstallDir + "\\bin\\ZalteRex.DataFacade.SqlProvider.dll"));
-			Solvetix.Core.Configuration.EntityAssemblies.Add( Assembly.LoadFrom(Selection.Instance.InstallDir + "\\bin\\ZalteRex.BusinessLogic.Entities.dll"));
-			Solvetix.Core.Configuration.MapperAssemblies.Add(Assembly.LoadFrom(Selection.Instance.InstallDir + "\\bin\\ZalteRex.DataFacade.dll"));
-			Solvetix.Core.Configuration.ReloadMappers();
-
-			Solvetix.Core.Configuration.ConnectionString = Options.BuildConnectionString();
-			solvetixRunning = true;
-		}
+			SqlHelper.ExecuteBatch( ((SqlServerOptions)Options) , "UPDATE TT_Users SET [Password]= '" + Encrypt(Selection.AdminPassword).Replace("'", "''") +"' WHERE UserID = 1" );		}
 
 		private void UpdateNotifSettings()
 		{
-			initSolvetix();
-			IDataProvider provider = Solvetix.Core.Configuration.Provider; 
-
 			// There is no WHERE clause, so every TT_Options row gets the same mail settings.
-			provider.ExecuteNonQuery(provider.GetGenericCommand(
+			ExecuteNonQuery(
 				@"UPDATE TT_Options SET EmailAccount = ?,
 						EmailPassword = ?, EmailServer = ?, FromName = ?, FromAddress = ?",
-				new object[] {	Selection.Instance.NotificationsEmailUser, 
-								Selection.Instance.NotificationsEmailPassword, 
-								Selection.Instance.NotificationsEmailServer,
-								Selection.Instance.NotificationsFromName,
-								Selection.Instance.NotificationsFromAddress}));
+				new object[] {	Selection.NotificationsEmailUser, 
+								Selection.NotificationsEmailPassword, 
+								Selection.NotificationsEmailServer,
+								Selection.NotificationsFromName,
+								Selection.NotificationsFromAddress});
 		}
 		#endregion
 	}

@@ -8,8 +8,6 @@ using System.Security.Cryptography;
 using System.Security.Principal;
 using System.Reflection;
 using ZalteRex.DWizard.Exceptions;
-using ZalteRex.Installer.Dialogs;
-using ZalteRex.DWizard.FileSystem;
 using System.Web;
 using RenmeVio.ZalteRex.Service.Enums;
 

@@ -45,10 +45,11 @@ namespace ZalteRex.DWizard.Helpers
 		{
 			Normal,
 			PreInstall,
-			ActivatePreinstall
+			ActivatePreinstall,
+			NewWebApp
 		}
 
-        public enum DBType { Demo, Clean, Existing, Upgrade }
+        public enum DBType { Demo, Clean, Existing, Upgrade, NewDB }
 
 
 	    /// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Runtime.Remoting.Proxies;
 using System.Runtime.Remoting.Contexts;
 using System.Runtime.Remoting.Messaging;
+using System.Runtime.Remoting.Activation;
 using System.Data;
 using Solvetix.Core;
 using Solvetix.Business.Attributes;

@@ -1,5 +1,6 @@
 using System;
 using Solvetix.Core;
+using Solvetix.Core.Attributes;
 using System.Runtime.Remoting.Proxies;
 using System.Runtime.Remoting;
 using System.Runtime.Remoting.Activation;

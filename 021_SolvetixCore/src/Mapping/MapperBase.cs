@@ -340,7 +340,7 @@ namespace Solvetix.Core.Mapping
         /// Matches property values against the identity map first, then the database. Exactly one
         /// result is allowed; more than one throws InvalidOperationException.
         /// </summary>
-        public virtual IDomainObject Find(Type objectType, PropertyDescriptionEntry[] description)
+        public virtual IDomainObject Find(Type objectType, params PropertyDescriptionEntry[] description)
         {
             ArrayList imMatches = new ArrayList();
             bool isMatch = true;

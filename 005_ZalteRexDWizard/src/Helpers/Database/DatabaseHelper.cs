@@ -6,8 +6,6 @@ using Microsoft.Win32;
 using ICSharpCode.SharpZipLib.Zip;
 using RenmeVio;
 using RenmeVio.ZalteRex.Service;
-using RenmeVio.ZalteRex.Utils;
-using RenmeVio.ZalteRex.Model;
 using RenmeVio.ZalteRex.Licensing;
 using System.DirectoryServices;
 using Microsoft.Win32.SafeHandles;
