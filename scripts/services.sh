@@ -13,3 +13,4 @@ if ! open "$port"; then
   for i in $(seq 60); do open "$port" && break; sleep 1; done
 fi
 open "$port" || { cat /tmp/sqlstandin.log; exit 1; }
+bash scripts/mail.sh

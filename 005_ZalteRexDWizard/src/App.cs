@@ -123,7 +123,7 @@ namespace ZalteRex.DWizard
 
                 // The package must sit next to the executable; returning 1 reports failure to the
                 // caller.
-                if (!File.Exists(Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "ZalteRex.zip")))
+                if (!File.Exists(Path.GetDirectoryName(Application.ExecutablePath) + @"\ZalteRex.zip"))
                 {
                     MessageBox.Show(
                         "Can't locate ZalteRex.zip. Aborting... in " + EnvironmentHelper.ApplicationFolder,
@@ -168,7 +168,7 @@ namespace ZalteRex.DWizard
             {
                 // Uses the assembly location rather than Application.ExecutablePath so the check
                 // also works when this code is called as a library.
-                if (!File.Exists(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ZalteRex.zip")))
+                if (!File.Exists(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + @"\ZalteRex.zip"))
                 {
                     SilentHelper.WriteError("No ZalteRex.zip file in installer dir");
                     return 1;
@@ -338,7 +338,7 @@ namespace ZalteRex.DWizard
         {
             try
             {
-                if (!File.Exists(Path.Combine(Path.GetDirectoryName(ApplicationExecutablePath), "ZalteRex.zip")))
+                if (!File.Exists(Path.GetDirectoryName(ApplicationExecutablePath) + @"\ZalteRex.zip"))
                 {
                     SilentHelper.WriteError("No ZalteRex.zip file in installer dir");
                     // Unlike the newer path, the result of Install is ignored here, so 0 is

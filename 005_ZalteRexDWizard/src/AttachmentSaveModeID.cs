@@ -8,6 +8,7 @@ namespace RenmeVio.ZalteRex.Service.Enums
 		Database,
 		File,
 		HashedFile,
-		NewTargetFolder
+		NewTargetFolder,
+		Disabled
 	}
 }

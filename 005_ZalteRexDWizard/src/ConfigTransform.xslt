@@ -65,6 +65,7 @@
         </xsl:choose>
         <xsl:choose>
           <xsl:when test="$attachmentSaveMode = 'Database'"><Uploading mode="db"/></xsl:when>
+          <xsl:when test="$attachmentSaveMode = 'Disabled'"><Uploading mode="disable"/></xsl:when>
           <xsl:otherwise><Uploading mode="folder" folder="{$directoryStorage}"/></xsl:otherwise>
         </xsl:choose>
       </ZalteRexConfig>

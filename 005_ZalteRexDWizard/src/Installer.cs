@@ -115,7 +115,7 @@ namespace ZalteRex.DWizard
 		{
 			// Read-only files at the target path are cleared and deleted before extraction so they
 			// can be replaced; other existing files are left for the extractor to overwrite.
-			string fileName = Path.Combine(Selection.InstallDir, e.Name);
+			string fileName = Selection.InstallDir + "\\" + e.Name;
 			if (File.Exists(fileName))
 			{
 				FileInfo file = new FileInfo(fileName);

@@ -6,10 +6,16 @@ using ICSharpCode.SharpZipLib.Zip;
 namespace ZalteRex.DWizard
 {
 	/// <summary>
-	/// Unpacks the web application package (ZalteRex.zip beside the installer) into the install folder.
+	/// Unpacks the web application package (ZalteRex.zip beside the installer) into the install
+	/// folder; as the installer's Solvetix file helper it resolves files in that folder.
 	/// </summary>
-	internal static class InstallerFileHelper
+	internal class InstallerFileHelper : Solvetix.Core.Interfaces.IFileHelper
 	{
+		public string GetFilePath(string fileName)
+		{
+			return Path.Combine(Selection.InstallDir, fileName);
+		}
+
 		public static string PackagePath
 		{
 			get { return Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), "ZalteRex.zip"); }

@@ -180,7 +180,7 @@ Public Class Administration
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, _
                             ByVal e As System.EventArgs) Handles MyBase.Load
-        If Not PermissionSystem.PermissionService.CanCreateRight(CurrentUser, PermissionSystem.ObjectTypeEnum.Administration) Then
+        If Not PermissionSystem.PermissionService.CanCreateRight(CurrentUser, PermissionSystem.ObjectTypeEnum.User) Then
             Response.Redirect("AccessDenied.aspx", True)
         End If
 

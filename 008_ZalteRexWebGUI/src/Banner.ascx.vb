@@ -68,7 +68,7 @@ Public Class Banner
         Profiler.StartItem("Banner.ascx")
 
         ' Set before the postback check, so the version shows on every request.
-        version.Text = Configuration.Version
+        version.Text = Common.Configuration.Version
         ' Postbacks skip the permission checks and menu building; the menu from the first load
         ' is not rebuilt.
         If (Me.IsPostBack = True) Then
@@ -140,7 +140,7 @@ Public Class Banner
         End If
        
         ' --- MENU ITEM - TIME LOG
-        If PermissionService.CanList(user, ObjectTypeEnum.ProjectTime) Then
+        If PermissionService.CanList(user, ObjectTypeEnum.TimeEntry) Then
             menuItem.InnerHtml &= Menu.MNU_TIME_LOG
         End If
         ' --- MENU ITEM - REPORTS
@@ -152,7 +152,7 @@ Public Class Banner
 
             ' Exactly one of the two Reports headings is appended, because both open the p2
             ' submenu that MNU_REPORTS_END closes.
-            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.Report, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.SummaryReport, projects) <> SecurityDemandListResultEnum.Denied Then
                 menuItem.InnerHtml &= Menu.MNU_REPORTS_BEGIN
 
                 menuItem.InnerHtml &= Menu.MNU_REP_SUMMARY
@@ -161,19 +161,19 @@ Public Class Banner
                 menuItem.InnerHtml &= Menu.MNU_REPORTS_BEGIN_NOT_ACCESS
             End If
 
-            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.ResourcesReport, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.ResourceReport, projects) <> SecurityDemandListResultEnum.Denied Then
                 menuItem.InnerHtml &= Menu.MNU_REP_RESOURCE
             End If
 
-            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.ProjectsReport, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.ProjectReport, projects) <> SecurityDemandListResultEnum.Denied Then
                 menuItem.InnerHtml &= Menu.MNU_REP_PROJECTS
             End If
 
-            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.BugsReport, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.BugReport, projects) <> SecurityDemandListResultEnum.Denied Then
                 menuItem.InnerHtml &= Menu.MNU_REP_BUGS
             End If
 
-            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.RequestsReport, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ZalteRex.PermissionSystem.ReportTypeEnum.RequestReport, projects) <> SecurityDemandListResultEnum.Denied Then
                 menuItem.InnerHtml &= Menu.MNU_REP_REQS
             End If
 
@@ -187,7 +187,7 @@ Public Class Banner
             ' it.
             menuItem.InnerHtml &= Menu.MNU_REP_REPGEN
 
-            If PermissionService.ProjectDemandListReportRight(user, ReportTypeEnum.CustomerReport, projects) <> SecurityDemandListResultEnum.NoAccess Then
+            If PermissionService.ProjectDemandListReportRight(user, ReportTypeEnum.CustomerReport, projects) <> SecurityDemandListResultEnum.Denied Then
 
                 menuItem.InnerHtml &= Menu.MNU_REP_CUSTOMER
 
@@ -274,7 +274,7 @@ Public Class Banner
         Public Const MNU_REP_SUMMARY As String = "stm_aix(""p2i0"",""p0i5"",[0,""{REPSUMMARY}"","""","""",-1,-1,0,""Reports.aspx"",""_self"","""","""",""images/summary_r.gif"",""images/summary_r.gif"",18]);"
         Public Const MNU_REP_RESOURCE As String = "stm_aix(""p2i1"",""p0i5"",[0,""{REPRESOURCES}"","""","""",-1,-1,0,""ResourcesRep.aspx"",""_self"","""","""",""images/resources_r.gif"",""images/resources_r.gif""]);"
         Public Const MNU_REP_PROJECTS As String = "stm_aix(""p2i2"",""p0i5"",[0,""{REPPROJECTS}"","""","""",-1,-1,0,""ProjectsRep.aspx"",""_self"","""","""",""images/projects_r.gif"",""images/projects_r.gif""]);"
-        Public Const MNU_REP_BUGS As String = "stm_aix(""p2i3"",""p0i5"",[0,""{REPBUGS}"","""","""",-1,-1,0,""BugsRep.aspx"",""_self"","""","""",""images/bugs_r.gif"",""images/bugs_r.gif""]);"
+        Public Const MNU_REP_BUGS As String = "stm_aix(""p2i3"",""p0i5"",[0,""{REPBUGS}"","""","""",-1,-1,0,""BugReps.aspx"",""_self"","""","""",""images/bugs_r.gif"",""images/bugs_r.gif""]);"
         Public Const MNU_REP_REQS As String = "stm_aix(""p2i4"",""p0i5"",[0,""{REPREQUESTS}"","""","""",-1,-1,0,""ReqsRep.aspx"",""_self"","""","""",""images/requests_r.gif"",""images/requests_r.gif""]);"
         Public Const MNU_REP_BILL As String = "stm_aix(""p2i5"",""p0i5"",[0,""{REPBILLING}"","""","""",-1,-1,0,""BillingRep.aspx"",""_self"","""","""",""images/billing_r.gif"",""images/billing_r.gif"",14]);"
         Public Const MNU_REP_GANTT As String = "stm_aix(""p2i6"",""p0i5"",[0,""{REPGANTT}"","""","""",-1,-1,0,""GanttRep.aspx"",""_self"","""","""",""images/gantt_chart_r.gif"",""images/gantt_chart_r.gif"",14,13]);"

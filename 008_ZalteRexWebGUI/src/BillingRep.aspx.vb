@@ -177,7 +177,7 @@ Public Class BillingRep
             Select Case PermissionService.DemandObjectRight( _
                 CurrentUser, ObjectTypeEnum.Project, p)
 
-                Case SecurityDemandObjectResultEnum.Allow
+                Case SecurityDemandObjectResultEnum.Edit
                     listProject.Items.Add( _
                         New ListItem(p.Name, p.ProjectID))
                     _allowedProjects.Add(p)

@@ -56,7 +56,7 @@ Public Class BugList
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Session("goBackUrl") = "BugList.aspx"
 
-        InitIterator(IteratedPage.PageTypeEnum.List)
+        InitIterator(IteratedPage.PageTypeEnum.Task)
 
         canAddBugs = PermissionService.CanCreateRight(CurrentUser, ObjectTypeEnum.Task)
 
@@ -80,13 +80,13 @@ Public Class BugList
 
     Private Sub bindFilters()
         With FilterList
-            .AddFilter(ddlAssigned, HtmlFilterType.ResponsiblePersons)
-            .AddFilter(ddlProject, HtmlFilterType.Projects)
-            .AddFilter(ddlStatus, HtmlFilterType.TaskStatuses)
-            .AddFilter(ddlPriority, HtmlFilterType.Priorities)
-            .AddFilter(FromD, HtmlFilterType.DateFrom)
-            .AddFilter(ToD, HtmlFilterType.DateTo)
-            .AddFilter(ddlCustomer, HtmlFilterType.Customers, AddressOf getCustomerListForFilter)
+            .AddFilter(ddlAssigned, TaskFilter.FilterField.AssignedTo)
+            .AddFilter(ddlProject, TaskFilter.FilterField.ProjectID)
+            .AddFilter(ddlStatus, TaskFilter.FilterField.Status)
+            .AddFilter(ddlPriority, TaskFilter.FilterField.Priority)
+            .AddFilter(FromD, TaskFilter.FilterField.FromDate)
+            .AddFilter(ToD, TaskFilter.FilterField.ToDate)
+            .AddFilter(ddlCustomer, TaskFilter.FilterField.Customer, AddressOf getCustomerListForFilter)
         End With
     End Sub
 

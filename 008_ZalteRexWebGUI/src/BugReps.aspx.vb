@@ -93,7 +93,7 @@ Partial Class BugReps
 
         ' The value 0 means all projects; BindAllBugs and ButtonRefresh_Click test for it.
         projectList.Items.Add(New ListItem("All Projects", 0))
-        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugsReport)
+        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugReport)
 
         For Each prj As Project In projects
             projectList.Items.Add(New ListItem(prj.Name, prj.ID))
@@ -127,7 +127,7 @@ Partial Class BugReps
 
         rds.ParamValue("dtFrom") = DateTime.Parse(fromDate.Date)
         rds.ParamValue("dtTo") = DateTime.Parse(toDate.Date)
-        rds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugsReport)), Object())
+        rds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugReport)), Object())
         ' ProjID 0 comes from the All Projects item; the projects list limits rows to the projects
         ' the user may report on.
         rds.ParamValue("ProjID") = CType(projectList.SelectedValue, Integer)
@@ -175,7 +175,7 @@ Partial Class BugReps
                 rds.ParamValue("RepType") = 1
                 rds.ParamValue("UserID") = CurrentUser.UserID
                 rds.ParamValue("ProjID") = 0
-                rds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugsReport)), Object())
+                rds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugReport)), Object())
                 hlPrintReport.NavigateUrl = "BugRepsPrint.aspx?DFrom=" & fromDate.Date & "&DTo=" & toDate.Date & "&ProjName=" & projectList.SelectedItem.Value & "&Type=2&UserID=" & CurrentUser.UserID & "&ProjID=0&RepType=2"
                 rt.Bind(True)
 

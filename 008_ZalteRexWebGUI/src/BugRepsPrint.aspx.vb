@@ -79,16 +79,16 @@ Public Class BugRepsPrint
                 bugsReportDS.ParamValue("RepType") = 1
                 bugsReportDS.ParamValue("UserID") = curuser.UserID
                 bugsReportDS.ParamValue("ProjID") = ProjName
-                bugsReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.TimeTracking))
+                bugsReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.BugReport))
 
-                .Mode = ReportTemplate.ModeEnum.BooleanMode
+                .Mode = ReportTemplate.ModeEnum.PrinterFriendly
                 .Bind(Request("export") <> "html")
             Else
                 bugsReportDS.ParamValue("RepType") = RepType
                 bugsReportDS.ParamValue("UserID") = curuser.UserID
                 bugsReportDS.ParamValue("ProjID") = ProjName
                 bugsReportDS.ParamValue("projects") = 0
-                .Mode = ReportTemplate.ModeEnum.BooleanMode
+                .Mode = ReportTemplate.ModeEnum.PrinterFriendly
                 .Bind(Request("export") <> "html")
             End If
         End With
@@ -111,13 +111,13 @@ Public Class BugRepsPrint
 
             proj_summary_ds.ParamValue("dtFrom") = DFrom
             proj_summary_ds.ParamValue("dtTo") = DTo
-            proj_summary_ds.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.TimeTracking))
+            proj_summary_ds.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.BugReport))
 
             proj_summary_ds.ParamValue("ProjID") = ProjName
 
             .AddGroup("ProjectID", "ProjectTitle")
 
-            .Mode = ReportTemplate.ModeEnum.BooleanMode
+            .Mode = ReportTemplate.ModeEnum.PrinterFriendly
             .Bind(Request("export") <> "html")
         End With
 

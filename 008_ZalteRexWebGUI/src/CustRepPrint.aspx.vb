@@ -103,12 +103,12 @@ Public Class CustRepPrint
         Dim rt As ReportTemplate = New ReportTemplate(OutData, dgConsSum)
         OutData.ParamValue("dtFrom") = DFrom
         OutData.ParamValue("dtTo") = DTo
-        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerSummaryReport))
+        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerReport))
         OutData.ParamValue("ProjID") = ProjName
 
         rt.AddGroup("ProjectID", "ProjectTitle")
 
-        rt.Mode = ReportTemplate.ModeEnum.BusinessObject
+        rt.Mode = ReportTemplate.ModeEnum.PrinterFriendly
 
         rt.Bind(Not (Request.Item("export") = "html"))
 
@@ -129,12 +129,12 @@ Public Class CustRepPrint
         Dim rt As ReportTemplate = New ReportTemplate(OutData, dgTaskTypes)
         OutData.ParamValue("dtFrom") = DFrom
         OutData.ParamValue("dtTo") = DTo
-        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerSummaryReport))
+        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerReport))
         OutData.ParamValue("ProjID") = ProjName
 
         rt.AddGroup("ProjectID", "ProjectTitle")
 
-        rt.Mode = ReportTemplate.ModeEnum.BusinessObject
+        rt.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         rt.Bind(Not (Request.Item("export") = "html"))
         tblSummary.Visible = True
         tblDetails.Visible = False
@@ -145,12 +145,12 @@ Public Class CustRepPrint
         Dim rt As ReportTemplate = New ReportTemplate(OutData, dgCustDet)
         OutData.ParamValue("dtFrom") = DFrom
         OutData.ParamValue("dtTo") = DTo
-        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerSummaryReport))
+        OutData.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerReport))
         OutData.ParamValue("ProjID") = ProjName
 
         rt.AddGroup("ProjectID", "ProjectTitle")
 
-        rt.Mode = ReportTemplate.ModeEnum.BusinessObject
+        rt.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         rt.Bind(Not (Request.Item("export") = "html"))
 
         If CType(ProjName, Double) <> 0 Then

@@ -128,7 +128,7 @@ Public Class CustomReportEdit
         If Not (CurrentTemplate Is Nothing) Then
             Dim currentFieldsColl As EntityCollection = CurrentTemplate.Fields
             Dim newFieldsColl As New EntityCollection()
-            Dim templField As TemplateField
+            Dim templField As ReportGenerator.Entities.TemplateField
             Dim datasrcField As DatasourceField
             ' Add already existing fields to the collection
             For Each templField In currentFieldsColl
@@ -144,7 +144,7 @@ Public Class CustomReportEdit
                 For Each datasrcField In CurrentTemplate.Datasource.Fields()
                     Dim found As Boolean = False
                     ' Check if the field alredy exists in th etemplate
-                    Dim i As TemplateField
+                    Dim i As ReportGenerator.Entities.TemplateField
                     For Each i In CurrentTemplate.Fields
                         If (i.DatasourceFieldID = datasrcField.DatasourceFieldID) Then
                             found = True
@@ -154,7 +154,7 @@ Public Class CustomReportEdit
 
                     ' If it doesn't, add it to the collection
                     If Not found Then
-                        Dim newField As New TemplateField(datasrcField)
+                        Dim newField As New ReportGenerator.Entities.TemplateField(datasrcField)
                         newField.TemplateID = CurrentTemplate.TemplateID
                         If Not (newFieldsColl.Contains(newField)) Then
                             newFieldsColl.Add(newField)
@@ -186,7 +186,7 @@ Public Class CustomReportEdit
                 ddl.Items.Add(CStr(index))
             Next
 
-            Dim field As TemplateField = CType(e.Item.DataItem, TemplateField)
+            Dim field As ReportGenerator.Entities.TemplateField = CType(e.Item.DataItem, ReportGenerator.Entities.TemplateField)
             ddl = CType(e.Item.Cells(e.Item.Cells.Count - 1).FindControl("listDefFilterType"), DropDownList)
             ddl.Items.Clear()
             Dim dftsArr() As DefaultFilterTypeEnum
@@ -210,7 +210,7 @@ Public Class CustomReportEdit
    Private Sub GridFields_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles gridFields.ItemDataBound
         'Create and fill the filter types selection list    
         If ((e.Item.ItemType = ListItemType.Item) Or (e.Item.ItemType = ListItemType.AlternatingItem)) Then
-            Dim field As TemplateField = CType(e.Item.DataItem, TemplateField)
+            Dim field As ReportGenerator.Entities.TemplateField = CType(e.Item.DataItem, ReportGenerator.Entities.TemplateField)
             Dim ddl As DropDownList
 
 
@@ -248,7 +248,7 @@ Public Class CustomReportEdit
     End Sub
 
     Private Sub ButtonSelectDataSource_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonSelectDataSource.Click
-        Dim field As TemplateField
+        Dim field As ReportGenerator.Entities.TemplateField
         For Each field In CurrentTemplate.Fields
             TemplateService.FieldsMapper.Delete(field)
         Next
@@ -304,9 +304,9 @@ Public Class CustomReportEdit
 
     Private Function DoSaveFields() As Boolean
         Dim item As DataGridItem
-        Dim field As TemplateField
+        Dim field As ReportGenerator.Entities.TemplateField
         For Each item In gridFields.Items
-            field = CType(CurrentFieldList(item.ItemIndex), TemplateField)
+            field = CType(CurrentFieldList(item.ItemIndex), ReportGenerator.Entities.TemplateField)
 
             field.FontName = CType(item.FindControl("listFontName"), DropDownList).SelectedValue
             field.FontSize = CInt(CType(item.FindControl("listFontSize"), DropDownList).SelectedValue)

@@ -58,7 +58,7 @@ Public Class CustomReportRun
         If Request.Item("export") = "html" Then
             _template = CType(Session("CustomReportTemplate"), Template)
 
-            Dim xmlDoc As Xml.XmlDocument
+            Dim xmlDoc As System.Xml.XmlDocument
             Dim dv As DataView = CType(CustomReportService.GetReportData(_template, CurrentUser), DataView)
 
             xmlDoc = TemplateService.GetXMLReport(_template, dv)
@@ -69,7 +69,7 @@ Public Class CustomReportRun
             h = New HtmlTextWriter(str)
             lab.RenderControl(h)
 
-            Dim xslr As New Xml.Xsl.XslTransform
+            Dim xslr As New System.Xml.Xsl.XslTransform
             xslr.Load(ZalteRex.Common.Configuration.ReportsXSLTFolder & ZalteRex.Common.Configuration.ReportsXSLTDisplay)
             xslr.Transform(xmlDoc.CreateNavigator, Nothing, str, Nothing)
 
@@ -383,12 +383,12 @@ Public Class CustomReportRun
             hlExport.Visible = True
             ExportIcon.Visible = True
             'return doc
-            Dim xmlDoc As Xml.XmlDocument
+            Dim xmlDoc As System.Xml.XmlDocument
             xmlDoc = TemplateService.GetXMLReport(_template, reportData)
 
             If Not Request.Item("xml") Is Nothing Then
                 'for testing
-                Dim writ As New Xml.XmlTextWriter(Response.Output)
+                Dim writ As New System.Xml.XmlTextWriter(Response.Output)
                 Response.Clear()
                 xmlDoc.WriteTo(writ)
                 Response.Flush()
@@ -396,7 +396,7 @@ Public Class CustomReportRun
             Else
                 Dim str As New IO.StringWriter
 
-                Dim xslr As New Xml.Xsl.XslTransform
+                Dim xslr As New System.Xml.Xsl.XslTransform
                 xslr.Load(ZalteRex.Common.Configuration.ReportsXSLTFolder & ZalteRex.Common.Configuration.ReportsXSLTDisplay)
                 xslr.Transform(xmlDoc.CreateNavigator, Nothing, str, Nothing)
                 literalReport.Text = str.ToString

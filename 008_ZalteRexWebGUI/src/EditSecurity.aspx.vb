@@ -160,8 +160,8 @@ Partial Public Class EditSecurity
                 Case PageMode.User
                     secUserID = Request("UserID")
                     editedUser = UserService.Mapper.Find(secUserID)
-                    Select Case PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Users, editedUser)
-                        Case SecurityDemandObjectResultEnum.ViewOnly
+                    Select Case PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.User, editedUser)
+                        Case SecurityDemandObjectResultEnum.Read
                             SaveBtn1.Enabled = False
                             SaveBtn2.Enabled = False
                             SaveNCloseBtn1.Enabled = False
@@ -185,8 +185,8 @@ Partial Public Class EditSecurity
                     prID = Request("projID")
                     editedProject = ProjectService.Mapper.Find(prID)
                     Dim bAmIProjManager As Boolean = editedProject.Managers.Contains(Me.CurrentUser)
-                    Dim bIAmUserManager As Boolean = (PermissionService.DemandListRight(Me.CurrentUser, ObjectTypeEnum.Projects) = SecurityDemandListResultEnum.Allowed)
-                    Dim bIAmProjAdmin As Boolean = PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Projects, editedProject) = SecurityDemandObjectResultEnum.Allowed
+                    Dim bIAmUserManager As Boolean = (PermissionService.DemandListRight(Me.CurrentUser, ObjectTypeEnum.Project) = SecurityDemandListResultEnum.All)
+                    Dim bIAmProjAdmin As Boolean = PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Project, editedProject) = SecurityDemandObjectResultEnum.Edit
 
                     If bAmIProjManager Or bIAmUserManager Or (bIAmProjAdmin And PermissionService.ProjectCanAssignRight(Me.CurrentUser, editedProject)) Then
                         Dim projectUsers As ProjectMemberCollection = CType(Session("ProjectUsers"), ProjectMemberCollection)

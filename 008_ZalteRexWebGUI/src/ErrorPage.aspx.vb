@@ -28,7 +28,7 @@ Public Class ErrorPage
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		'###Put user code to initialize the page here###
-		lblVer.Text = Configuration.Version
+		lblVer.Text = Common.Configuration.Version
 		' The id query value chooses the source. "1" reads Application("_exc"), "3" reads
 		' Session("_exc"), "5" reads Application("_ERROR"), and anything else gets a generic
 		' text.
@@ -42,7 +42,7 @@ Public Class ErrorPage
 					tdMoreInfo.Visible = False
 				End If
 			Case "2"
-				Descr.Text = Configuration.ResourceProvider.GetResourceString("descr")
+				Descr.Text = Common.Configuration.ResourceProvider.GetResourceString("descr")
 				Descr.Text &= "<a href='mailto:support@helpdesk.example'>support@helpdesk.example</a>"
 			Case "3"
 				If Session("_exc") IsNot Nothing Then
@@ -71,7 +71,7 @@ Public Class ErrorPage
 				End If
 			Case "4"
 				tdMoreInfo.Visible = False
-				Descr.Text = Configuration.ResourceProvider.GetResourceString("errSession")
+				Descr.Text = Common.Configuration.ResourceProvider.GetResourceString("errSession")
 			Case "5"
 				Dim exc As Exception = CType(Application("_ERROR"), Exception)
 				If exc IsNot Nothing Then
@@ -102,7 +102,7 @@ Public Class ErrorPage
 					tdMoreInfo.Visible = False
 				End If
 			Case Else
-				Descr.Text = Configuration.ResourceProvider.GetResourceString("descr2")
+				Descr.Text = Common.Configuration.ResourceProvider.GetResourceString("descr2")
 		End Select
 	End Sub
 

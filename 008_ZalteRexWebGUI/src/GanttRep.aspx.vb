@@ -62,7 +62,7 @@ Public Class GanttRep
     'function that binds the projects list
     Protected Sub BindProjects()
         ' Only projects the current user may see in a Gantt report are listed.
-        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Gantt)
+        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ProjectReport)
 
         listProject.Items.Add(New ListItem("All Projects", 0))
 

@@ -100,7 +100,7 @@ Public Class [Global]
             End If
 
             If recreate Then
-                Dim s As Data.DataTable = UserService.Mapper.GetUserList()
+                Dim s As System.Data.DataTable = UserService.Mapper.GetUserList()
                 Dim currentUser As ZalteRex.BusinessLogic.Entities.User = Nothing
 
                 s.DefaultView.RowFilter = "UserName = '" & Replace(Context.User.Identity.Name, "'", "''") & "'"
@@ -166,7 +166,7 @@ Public Class [Global]
             Dim i As Exception = ex
             Dim blnhaserror As Boolean = False
             Do
-                If TypeOf (i) Is Data.SqlClient.SqlException Then
+                If TypeOf (i) Is System.Data.SqlClient.SqlException Then
                     blnhaserror = True
                 End If
                 i = i.InnerException

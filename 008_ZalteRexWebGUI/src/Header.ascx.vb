@@ -26,6 +26,8 @@ Partial Public MustInherit Class BulletLinkControl
 	End Property
 
 	Protected WithEvents ImageButton As SharedControls.MyImageButton
+	Protected WithEvents lblHyperLink As Label
+	Protected WithEvents HyperLink As HyperLink
 	Public Property ScriptParameter As String
 	Public Property ScriptParameter2 As String
 	Public Property ScriptParameter3 As String

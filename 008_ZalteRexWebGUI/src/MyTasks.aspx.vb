@@ -91,7 +91,7 @@ Public Class MyTasks
         ' open bugs table
         ds = registerDS(GetType(ZalteRex.Reports.RDS_MyTasks_OpenBugs), Datagrid4)
         CType(ds, ZalteRex.Reports.ReportDataSource).NoDataMessage = "{NO_BUGS}"
-        If (PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.Task) = PermissionSystem.SecurityDemandListResultEnum.OK And Not chbAssignedTasks.Checked) Then
+        If (PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.Task) = PermissionSystem.SecurityDemandListResultEnum.All And Not chbAssignedTasks.Checked) Then
             ds.ParamValue("RepType") = 1
         Else
             ds.ParamValue("RepType") = 0
@@ -104,7 +104,7 @@ Public Class MyTasks
         ' open requests table
         ds = registerDS(GetType(ZalteRex.Reports.RDS_MyTasks_OpenRequests), DataGrid5)
         CType(ds, ZalteRex.Reports.ReportDataSource).NoDataMessage = "{NO_REQS}"
-        If (PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.Request) = PermissionSystem.SecurityDemandListResultEnum.OK And Not chbAssignedTasks.Checked) Then
+        If (PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.Request) = PermissionSystem.SecurityDemandListResultEnum.All And Not chbAssignedTasks.Checked) Then
             ds.ParamValue("RepType") = 1
         Else
             ds.ParamValue("RepType") = 0

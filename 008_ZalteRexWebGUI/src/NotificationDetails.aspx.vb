@@ -162,7 +162,7 @@ Public Class NotificationDetails
     Protected ReadOnly taskTypes As ArrayList = BindTaskTypes()
     Private Function BindTaskTypes() As ArrayList
         Dim taskTypes As New ArrayList
-        For Each actionItem As Action In AllActions
+        For Each actionItem As BusinessLogic.Entities.Action In AllActions
             If Not taskTypes.Contains(actionItem.Target) Then
                 taskTypes.Add(actionItem.Target)
             End If
@@ -195,7 +195,7 @@ Public Class NotificationDetails
         For i As Integer = 0 To taskTypes.Count - 1
             For Each operationValue As Object In allOperations
                 If CType(operationValue, Operation).ToString() <> "Delete" Then
-                    newListActions.Add(New Action(Convert.ToString(taskTypes(i)), CType(operationValue, Operation)))
+                    newListActions.Add(New BusinessLogic.Entities.Action(Convert.ToString(taskTypes(i)), CType(operationValue, Operation)))
                 End If
             Next
         Next
@@ -218,7 +218,7 @@ Public Class NotificationDetails
             If action <> CType(0, Operation).ToString() And action <> CType(4, Operation).ToString() Then Return False
         End If
 
-        Dim taskActionItem As Action
+        Dim taskActionItem As BusinessLogic.Entities.Action
         For Each taskActionItem In Me.TaskAction
             If (taskActionItem.Target = taskType And taskActionItem.Operation.ToString() = action) Then Return True
         Next
@@ -366,7 +366,7 @@ Public Class NotificationDetails
         Dim listActions As New ActionCollection()
 
         Try
-            For Each actionItem As Action In AllActions
+            For Each actionItem As BusinessLogic.Entities.Action In AllActions
                 If Not Request("checkBox" + actionItem.Operation.ToString() + actionItem.Target) Is Nothing Then
                     listActions.Add(actionItem)
                 End If

@@ -74,7 +74,7 @@ Public Class NotificationList
 
     Private Function CheckMyPermissions(ByVal queryUser As User) As Boolean
         ' Any result other than NoAccess grants the list.
-        Return PermissionService.DemandObjectRight(queryUser, ObjectTypeEnum.Project, CurrentProject) <> SecurityDemandObjectResultEnum.NoAccess
+        Return PermissionService.DemandObjectRight(queryUser, ObjectTypeEnum.Project, CurrentProject) <> SecurityDemandObjectResultEnum.Denied
     End Function
 
     Private Function RequestNotificationList(ByVal queryUser As User) As DataTable

@@ -235,30 +235,30 @@ Public Class ProjectDetails
     End Sub
 
     ''' <summary>
-    ''' UseAllGranted allows editing, and the delete buttons then follow the delete right;
-    ''' OnlyCreatedByUserAllowed lets only the owner delete. UseAllDenied leaves the page read-only
-    ''' and turns Cancel into a back button. ObjectDenied redirects, and Response.Redirect with one
+    ''' Edit allows editing, and the delete buttons then follow the delete right;
+    ''' Own lets only the owner delete. Read leaves the page read-only
+    ''' and turns Cancel into a back button. Denied redirects, and Response.Redirect with one
     ''' argument ends the response.
     ''' </summary>
     Private Sub editProjectDemandPermissions()
         Select Case PermissionService.ProjectDemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject, CurrentProject)
-            Case SecurityDemandObjectResultEnum.UseAllGranted
+            Case SecurityDemandObjectResultEnum.Edit
                 disUsers = False
                 Description.ReadOnly = False
                 Priority.Enabled = True
                 Select Case PermissionService.CanDeleteRight(CurrentUser, ObjectTypeEnum.Project)
-                    Case SecurityDemandListResultEnum.PermissionGranted
+                    Case SecurityDemandListResultEnum.All
 
-                    Case SecurityDemandListResultEnum.OnlyCreatedByUserAllowed
+                    Case SecurityDemandListResultEnum.Own
                         If Not CurrentProject.IsOwner(CurrentUser.UserID) Then
                             DeleteBtn1.Enabled = False
                             DeleteBtn2.Enabled = False
                         End If
-                    Case SecurityDemandListResultEnum.PermissionDenied
+                    Case SecurityDemandListResultEnum.Denied
                         DeleteBtn1.Enabled = False
                         DeleteBtn2.Enabled = False
                 End Select
-            Case SecurityDemandObjectResultEnum.UseAllDenied
+            Case SecurityDemandObjectResultEnum.Read
                 disUsers = True
                 DeleteBtn1.Enabled = False
                 DeleteBtn2.Enabled = False
@@ -283,7 +283,7 @@ Public Class ProjectDetails
                 ddlRequestAssignee.Enabled = False
                 custList.Enabled = False
 
-            Case SecurityDemandObjectResultEnum.ObjectDenied
+            Case SecurityDemandObjectResultEnum.Denied
                 Response.Redirect("AccessDenied.aspx")
                 Exit Select
         End Select
@@ -625,14 +625,14 @@ Public Class ProjectDetails
 
     ''' <summary>
     ''' Runs after the click handlers, so the rights-based hiding here is applied last. The billing
-    ''' and right-hand panels are hidden unless the user has UseAllGranted on the project.
+    ''' and right-hand panels are hidden unless the user has Edit on the project.
     ''' </summary>
     Private Sub Page_PreRender1(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.PreRender
 
         ' Hiding Distribution List Link If User Does not have permisisons to assign rights
         If CurrentProject.ProjectID > 0 Then
             Select Case PermissionService.ProjectDemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject, CurrentProject)
-                Case SecurityDemandObjectResultEnum.UseAllGranted
+                Case SecurityDemandObjectResultEnum.Edit
 
                 Case Else
                     right.Visible = False
@@ -850,6 +850,57 @@ Public Class ProjectDetails
     End Sub
 
     ''' <summary>
+    ''' Adds or updates the project from the page's fields, the members, categories, expenses and
+    ''' payments kept in Session and the uploaded files. False when a validator fails or another
+    ''' project has the name.
+    ''' </summary>
+    Private Function DoSave() As Boolean
+        Validate()
+        If Not IsValid Then Return False
+        If Not ProjectService.IsProjNameNotExist(ProjectName.Text.Trim, CurrentProject.ProjectID) Then
+            ErrorMessage.Text = RM.GetResourceString("err19")
+            Return False
+        End If
+        Dim amount As Decimal
+        If projectBilling.BillingType = Project.BillingTypeEnum.ProjectFixedCost Then amount = projectBilling.ProjectFixedCost
+        If projectBilling.BillingType = Project.BillingTypeEnum.ProjectHourly Then amount = projectBilling.ProjectHourlyRate
+        Dim attaches As New AttachmentCollection(CurrentProject.ProjectID, Attachment.ParentTypeEnum.Project)
+        For Each uf As UploadedFile In Uploader.Files
+            If attaches.GetAttachByFileName(uf.FileName) Is Nothing Then
+                Dim att As New Attachment
+                If ZalteRex.Common.Configuration.UploadMode = "db" Then Attachment.ReadFile(uf.Contents, att) Else att.TempFileName = uf.TempFileName
+                att.FileName = uf.FileName
+                att.Size = uf.Size
+                att.Type = uf.ContentType
+                attaches.Add(att)
+            End If
+        Next
+        ' A new project gets an auto-assign setting with nobody for bugs and requests.
+        Dim autoAssign As String = If(CurrentProject.AutoAssignConfig, "<autoassign><bugs userID=""0""/><requests userID=""0""/></autoassign>")
+        Dim custId As Integer = CInt(custList.SelectedValue)
+        If custId = Int32.MinValue Then custId = 0
+        AddHandler ProjectService.OnSaveCustomFields, AddressOf custFields.SaveFields
+        Try
+            If CurrentProject.ProjectID = 0 Then
+                CurrentProject = ProjectService.AddNewProject(ProjectName.Text.Trim, Description.Text, EstCompletionDate.Date, Duration.Text.Trim, _
+                    projectBilling.BillingType, amount, CInt(ddlStatus.SelectedValue), autoAssign, attaches, ProjectMembers, Session("catArray"), _
+                    CInt(ddlBugAssignee.SelectedValue), CInt(ddlRequestAssignee.SelectedValue), Session("_expenses"), Session("_payments"), CurrentUser, _
+                    CInt(Val(tbPercent.Text)), CInt(Priority.SelectedValue), ddlBugCategory.SelectedValue, ddlReqCategory.SelectedValue, False, 0, custId)
+                SaveDefaultNotification()
+            Else
+                CurrentProject = ProjectService.UpdateProject(CurrentUser, CurrentProject.ProjectID, ProjectName.Text.Trim, Description.Text, EstCompletionDate.Date, _
+                    Duration.Text.Trim, CInt(ddlStatus.SelectedValue), autoAssign, projectBilling.BillingType, amount, attaches, ProjectMembers, Session("catArray"), _
+                    CInt(ddlBugAssignee.SelectedValue), CInt(ddlRequestAssignee.SelectedValue), Session("_expenses"), Session("_payments"), tbPercent.Text.Trim, _
+                    CInt(Priority.SelectedValue), ddlBugCategory.SelectedValue, ddlReqCategory.SelectedValue, custId)
+            End If
+        Finally
+            RemoveHandler ProjectService.OnSaveCustomFields, AddressOf custFields.SaveFields
+        End Try
+        RaiseEvent ProjectSaved(CurrentProject.ProjectID)
+        Return True
+    End Function
+
+    ''' <summary>
     ''' After a save with a real ID, the page is reloaded from the server. Otherwise categories are
     ''' rebound from session, and both category dropdowns are set from the saved category IDs.
     ''' </summary>
@@ -921,7 +972,7 @@ Public Class ProjectDetails
         Dim t As Task
         Dim arrStr() As String
 
-        If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.ObjectDenied Then
+        If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.Denied Then
             Response.Redirect("AccessDenied.aspx", True)
         End If
 
@@ -1430,11 +1481,11 @@ Public Class ProjectDetails
     ''' </summary>
     Private Function CanDeleteProject() As Boolean
         If CurrentProject Is Nothing OrElse CurrentProject.ProjectID = 0 Then Return False
-        If PermissionService.ProjectDemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject, CurrentProject) <> SecurityDemandObjectResultEnum.UseAllGranted Then Return False
+        If PermissionService.ProjectDemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject, CurrentProject) <> SecurityDemandObjectResultEnum.Edit Then Return False
         Select Case PermissionService.CanDeleteRight(CurrentUser, ObjectTypeEnum.Project)
-            Case SecurityDemandListResultEnum.PermissionGranted
+            Case SecurityDemandListResultEnum.All
                 Return True
-            Case SecurityDemandListResultEnum.OnlyCreatedByUserAllowed
+            Case SecurityDemandListResultEnum.Own
                 Return CurrentProject.IsOwner(CurrentUser.UserID)
             Case Else
                 Return False
@@ -1447,7 +1498,7 @@ Public Class ProjectDetails
     Private Function CheckRightsToDelete() As Boolean
 
         Select Case PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject)
-            Case SecurityDemandObjectResultEnum.UseAllGranted
+            Case SecurityDemandObjectResultEnum.Edit
                 Return True
             Case Else
                 Return False

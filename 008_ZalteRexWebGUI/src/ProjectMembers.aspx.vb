@@ -80,10 +80,10 @@ Public Class ProjectMembers
 		If CurrentProject.ProjectID > 0 Then
             Select Case PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject)
 
-				Case SecurityDemandObjectResultEnum.Granted
+				Case SecurityDemandObjectResultEnum.Edit
                     disUsers = False
 
-				Case SecurityDemandObjectResultEnum.ReadOnly
+				Case SecurityDemandObjectResultEnum.Read
                     disUsers = True
 
 				Case SecurityDemandObjectResultEnum.Denied
@@ -287,7 +287,7 @@ Public Class ProjectMembers
 
 		'load all and security
         If CurrentProject.ProjectID > 0 Then
-            Dim boolAccessDenied As Boolean = PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.Denied Or PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.ReadOnly
+            Dim boolAccessDenied As Boolean = PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.Denied Or PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, CurrentProject) = SecurityDemandObjectResultEnum.Read
             If boolAccessDenied Then
                 Response.Redirect("AccessDenied.aspx?Index=-1", True)
             End If

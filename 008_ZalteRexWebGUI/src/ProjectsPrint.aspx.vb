@@ -218,7 +218,7 @@ Public Class ProjectsPrint
         End If
         da.ParamValue("stdate") = DFrom
         da.ParamValue("endate") = DTo
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
 
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
@@ -239,7 +239,7 @@ Public Class ProjectsPrint
         End If
         da.ParamValue("stdate") = DFrom
         da.ParamValue("endate") = DTo
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
     End Sub
 
@@ -254,7 +254,7 @@ Public Class ProjectsPrint
         End If
         da.ParamValue("stdate") = DFrom
         da.ParamValue("endate") = DTo
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblHeaderDet.Text = RM.GetResourceString("detproj") & curproj.Name & RM.getResourceString("from") & DFrom & RM.getResourceString("to") & DTo & ")"
@@ -299,7 +299,7 @@ Public Class ProjectsPrint
         da.ParamValue("reportType") = 1
 
         AddHandler a.GridItemDataBound, AddressOf TaskEstVsActGridItemDataBound
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblEstimated.Text = RM.GetResourceString("projest") & curproj.Name
@@ -313,7 +313,7 @@ Public Class ProjectsPrint
         If Not curproj Is Nothing Then
             Return curproj.ProjectID
         Else
-            Return PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(currentuser, ReportTypeEnum.PMProjectsSummary))
+            Return PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(currentuser, ReportTypeEnum.ProjectReport))
         End If
     End Function
 
@@ -341,7 +341,7 @@ Public Class ProjectsPrint
 
         da.ParamValue("UserID") = -userID
         da.ParamValue("CurrentUserID") = TTSecurity.GetUserID()
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
 
         da = New RDS_ProjectProjList
@@ -352,7 +352,7 @@ Public Class ProjectsPrint
         If Not ids.GetType.IsArray Then ids = New Integer() {CInt(ids)}
 
         da.ParamValue("ProjectID") = ids
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
 
         lblPMProjects.Text = RM.GetResourceString("projsum") & CType(UserService.Mapper.Find(userID), User).DisplayName
@@ -369,7 +369,7 @@ Public Class ProjectsPrint
         da.ParamValue("endate") = DTo
 
         Dim ThisUser As User = UserService.Mapper.Find(userID)
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblTasksFor.Text = RM.GetResourceString("projTasksFor") & ThisUser.DisplayName & RM.GetResourceString("projTasksFor2") & curproj.Name
@@ -394,7 +394,7 @@ Public Class ProjectsPrint
         da.ParamValue("DueDate") = Date.MaxValue
         da.ParamValue("UserID") = 0
         da.ParamValue("CurrentUserID") = TTSecurity.GetUserID()
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblHeaderTask.Text = RM.GetResourceString("projt") & curproj.Name
@@ -417,7 +417,7 @@ Public Class ProjectsPrint
         da.ParamValue("DueDate") = Date.Today.AddDays(DueDays)
         da.ParamValue("UserID") = 0
         da.ParamValue("CurrentUserID") = TTSecurity.GetUserID()
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblHeaderDue.Text = String.Format(RM.GetResourceString("projdue"), DueDays) & curproj.Name
@@ -441,7 +441,7 @@ Public Class ProjectsPrint
         da.ParamValue("DueDate") = Date.Today
         da.ParamValue("UserID") = 0
         da.ParamValue("CurrentUserID") = TTSecurity.GetUserID()
-        a.Mode = ReportTemplate.ModeEnum.html
+        a.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         a.Bind(Not _exportmode)
         If Not ProjID = 0 Then
             lblHeaderDel.Text = RM.GetResourceString("projdel") & curproj.Name

@@ -165,7 +165,7 @@ Public Class Reports
     dsResources.ParamValue("endate") = GetEnDate()
     ' Only projects the current user may see in a project summary are reported. The other three
     ' reports use the same filter, so their totals stay consistent.
-    dsResources.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ProjectSummary))
+    dsResources.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.SummaryReport))
 
     rptResources.Bind(True)
 
@@ -177,7 +177,7 @@ Public Class Reports
 
     dsProjects.ParamValue("stdate") = GetStDate()
     dsProjects.ParamValue("endate") = GetEnDate()
-    dsProjects.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ProjectSummary))
+    dsProjects.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.SummaryReport))
 
     AddHandler rptProject.GridItemDataBound, AddressOf DisplayProjectItem
 
@@ -191,7 +191,7 @@ Public Class Reports
 
     dsCategories.ParamValue("stdate") = GetStDate()
     dsCategories.ParamValue("endate") = GetEnDate()
-    dsCategories.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ProjectSummary))
+    dsCategories.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.SummaryReport))
 
     rptCategories.Bind(True)
   End Sub
@@ -203,7 +203,7 @@ Public Class Reports
 
     dsCustomers.ParamValue("stdate") = GetStDate()
     dsCustomers.ParamValue("endate") = GetEnDate()
-    dsCustomers.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ProjectSummary))
+    dsCustomers.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.SummaryReport))
 
     rptCustomer.Bind(True)
   End Sub

@@ -40,13 +40,13 @@ Partial Class ResourcesRep
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim projects As ProjectCollection = ZalteRex.PermissionSystem.PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Resources)
+        Dim projects As ProjectCollection = ZalteRex.PermissionSystem.PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport)
         rbReportTypeSummary.Attributes.Add("onclick", "ChangeType(0)")
         rbTypeReportDetailed.Attributes.Add("onclick", "ChangeType(1)")
 
         ' Response.Redirect ends the response here, so nothing below runs for a viewer who is
         ' denied.
-        If PermissionService.ProjectDemandListReportRight(CurrentUser, ReportTypeEnum.Resources, projects) = SecurityDemandListResultEnum.Denied Then
+        If PermissionService.ProjectDemandListReportRight(CurrentUser, ReportTypeEnum.ResourceReport, projects) = SecurityDemandListResultEnum.Denied Then
             Response.Redirect("AccessDenied.aspx")
         End If
         ' On postback the user list and dates come back from view state. Rebinding them here
@@ -186,7 +186,7 @@ Partial Class ResourcesRep
         ds.ParamValue("stdate") = DateTime.Parse(fromDate.Date)
         ds.ParamValue("endate") = DateTime.Parse(toDate.Date)
 
-        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Resources)), Object())
+        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport)), Object())
 
         ds.ParamValue("showall") = True
         ' Handlers are added again on every request because AddHandler does not persist across
@@ -215,7 +215,7 @@ Partial Class ResourcesRep
         ds.ParamValue("stdate") = DateTime.Parse(fromDate.Date)
         ds.ParamValue("endate") = DateTime.Parse(toDate.Date)
 
-        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Resources)), Object())
+        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport)), Object())
 
         ds.ParamValue("showall") = True
         ds.ParamValue("QUserID") = CurrentUser.UserID
@@ -242,12 +242,12 @@ Partial Class ResourcesRep
         ds.ParamValue("stdate") = DateTime.Parse(fromDate.Date)
         ds.ParamValue("endate") = DateTime.Parse(toDate.Date)
 
-        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Resources)), Object())
+        ds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport)), Object())
 
         ' The viewer's list right on time entries decides whether all entries or only the
         ' viewer's own are shown. Denied redirects.
         Select Case PermissionService.DemandListRight(CurrentUser, ObjectTypeEnum.TimeEntry)
-            Case SecurityDemandListResultEnum.Allowed
+            Case SecurityDemandListResultEnum.All
                 ds.ParamValue("ShowAll") = True
             Case SecurityDemandListResultEnum.Own
                 ds.ParamValue("ShowAll") = False

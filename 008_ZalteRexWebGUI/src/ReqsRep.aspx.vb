@@ -116,7 +116,7 @@ Public Class ReqsRep
         ' Value 0 means All Projects; BindAllRequests and ButtonRefresh_Click test for it.
         listProject.Items.Add(New ListItem("All Projects", 0))
 
-        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.BugsReports)
+        Dim projects As ProjectCollection = PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.RequestReport)
         For Each projcurrent As Project In projects
             listProject.Items.Add(New ListItem(projcurrent.Name, projcurrent.ID))
         Next
@@ -150,7 +150,7 @@ Public Class ReqsRep
             rdsBugs.ParamValue("RepType") = 1
             rdsBugs.ParamValue("UserID") = CurrentUser.UserID
             rdsBugs.ParamValue("ProjID") = 0
-            rdsBugs.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.BugsReports))
+            rdsBugs.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.RequestReport))
 
             hlPrintReport.NavigateUrl = "ReqRepsPrint.aspx?" & "DFrom=" & Me.fromDate.Date & "&DTo=" & Me.toDate.Date & "&ProjName=" & Me.listProject.SelectedItem.Value + "&Type=2" & "&UserID=" & CurrentUser.UserID & "&ProjID=0&RepType=2"
             AddHandler gridReqs.PreRender, AddressOf ReqsGridStyle_AllReqs
@@ -178,7 +178,7 @@ Public Class ReqsRep
         rdsBugsTime.ParamValue("QUserID") = CurrentUser.UserID
         rdsBugsTime.ParamValue("dtFrom") = Date.Parse(fromDate.Date)
         rdsBugsTime.ParamValue("dtTo") = Date.Parse(toDate.Date)
-        rdsBugsTime.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.BugsReports))
+        rdsBugsTime.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(Me.CurrentUser, ReportTypeEnum.RequestReport))
         rdsBugsTime.ParamValue("ProjID") = listProject.SelectedValue
 
         ' Rows are grouped by ProjectID, with ProjectTitle shown for each group.

@@ -37,7 +37,7 @@ Public Class RequestList
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Session("goBackUrl") = "RequestList.aspx"
-        InitIterator(IteratedPage.PageTypeEnum.List)
+        InitIterator(IteratedPage.PageTypeEnum.Task)
 
         canAddRequests = PermissionService.CanCreateRight(CurrentUser, ObjectTypeEnum.Request)
 
@@ -59,12 +59,12 @@ Public Class RequestList
     Private Sub bindFilters()
 
         With FilterList
-            .AddFilter(ddlAssigned, FilterTypeEnum.SelectedUser)
-            .AddFilter(ddlProject, FilterTypeEnum.SelectedProject)
-            .AddFilter(ddlStatus, FilterTypeEnum.SelectedStatus)
-            .AddFilter(FromD, FilterTypeEnum.SelectedDateFrom)
-            .AddFilter(ToD, FilterTypeEnum.SelectedDateTo)
-            .AddFilter(ddlCustomer, FilterTypeEnum.SelectedCustomer, AddressOf getCustomerListForFilter)
+            .AddFilter(ddlAssigned, TaskFilter.FilterField.AssignedTo)
+            .AddFilter(ddlProject, TaskFilter.FilterField.ProjectID)
+            .AddFilter(ddlStatus, TaskFilter.FilterField.Status)
+            .AddFilter(FromD, TaskFilter.FilterField.FromDate)
+            .AddFilter(ToD, TaskFilter.FilterField.ToDate)
+            .AddFilter(ddlCustomer, TaskFilter.FilterField.Customer, AddressOf getCustomerListForFilter)
         End With
 
     End Sub
@@ -105,7 +105,7 @@ Public Class RequestList
                 If prevReqId <> dr("TaskID") Then
                     If dr("AttachCount") > 0 Then
                         linkAttachments.Visible = True
-                        linkAttachments.NavigateUrl = String.Format("javascript: OpenAttachments({0},{1});", dr("TaskID"), CType(ZalteRex.PermissionSystem.ObjectTypeEnum.Issue, Integer))
+                        linkAttachments.NavigateUrl = String.Format("javascript: OpenAttachments({0},{1});", dr("TaskID"), CType(ZalteRex.PermissionSystem.ObjectTypeEnum.Request, Integer))
                     End If
 
                     If dr("MessageCount") > 0 Then

@@ -83,10 +83,10 @@ Partial Public Class ResourcesPrint
         oReportDS.ParamValue("userid") = curuser.UserID
         oReportDS.ParamValue("stdate") = CDate(DFrom)
         oReportDS.ParamValue("endate") = CDate(DTo)
-        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Utilization))
+        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport))
         oReportDS.ParamValue("showall") = True
 
-        oReportTemplate.Mode = ReportTemplate.ModeEnum.AutoTotals
+        oReportTemplate.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         oReportTemplate.Bind(Not (Request("export") = "html"))
         lblHeaderSum.Text = RM.GetResourceString("resr") & curuser.DisplayName & RM.GetResourceString("from") & DFrom & RM.GetResourceString("to") & DTo & ")"
     End Sub
@@ -100,11 +100,11 @@ Partial Public Class ResourcesPrint
         oReportDS.ParamValue("userid") = curuser.UserID
         oReportDS.ParamValue("stdate") = CDate(DFrom)
         oReportDS.ParamValue("endate") = CDate(DTo)
-        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Utilization))
+        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport))
         oReportDS.ParamValue("showall") = True
         oReportDS.ParamValue("QUserID") = CurrentUser.UserID
 
-        oReportTemplate.Mode = ReportTemplate.ModeEnum.AutoTotals
+        oReportTemplate.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         oReportTemplate.Bind(Not (Request("export") = "html"))
     End Sub
 
@@ -119,18 +119,18 @@ Partial Public Class ResourcesPrint
 
         oReportDS.ParamValue("stdate") = CDate(DFrom)
         oReportDS.ParamValue("endate") = CDate(DTo)
-        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.Utilization))
+        oReportDS.ParamValue("projects") = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.ResourceReport))
 
         Select Case PermissionService.DemandListRight(CurrentUser, ObjectTypeEnum.Task)
-            Case SecurityDemandListResultEnum.Allowed
+            Case SecurityDemandListResultEnum.All
                 oReportDS.ParamValue("ShowAll") = True
-            Case SecurityDemandListResultEnum.AllowedOwned
+            Case SecurityDemandListResultEnum.Own
                 oReportDS.ParamValue("ShowAll") = False
-            Case SecurityDemandListResultEnum.Forbidden
+            Case SecurityDemandListResultEnum.Denied
                 Response.Redirect("AccessDenied.aspx")
         End Select
 
-        oReportTemplate.Mode = ReportTemplate.ModeEnum.AutoTotals
+        oReportTemplate.Mode = ReportTemplate.ModeEnum.PrinterFriendly
         oReportTemplate.Bind(Not (Request("export") = "html"))
         lblHeaderDet.Text = RM.GetResourceString("detresr") & curuser.DisplayName & RM.GetResourceString("from") & DFrom & RM.GetResourceString("to") & DTo & ")"
     End Sub

@@ -16,7 +16,7 @@ Partial Public Class RoleDetails
         Get
             ' In view/edit mode this returns the loaded entity; in create mode it returns a new
             ' Role held for this request only.
-            Return IIf(PageMode = ObjectCardPageMode.PageModeViewReviseDelete, entity, _currentRole)
+            Return IIf(PageMode = ObjectCardPageMode.Edit, entity, _currentRole)
         End Get
     End Property
 
@@ -37,7 +37,7 @@ Partial Public Class RoleDetails
     Protected WithEvents bottomButtons As ObjectCardMenu '{Cancel}
     Private Sub Page_Load1(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Create(ZalteRex.BusinessLogic.Operations.RoleService.Mapper)
-        Me.InitObjectCardIterator(IteratedPage.PageTypeEnum.ObjectCard, _
+        Me.InitObjectCardIterator(IteratedPage.PageTypeEnum.Role, _
             New HyperLink() {topButtons.PrevHL, bottomButtons.PrevHL}, _
             New HyperLink() {topButtons.NextHL, bottomButtons.NextHL})
 
@@ -45,18 +45,18 @@ Partial Public Class RoleDetails
         ' only in view/edit mode.
         If Not Me.IsPostBack Then
             Bind()
-            If PageMode = ObjectCardPageMode.PageModeViewReviseDelete Then DataBind()
+            If PageMode = ObjectCardPageMode.Edit Then DataBind()
         End If
         Dim validator As New RangeValidator()
 
         ' The confirm dialog returns false on cancel, which stops the delete postback.
-        topButtons.AddButtonClickScript(ObjectCardMenu.ButtonType.Delete, "return confirm('" + Configuration.ResourceProvider.GetResourceString("msgRemoveRole") + "');")
-        bottomButtons.AddButtonClickScript(ObjectCardMenu.ButtonType.Delete, "return confirm('" + Configuration.ResourceProvider.GetResourceString("msgRemoveRole") + "');")
+        topButtons.AddButtonClickScript(ObjectCardMenu.ButtonType.Delete, "return confirm('" + Common.Configuration.ResourceProvider.GetResourceString("msgRemoveRole") + "');")
+        bottomButtons.AddButtonClickScript(ObjectCardMenu.ButtonType.Delete, "return confirm('" + Common.Configuration.ResourceProvider.GetResourceString("msgRemoveRole") + "');")
 
     End Sub
     Public Overrides Sub Bind()
         MyBase.Bind()
-        If PageMode = ObjectCardPageMode.PageModeViewReviseDelete Then
+        If PageMode = ObjectCardPageMode.Edit Then
             Dim ds As DataSet = StorageProxy.Storage.ExecuteCommand("TextCommand", _
             New Object() {"SELECT * FROM TT_Roles WHERE RoleID = ?", New Object() {objectId}})
             ' The table is renamed so that Merge maps the rows onto the TT_Roles table of the
@@ -70,22 +70,22 @@ Partial Public Class RoleDetails
         trCantRemoveHasUsers.Visible = False
         trNewRoleInfo.Visible = False
 
-        If PageMode = ObjectCardPageMode.PageModeCreateNew Then
+        If PageMode = ObjectCardPageMode.Add Then
             trNewRoleInfo.Visible = True
             trCopyPerm.Visible = True
             ddlCopyPerm.Attributes.Add("onchange", "onChangeRole()")
-        ElseIf PageMode = ObjectCardPageMode.PageModeViewReviseDelete Then
+        ElseIf PageMode = ObjectCardPageMode.Edit Then
             Dim removalAbility As RoleService.RoleRemovalAbilityEnum = RoleService.CheckRoleRemovalAbility(objectId)
 
             ' Delete stays enabled only when the removal check returns zero; HasUsers and
             ' IsBuiltin each disable it and show their own notice row below.
-            topButtons(ObjectCardMenu.ButtonType.Delete) = (removalAbility = 0)
+            topButtons.ButtonEnabled(ObjectCardMenu.ButtonType.Delete) = (removalAbility = 0)
 
-            If removalAbility = RoleService.RoleRemovalAbilityEnum.HasUsers Then
+            If removalAbility = RoleService.RoleRemovalAbilityEnum.RoleHasUsers Then
                 trCantRemoveHasUsers.Visible = True
             End If
 
-            If removalAbility = RoleService.RoleRemovalAbilityEnum.IsBuiltin Then
+            If removalAbility = RoleService.RoleRemovalAbilityEnum.RoleIsBuiltin Then
                 trCantRemoveBuiltin.Visible = True
             End If
 
@@ -131,14 +131,14 @@ Partial Public Class RoleDetails
     Protected Overrides Sub SaveObject()
         Dim r As Role = CurrentRole
         Select Case PageMode
-            Case ObjectCardPageMode.PageModeCreateNew
+            Case ObjectCardPageMode.Add
                 ' In create mode the new Role becomes the entity the base save persists. RoleID 0
                 ' marks it as new, and its permissions are copied from the role picked in
                 ' ddlCopyPerm.
                 _entity = CurrentRole
                 r.RoleID = 0
                 r.PermissionXML = CType(DirectCast(RoleService.Mapper, Mapping.MapperBase).Find(ddlCopyPerm.SelectedValue), Role).PermissionXML
-            Case ObjectCardPageMode.PageModeViewReviseDelete
+            Case ObjectCardPageMode.Edit
                 r.RoleID = objectId
         End Select
         r.Name = roleName.Text
@@ -152,14 +152,14 @@ Partial Public Class RoleDetails
 
     Private Sub Page_PreRender1(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Select Case PageMode
-            Case ObjectCardPageMode.PageModeCreateNew
+            Case ObjectCardPageMode.Add
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.Apply) = False
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.Delete) = False
                 bottomButtons.ButtonVisible(ObjectCardMenu.ButtonType.Apply) = False
                 bottomButtons.ButtonVisible(ObjectCardMenu.ButtonType.Delete) = False
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.SaveAndAdd) = False
                 bottomButtons.ButtonVisible(ObjectCardMenu.ButtonType.SaveAndAdd) = False
-            Case ObjectCardPageMode.PageModeViewReviseDelete
+            Case ObjectCardPageMode.Edit
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.SaveAndAdd) = False
                 bottomButtons.ButtonVisible(ObjectCardMenu.ButtonType.SaveAndAdd) = False
         End Select
@@ -177,9 +177,9 @@ Partial Public Class RoleDetails
             ' counts as a duplicate.
             Dim existingRole As Role = RoleService.SafeGetRoleByName(roleName.Text.Trim())
             If Not existingRole Is Nothing Then
-                If PageMode = ObjectCardPageMode.PageModeCreateNew Then
+                If PageMode = ObjectCardPageMode.Add Then
                     args.IsValid = False
-                ElseIf PageMode = ObjectCardPageMode.PageModeViewReviseDelete Then
+                ElseIf PageMode = ObjectCardPageMode.Edit Then
                     ' When editing, a name match is a duplicate only if it belongs to another
                     ' role, so saving a role under its own name passes.
                     If CurrentRole.RoleID <> existingRole.RoleID Then

@@ -38,7 +38,7 @@ Public Class RoleList
     ''' This is passed to AttachObjects as the permission check for listing roles.
     ''' </summary>
     Private Function CheckMyPermissions(ByVal queryUser As User) As Boolean
-        Return PermissionService.CanList(queryUser, ObjectTypeEnum.Role)
+        Return PermissionService.CanList(queryUser, ObjectTypeEnum.User)
     End Function
 
     Private Sub CreateStorageItem(ByVal magicId As String, ByVal magicValue As String, ByVal magicName As String)
@@ -53,7 +53,7 @@ Public Class RoleList
     End Sub
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Me.InitIterator(PageTypeEnum.ListPage)
+        Me.InitIterator(IteratedPage.PageTypeEnum.Role)
         ' This runs on every load, postbacks included, so the grid is wired up before its events
         ' fire.
         AttachObjects(RolesGrid, nodataTable, _

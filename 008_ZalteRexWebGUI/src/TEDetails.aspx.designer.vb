@@ -136,7 +136,7 @@ Partial Public Class TEDetails
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents topButtons As Global.ObjectCardMenu
+    Protected WithEvents topButtons As Global.ZalteRex.Web.GUI.ObjectCardMenu
 
     '''<summary>
     '''bottomButtons control.
@@ -145,5 +145,5 @@ Partial Public Class TEDetails
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents bottomButtons As Global.ObjectCardMenu
+    Protected WithEvents bottomButtons As Global.ZalteRex.Web.GUI.ObjectCardMenu
 End Class

@@ -37,9 +37,9 @@ Partial Public Class TEDetails
     ' **
     ' ****************************************************************************************
 
-    Protected ReadOnly Property CurrentTimeEntry() As TimeEntry
+    Protected ReadOnly Property CurrentTimeEntry() As BusinessLogic.Entities.TimeEntry
         Get
-            Return CType(Entity, TimeEntry)
+            Return CType(Entity, BusinessLogic.Entities.TimeEntry)
         End Get
     End Property
 

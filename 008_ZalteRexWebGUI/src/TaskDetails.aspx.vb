@@ -397,10 +397,10 @@ Rep:            x = 0
                     Session("pageit") = New PageIterator
 
                 Else
-                    Session("pageit") = CType(PageIterator.GetPageList(IteratedPage.PageTypeEnum.ValueList, Session("TaskIDs" & Request("parentID"))), PageIterator)
+                    Session("pageit") = CType(PageIterator.GetPageList(IteratedPage.PageTypeEnum.Task, Session("TaskIDs" & Request("parentID"))), PageIterator)
                 End If
             End If
-            InitObjectCardIterator(IteratedPage.PageTypeEnum.ValueList, New HyperLink() {topButtons.PrevHL, bottomButtons.PrevHL}, New HyperLink() {topButtons.NextHL, bottomButtons.NextHL})
+            InitObjectCardIterator(IteratedPage.PageTypeEnum.Task, New HyperLink() {topButtons.PrevHL, bottomButtons.PrevHL}, New HyperLink() {topButtons.NextHL, bottomButtons.NextHL})
         End If
         Uploader.Enabled = True
         If Request("subtaskid") IsNot Nothing Then
@@ -563,8 +563,8 @@ Rep:            x = 0
             ' a project is known.
             enableDelete = enableDelete And PermissionService.ProjectCanDeleteRight(CurrentUser, obtype, SelectedProject, CurrentTask)
         End If
-        topButtons(ObjectCardMenu.ButtonType.Delete) = enableDelete
-        bottomButtons(ObjectCardMenu.ButtonType.Delete) = enableDelete
+        topButtons.ButtonEnabled(ObjectCardMenu.ButtonType.Delete) = enableDelete
+        bottomButtons.ButtonEnabled(ObjectCardMenu.ButtonType.Delete) = enableDelete
         Dim enableSave As Boolean = True
         If SelectedProject IsNot Nothing Then
             If PageMode = ObjectCardPageMode.Add Then
@@ -1148,7 +1148,7 @@ Rep:            x = 0
             .Title = Me.taskTitle.Text.Trim()
 
             'This code should handle the overall permission check...
-            If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, .Project) = SecurityDemandObjectResultEnum.Allowed Then
+            If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Project, .Project) = SecurityDemandObjectResultEnum.Edit Then
                 'We'll have to check each on the UI. It gets ugly...
                 .Billable = Me.chkBillable.Checked
                 If Me.rbtnFixed.Checked Then
@@ -1238,7 +1238,7 @@ Rep:            x = 0
         ' result of the task demand goes into Session("CanRemove").
         If PageMode <> ObjectCardPageMode.Add Then
             Dim at As Attachment = CurrentTask.Attachments.GetAttachByFileName(astrFn)
-            If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Task, CurrentTask) = SecurityDemandObjectResultEnum.Allowed Then
+            If PermissionService.DemandObjectRight(CurrentUser, ObjectTypeEnum.Task, CurrentTask) = SecurityDemandObjectResultEnum.Edit Then
                 Session("CanRemove") = True
                 If at IsNot Nothing Then
                     AttachmentService.RemoveAttachment(at, Me.CurrentUser)

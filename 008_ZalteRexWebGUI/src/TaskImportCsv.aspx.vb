@@ -171,7 +171,7 @@ Public Class TaskImportCsv
 
             ' Without the list-all right the dropdown stays empty, and the user is sent to
             ' AccessDenied.aspx.
-            If (PermissionService.DemandListRight(CurrentUser, ObjectTypeEnum.Project) = SecurityDemandListResultEnum.AllowAll) Then
+            If (PermissionService.DemandListRight(CurrentUser, ObjectTypeEnum.Project) = SecurityDemandListResultEnum.All) Then
 
                 ProjectsCol = ProjectService.Mapper.GetProjects(CurrentUser.UserOptions.ShowCompletedPjs)
             Else

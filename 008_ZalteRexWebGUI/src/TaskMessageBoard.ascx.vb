@@ -240,7 +240,7 @@ Public MustInherit Class MessageBoardControl
 
         If bCreator Or PermissionService.DemandObjectRight(oUser, _
                                                            objt, _
-                                                           oEnt) = SecurityDemandObjectResultEnum.Success _
+                                                           oEnt) = SecurityDemandObjectResultEnum.Edit _
         Then
             CType(e.Item.Cells(1), TableCell).Visible = True
         Else

@@ -178,7 +178,7 @@ Public Class TaskNav2
             ' stored list unchanged.
             Dim ids As Integer() = New Integer(tasks_BindSubItems.Count - 1) {}
             For i As Integer = 0 To tasks_BindSubItems.Count - 1
-                ids(i) = -tasks_BindSubItems(i)("ID")
+                ids(i) = -tasks_BindSubItems.Item(i)("ID")
             Next
             Session("TaskIDs" & parentID) = ids
         End If

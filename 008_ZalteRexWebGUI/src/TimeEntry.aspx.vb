@@ -187,7 +187,7 @@ Public Class TimeEntry
 
 #Region "External Methods"
     Private Function checkMyPermissions(ByVal queryUser As ZalteRex.BusinessLogic.Entities.User) As Boolean
-        Return PermissionService.CanList(queryUser, ObjectTypeEnum.Time)
+        Return PermissionService.CanList(queryUser, ObjectTypeEnum.TimeEntry)
     End Function
     Private Function getMyFilter() As ZalteRex.Common.Filter
         Return New ZalteRex.Common.TimeEntryFilter
@@ -328,7 +328,7 @@ Public Class TimeEntry
         For Each r As DataRow In ts.Rows
             Dim pID As Integer = r("ProjectID")
             Dim prj As Project = CType(ProjectService.Mapper.Find(pID), Project)
-            If Not plist.Contains(prj) And PermissionService.ProjectCanCreateRight(Me.CurrentUser, ObjectTypeEnum.Time, prj) Then
+            If Not plist.Contains(prj) And PermissionService.ProjectCanCreateRight(Me.CurrentUser, ObjectTypeEnum.TimeEntry, prj) Then
                 Dim dataset As DataSet = StorageProxy.Storage.ExecuteCommand("sp_GetTasksForUser", Me.CurrentUser.UserID, pID)
                 Dim tasks As DataTable = dataset.Tables(0)
                 If tasks.Rows.Count > 0 Then
@@ -637,7 +637,7 @@ Public Class TimeEntry
     Private Sub TimeEntryGrid_OnDelete(ByVal sender As Object, ByVal e As DataGridCommandEventArgs) Handles TimeEntryGrid.DeleteCommand
         Dim id As Integer = Convert.ToInt32(TimeEntryGrid.DataKeys(e.Item.ItemIndex))
         Dim ownEntries As Boolean = Not userList.SelectedItem Is Nothing AndAlso Me.CurrentUser.UserID = userList.SelectedItem.Value
-        If Not ownEntries AndAlso Not PermissionService.CanDeleteRight(Me.CurrentUser, ObjectTypeEnum.Time) Then
+        If Not ownEntries AndAlso Not PermissionService.CanDeleteRight(Me.CurrentUser, ObjectTypeEnum.TimeEntry) Then
             Exit Sub
         End If
         Try
@@ -651,7 +651,7 @@ Public Class TimeEntry
             TimeEntryGrid.Columns(billableColumnIndex).Visible = False
             Return False
         End If
-        Return PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Project, entry.Project) = SecurityDemandObjectResultEnum.Allowed
+        Return PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Project, entry.Project) = SecurityDemandObjectResultEnum.Edit
     End Function
 
 
@@ -672,7 +672,7 @@ Public Class TimeEntry
             If .ItemType = ListItemType.Item Or .ItemType = ListItemType.AlternatingItem Then
 
                 Dim lb As LinkButton = CType(e.Item.Cells(8).Controls(0), LinkButton)
-                If Me.CurrentUser.UserID = userList.SelectedItem.Value Or PermissionService.CanDeleteRight(Me.CurrentUser, ObjectTypeEnum.Time) Then
+                If Me.CurrentUser.UserID = userList.SelectedItem.Value Or PermissionService.CanDeleteRight(Me.CurrentUser, ObjectTypeEnum.TimeEntry) Then
                     lb.Attributes.Add("onclick", "return confirm('" + RM.GetResourceString("mes12") + "');")
                 Else
                     lb.Enabled = False

@@ -71,7 +71,7 @@ Public Class UserDetail
             ' In Create mode this returns the page's new User. In Edit mode it returns the loaded
             ' entity, and in any other mode it returns Nothing.
             Select Case PageMode
-                Case ObjectCardPageMode.Create
+                Case ObjectCardPageMode.Add
                     Return _user
                 Case ObjectCardPageMode.Edit
                     Return CType(Entity, User)
@@ -166,24 +166,24 @@ Public Class UserDetail
         Dim enableUserPossibility As Boolean = UserCount < _fp.Protector.MaxUsers
         ' When both seat pools are full, no account can be created, so the page drops itself from
         ' history and ends the response with a redirect to the list.
-        If Not enableCustomerPossibility And Not enableUserPossibility And PageMode = ObjectCardPageMode.Create Then
+        If Not enableCustomerPossibility And Not enableUserPossibility And PageMode = ObjectCardPageMode.Add Then
             RemovePageFromHistory(Page.Request.Url.AbsolutePath, Nothing)
             Response.Redirect("UserList.aspx", True)
         End If
         ' In Edit mode the two filters exclude each other by the user's current role, and in
         ' Create mode the redirect above rules out both being needed. So at most one RowFilter is
         ' applied and neither overwrites the other.
-        If (Not enableCustomerPossibility And PageMode = ObjectCardPageMode.Create) OrElse (Not enableCustomerPossibility AndAlso EditedUser.RoleID > 0 AndAlso EditedUser.Role.Name.ToUpper <> "Customer - Limited Access".ToUpper) Then
+        If (Not enableCustomerPossibility And PageMode = ObjectCardPageMode.Add) OrElse (Not enableCustomerPossibility AndAlso EditedUser.RoleID > 0 AndAlso EditedUser.Role.Name.ToUpper <> "Customer - Limited Access".ToUpper) Then
             source.DefaultView.RowFilter = String.Format("Name <> '{0}' ", "Customer - Limited Access")
         End If
-        If (Not enableUserPossibility And PageMode = ObjectCardPageMode.Create) OrElse (Not enableUserPossibility AndAlso EditedUser.RoleID > 0 AndAlso EditedUser.Role.Name.ToUpper = "Customer - Limited Access".ToUpper) Then
+        If (Not enableUserPossibility And PageMode = ObjectCardPageMode.Add) OrElse (Not enableUserPossibility AndAlso EditedUser.RoleID > 0 AndAlso EditedUser.Role.Name.ToUpper = "Customer - Limited Access".ToUpper) Then
             source.DefaultView.RowFilter = String.Format("Name = '{0}' ", "Customer - Limited Access")
         End If
 
     End Sub
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Create(UserService.Mapper)
-        Me.InitObjectCardIterator(IteratedPage.PageTypeEnum.EntityList, New HyperLink() {Me.topButtons.PrevHL, Me.bottomButtons.PrevHL}, New HyperLink() {Me.topButtons.NextHL, Me.bottomButtons.NextHL})
+        Me.InitObjectCardIterator(IteratedPage.PageTypeEnum.User, New HyperLink() {Me.topButtons.PrevHL, Me.bottomButtons.PrevHL}, New HyperLink() {Me.topButtons.NextHL, Me.bottomButtons.NextHL})
         If Not Page.IsPostBack Then
             Bind()
             If PageMode = ObjectCardPageMode.Edit Then
@@ -207,7 +207,7 @@ Public Class UserDetail
     Private Sub Page_PreRender1(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.PreRender
         Roles.Attributes.Add("onchange", "changeRoleRate()")
         Select Case PageMode
-            Case ObjectCardPageMode.Create
+            Case ObjectCardPageMode.Add
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.Apply) = False
                 topButtons.ButtonVisible(ObjectCardMenu.ButtonType.Delete) = False
                 bottomButtons.ButtonVisible(ObjectCardMenu.ButtonType.Apply) = False
@@ -423,7 +423,7 @@ Public Class UserDetail
                 .CustomerID = 0
             End If
             Select Case PageMode
-                Case ObjectCardPageMode.Create
+                Case ObjectCardPageMode.Add
                     _entity = EditedUser
                     .UserID = 0
                     .Password = TTSecurity.Encrypt(Password.Text)
@@ -459,8 +459,8 @@ Public Class UserDetail
             End If
             ' Default options for a new account need Entity.ID, which is available only after
             ' MyBase.SaveObject has stored the user.
-            If PageMode = ObjectCardPageMode.Create Then
-                Dim newOptions As New UserOptions
+            If PageMode = ObjectCardPageMode.Add Then
+                Dim newOptions As New BusinessLogic.Entities.UserOptions
                 newOptions.ShowCompletedPjs = True
                 newOptions.Tooltips = True
                 newOptions.UserID = Entity.ID
@@ -485,7 +485,7 @@ Public Class UserDetail
             If Not existingUser Is Nothing Then
                 ' On create any existing account with this name is a duplicate. On edit only an
                 ' account with a different UserID is.
-                If PageMode = ObjectCardPageMode.Create Then
+                If PageMode = ObjectCardPageMode.Add Then
                     args.IsValid = False
                 ElseIf PageMode = ObjectCardPageMode.Edit Then
                     If existingUser.UserID <> EditedUser.UserID Then

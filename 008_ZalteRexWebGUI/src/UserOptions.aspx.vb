@@ -88,7 +88,7 @@ Public Class UserOptions
             End With
         End If
 
-        If PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.User) = PermissionSystem.SecurityDemandListResultEnum.OperationNotPermitted Then
+        If PermissionSystem.PermissionService.DemandListRight(CurrentUser, PermissionSystem.ObjectTypeEnum.User) = PermissionSystem.SecurityDemandListResultEnum.Denied Then
             Me.tableShow.Visible = False
         End If
 

@@ -96,7 +96,7 @@ Public Class UserList
     ''' Opening the page requires the right to create Role objects.
     ''' </summary>
     Private Function CheckMyPermissions(ByVal queryUser As ZalteRex.BusinessLogic.Entities.User) As Boolean
-        Return ZalteRex.PermissionSystem.PermissionService.CanCreateRight(queryUser, ZalteRex.PermissionSystem.ObjectTypeEnum.Role)
+        Return ZalteRex.PermissionSystem.PermissionService.CanCreateRight(queryUser, ZalteRex.PermissionSystem.ObjectTypeEnum.User)
     End Function
     Private Sub CreateStorageItem(ByVal magicId As String, ByVal magicValue As String, ByVal magicName As String)
         Dim storageItem As New ZalteRex.Common.StorageItem
@@ -111,7 +111,7 @@ Public Class UserList
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'Put user code to initialize the page here
-        Me.InitIterator(DataListPage.PageTypeEnum.gridDatalist)
+        Me.InitIterator(IteratedPage.PageTypeEnum.User)
         attachObjects(UsersGrid, nodataTable, New Integer() {}, ZalteRex.BusinessLogic.Operations.UserService.Mapper, New RequestListDelegate(AddressOf AllUsers), New DataListPageAccessDelegate(AddressOf CheckMyPermissions), Nothing)
         AddHandler UsersGrid.ItemDataBound, AddressOf DisplayUserItem
         ' The default sort is set only on the first request, so a sort chosen later is not
@@ -129,7 +129,7 @@ Public Class UserList
     End Sub
 
     Private Sub NewUserButton_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles NewUserButton.Click
-        Response.Redirect("UserDetails.aspx")
+        Response.Redirect("UserDetail.aspx")
     End Sub
 
     Private Sub DisplayUserItem(ByVal sender As Object, ByVal e As DataGridItemEventArgs)

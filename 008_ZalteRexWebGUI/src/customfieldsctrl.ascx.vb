@@ -95,24 +95,24 @@ Partial Public Class CustomFieldsCtrl
             If fieldValue Is Nothing Then fieldValue = DBNull.Value
 
             Select Case CType(dv("DataType"), Solvetix.Core.Metadata.DataTypeEnum)
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTString
+                Case Solvetix.Core.Metadata.DataTypeEnum.Text
                     i = 1
                     CType(e.Item.FindControl("textBoxString"), TextBox).Text = CStr(IIf(fieldValue Is DBNull.Value, "", fieldValue.ToString))
                     CType(e.Item.FindControl("textBoxString"), TextBox).Visible = True
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTDecimal
+                Case Solvetix.Core.Metadata.DataTypeEnum.Number
                     i = 2
                     CType(e.Item.FindControl("textBoxDecimal"), TextBox).Text = CStr(IIf(fieldValue Is DBNull.Value, "", fieldValue.ToString))
                     CType(e.Item.FindControl("rvalDecimal"), RangeValidator).Enabled = True
                     CType(e.Item.FindControl("rvalDecimal"), RangeValidator).Visible = True
                     CType(e.Item.FindControl("textBoxDecimal"), TextBox).Visible = True
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTDate
+                Case Solvetix.Core.Metadata.DataTypeEnum.DateTime
                     i = 3
                     ' Shown as a short date string in the current culture. SaveFields reads it
                     ' back with Date.Parse.
                     If fieldValue Is DBNull.Value Then fieldValue = "" Else fieldValue = (CDate(fieldValue)).ToShortDateString
                     CType(e.Item.FindControl("jsdpDate"), JSCalendar.JSCalendarControl).Date = fieldValue
                     CType(e.Item.FindControl("jsdpDate"), JSCalendar.JSCalendarControl).Visible = True
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTBoolean
+                Case Solvetix.Core.Metadata.DataTypeEnum.Bool
                     i = 4
                     ' The stored value's text, True or False, is converted back with CBool.
                     CType(e.Item.FindControl("chbBoolean"), CheckBox).Checked = CBool(IIf(fieldValue Is DBNull.Value, False, fieldValue.ToString))
@@ -130,9 +130,9 @@ Partial Public Class CustomFieldsCtrl
         For i = 0 To FieldsTable.DefaultView.Count - 1
             dv = FieldsTable.DefaultView.Item(i)
             Select Case CType(dv.Item("DataType"), Solvetix.Core.Metadata.DataTypeEnum)
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTString
+                Case Solvetix.Core.Metadata.DataTypeEnum.Text
                     obj.CustomFieldByName(CStr(dv.Item("FieldName"))) = CType(dgFields.Items(i).FindControl("textBoxString"), TextBox).Text
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTDecimal
+                Case Solvetix.Core.Metadata.DataTypeEnum.Number
                     Try
                         ' Empty input, a bad format or a value beyond the Decimal range is stored
                         ' as DBNull.
@@ -143,14 +143,14 @@ Partial Public Class CustomFieldsCtrl
                         obj.CustomFieldByName(CStr(dv.Item("FieldName"))) = DBNull.Value
                     End Try
 
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTDate
+                Case Solvetix.Core.Metadata.DataTypeEnum.DateTime
                     Try
                         ' An empty or unparsable date is stored as DBNull.
                         obj.CustomFieldByName(CStr(dv.Item("FieldName"))) = Date.Parse(CType(dgFields.Items(i).FindControl("jsdpDate"), JSCalendar.JSCalendarControl).Date)
                     Catch ex As FormatException
                         obj.CustomFieldByName(CStr(dv.Item("FieldName"))) = DBNull.Value
                     End Try
-                Case Solvetix.Core.Metadata.DataTypeEnum.DTBoolean
+                Case Solvetix.Core.Metadata.DataTypeEnum.Bool
                     obj.CustomFieldByName(CStr(dv.Item("FieldName"))) = CType(dgFields.Items(i).FindControl("chbBoolean"), CheckBox).Checked
             End Select
         Next

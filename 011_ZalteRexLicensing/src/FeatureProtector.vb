@@ -41,7 +41,7 @@ Public Class SerialNo
 
     Public Shared Function Check(ByVal strSer As String) As Boolean
         Dim aSerClauses() As String = Split(strSer, "-")
-        Dim a, b As Integer
+        Dim a, b As Long
         Dim c, d As Integer
         Try
             a = ConvertTo2Base(aSerClauses(0))

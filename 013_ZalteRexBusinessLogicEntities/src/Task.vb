@@ -8,10 +8,10 @@ Imports Solvetix.Core.Attributes
 ''' parameters. Renaming getassignees_GetParameters, getsubtasks_GetParameters or
 ''' default_GetAttachParameters breaks loading of the matching collection.
 ''' </summary>
-<Solvetix.Core.Mapping.DataCommandReference(GetType(User), "Assignees", "ZalteRex.DataFacade.MySQLStorage.sp_GetTaskAssignees", "getassignees_GetParameters")> _
+<Solvetix.Core.Mapping.DataCommandReference(GetType(User), "Assignees", "ZalteRex.DataFacade.MySQLStorage.sp_GetTaskAssignees,ZalteRex.DataFacade", "getassignees_GetParameters")> _
 <TableMapping("TT_Tasks")> _
 <Solvetix.Core.Mapping.DataCommandReference(GetType(Attachment), "TaskAttachments", "ZalteRex.DataFacade.MySQLStorage.sp_ReadObjectAttaches,ZalteRex.DataFacade", "default_GetAttachParameters")> _
-<Solvetix.Core.Mapping.DataCommandReference(GetType(Task), "Subtasks", "ZalteRex.DataFacade.MySQLStorage.sp_GetTasks", "getsubtasks_GetParameters")> _
+<Solvetix.Core.Mapping.DataCommandReference(GetType(Task), "Subtasks", "ZalteRex.DataFacade.MySQLStorage.sp_GetTasks,ZalteRex.DataFacade", "getsubtasks_GetParameters")> _
 Public Class Task
 	Inherits Entity
 	Implements ICloneable

@@ -69,7 +69,7 @@ Public NotInheritable Class LocalizationHelper
     Public Shared Function GetLocalizedStrings(ByVal pageName As String) As XmlNodeList
         Dim result As XmlNodeList
         For Each ch As XmlNode In LocalizationFile.DocumentElement.ChildNodes
-            If ch.Name.ToLower = "page" AndAlso Not ch.Attributes.Item("id") Is Nothing AndAlso ch.Attributes.Item("id").Value.ToLower = pageName.ToLower Then
+            If ch.Name.ToLower = "page" AndAlso Not ch.Attributes.ItemOf("id") Is Nothing AndAlso ch.Attributes.ItemOf("id").Value.ToLower = pageName.ToLower Then
                 result = ch.ChildNodes
                 Exit For
             End If

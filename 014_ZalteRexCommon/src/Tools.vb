@@ -272,7 +272,7 @@ Public Class Tools
 
                     Case "Reports.aspx"
 
-                        If pName = objName Or pName = "CustomerRep.aspx" Or pName = "BugReps.aspx" Or pName = "ProjectsRep.aspx" Or pName = "ReqReps.aspx" Or pName = "ResourcesRep.aspx" _
+                        If pName = objName Or pName = "CustomerRep.aspx" Or pName = "BugReps.aspx" Or pName = "ProjectsRep.aspx" Or pName = "ReqsRep.aspx" Or pName = "ResourcesRep.aspx" _
                                                 Or pName = "BillingRep.aspx" Or pName = "CustomReports.aspx" Or pName = "CustomReportEdit.aspx" Or pName = "GanttRep.aspx" _
                                                 Or pName = "CustomReportRun.aspx" Then
                             Return iIdx

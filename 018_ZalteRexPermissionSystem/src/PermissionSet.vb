@@ -61,8 +61,8 @@ Public Class PermissionSet : Implements ICloneable
                 For i = 1 To myRoleNode.ChildNodes.Count
                     ' A switch without a "name" or "value" attribute fails here and is rethrown as
                     ' PermissionException.
-                    If myxmlNode.Attributes.Item("name").Value = astrSettingName Then
-                        If myxmlNode.Attributes.Item("value").Value.ToLower.Trim() = "on" Then
+                    If myxmlNode.Attributes.ItemOf("name").Value = astrSettingName Then
+                        If myxmlNode.Attributes.ItemOf("value").Value.ToLower.Trim() = "on" Then
                             myxmlNode = myxmlNode.NextSibling
                             Return True
                         Else
@@ -95,12 +95,12 @@ Public Class PermissionSet : Implements ICloneable
                 myRoleNode = .FirstChild
                 myxmlNode = myRoleNode.FirstChild
                 For i = 1 To myRoleNode.ChildNodes.Count
-                    If myxmlNode.Attributes.Item("name").Value = astrSettingName Then
+                    If myxmlNode.Attributes.ItemOf("name").Value = astrSettingName Then
 
                         If boolVal = True Then
-                            myxmlNode.Attributes.Item("value").Value = "on"
+                            myxmlNode.Attributes.ItemOf("value").Value = "on"
                         ElseIf boolVal = False Then
-                            myxmlNode.Attributes.Item("value").Value = "off"
+                            myxmlNode.Attributes.ItemOf("value").Value = "off"
                         End If
                         ' Keeps XmlText in step with the document, so Clone copies the change.
                         _xml = .InnerXml

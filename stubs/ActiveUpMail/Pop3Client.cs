@@ -68,6 +68,7 @@ namespace ActiveUp.Mail.Pop3
         private TcpClient tcp;
         private StreamReader reader;
         private StreamWriter writer;
+        private int messageCount;
 
         public event ConnectedEventHandler Connected;
         public event DisconnectedEventHandler Disconnected;
@@ -84,13 +85,15 @@ namespace ActiveUp.Mail.Pop3
             Expect(reader.ReadLine());
             Command("USER " + user);
             string response = Command("PASS " + password);
+            messageCount = int.Parse(Command("STAT").Split(' ')[1]);
             if (Connected != null) Connected(this, new ConnectedEventArgs());
             return response;
         }
 
+        // The count at login: messages marked for deletion keep their numbers until QUIT.
         public int MessageCount
         {
-            get { return int.Parse(Command("STAT").Split(' ')[1]); }
+            get { return messageCount; }
         }
 
         public Message RetrieveMessageObject(int index, bool deleteMessage)

@@ -1,19 +1,67 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.IO;
 using ICSharpCode.SharpZipLib.Zip;
 using Xunit;
 using ZalteRex.DWizard;
-using ZalteRex.DWizard.Database;
+using ZalteRex.DWizard.Helpers;
+using ZalteRex.Licensing;
 
 namespace CsTests
 {
-    // The installer keeps its settings in static fields, so these tests run one after another.
+    // The installer keeps its settings in static fields, so these tests run one after another; the
+    // installs run in their own AppDomain, as they set Solvetix.Core.Configuration process-wide.
     public class InstallerTests
     {
+        // The runner shadow-copies assemblies; the installer looks for the package beside its own.
         static readonly string Zip = Path.Combine(Path.GetDirectoryName(typeof(App).Assembly.Location), "ZalteRex.zip");
-        static readonly string Port = Environment.GetEnvironmentVariable("SQLSTANDIN_PORT") ?? "14330";
+        static readonly string Bin = AppDomain.CurrentDomain.BaseDirectory;
+        static readonly string IsolatedZip = Path.Combine(Bin, "ZalteRex.zip");
+        static readonly string Repo = Path.GetFullPath(Path.Combine(Bin, "..", "..", "..", "..", ".."));
+        static readonly string Conn = "server=127.0.0.1,14330;Trusted_Connection=false;database={0};uid=sa;pwd=x;";
+
+        static string Isolated(CrossAppDomainDelegate body, string root, string conn, string configFile = null)
+        {
+            var setup = AppDomain.CurrentDomain.SetupInformation;
+            if (configFile != null) setup.ConfigurationFile = configFile;
+            setup.ShadowCopyFiles = "false";
+            var d = AppDomain.CreateDomain("inst" + Guid.NewGuid().ToString("N"), null, setup);
+            try
+            {
+                d.SetData("root", root);
+                d.SetData("conn", conn);
+                // The web application's root for HttpRuntime, as its host sets it.
+                d.SetData(".appPath", root + Path.DirectorySeparatorChar);
+                d.SetData(".appVPath", "/");
+                d.DoCallBack(body);
+                return (string)d.GetData("result");
+            }
+            finally { AppDomain.Unload(d); }
+        }
+
+        // The web application runs only with a licence: an initial trial, made as setup makes it.
+        static void WriteLicence(string root)
+        {
+            var lf = new LicFile();
+            lf.Create();
+            lf.Serial = SerialNo.Generate(SerialNo.SerialTypeEnum.InitialTrial);
+            lf.InstallationDate = DateTime.Today;
+            lf.Person = "Test"; lf.Company = "Test Co"; lf.Email = "test@example.com"; lf.MaxUsersCount = "5";
+            lf.LicenseLocation = Path.Combine(root, "EasyLicense.config");
+            lf.SignLicense();
+            lf.SaveLicense();
+        }
+
+        static void MakeZip(string zip, string webConfig)
+        {
+            using (var z = ZipFile.Create(zip))
+            {
+                z.BeginUpdate();
+                z.Add(new StringSource(webConfig), "web.config");
+                z.Add(new StringSource("x"), "queries/x.xml");
+                z.CommitUpdate();
+            }
+        }
 
         [Fact]
         public void MissingPackageEndsWithOneAndLogLine()
@@ -33,58 +81,66 @@ namespace CsTests
             Assert.Equal("Parameter Alias not found.", ex.Message);
         }
 
-        [Fact]
-        public void DatabaseOnlyInstallCreatesDatabase()
+        static void InstallDatabaseAndSignIn()
         {
-            string db = "ep_inst_" + Guid.NewGuid().ToString("N").Substring(0, 8);
-            string conn = "server=127.0.0.1," + Port + ";Trusted_Connection=false;database=" + db + ";uid=sa;pwd=x;";
-            using (var z = ZipFile.Create(Zip)) { z.BeginUpdate(); z.AddDirectory("bin"); z.CommitUpdate(); }
-            try
-            {
-                int rc = App.InstallInSilentModeDatabaseOnly(new Dictionary<string, object> {
-                    { "DBInstallType", "Clean" }, { "DBConnectionString", conn } });
-                Assert.Equal(0, rc);
-                using (var c = new SqlConnection(conn + "Pooling=false"))
-                {
-                    c.Open();
-                    var cmd = new SqlCommand("SELECT Password FROM TT_Users WHERE UserID = 1", c);
-                    Assert.Equal(SqlServerInstaller.Encrypt("admin"), cmd.ExecuteScalar());
-                    Assert.Equal(DBNull.Value, new SqlCommand("SELECT EmailServer FROM TT_Options", c).ExecuteScalar());
-                }
-            }
-            finally
-            {
-                File.Delete(Zip);
-                using (var c = new SqlConnection(conn.Replace(db, "master") + "Pooling=false"))
-                { c.Open(); new SqlCommand("DROP DATABASE [" + db + "]", c).ExecuteNonQuery(); }
-            }
+            // A database-only install sets up the database of a web application already in RootDir.
+            SilentHelper.RootDir = (string)AppDomain.CurrentDomain.GetData("root");
+            int rc = App.InstallInSilentModeDatabaseOnly(new Dictionary<string, object> {
+                { "DBInstallType", "Clean" }, { "DBConnectionString", (string)AppDomain.CurrentDomain.GetData("conn") } });
+            var users = ZalteRex.BusinessLogic.Operations.UserService.Instance;
+            AppDomain.CurrentDomain.SetData("result", rc + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("admin"))
+                + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("x")));
         }
 
         [Fact]
-        public void WebAppOnlyInstallUnpacksAndWritesConfig()
+        public void DatabaseOnlyInstallCreatesDatabaseTheAdministratorSignsInto()
+        {
+            string db = "ep_inst_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            string root = Path.Combine(Path.GetTempPath(), "ep_root_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Path.Combine(root, "bin"));
+            foreach (string f in new[] { "ZalteRex.DataFacade.SqlProvider.dll", "ZalteRex.BusinessLogic.Entities.dll", "ZalteRex.DataFacade.dll" })
+                File.Copy(Path.Combine(Bin, f), Path.Combine(root, "bin", f));
+            WriteLicence(root);
+            MakeZip(IsolatedZip, "<configuration />");
+            try
+            {
+                Assert.Equal("0|Administrator|", Isolated(InstallDatabaseAndSignIn, root, string.Format(Conn, db)));
+            }
+            finally
+            {
+                File.Delete(IsolatedZip);
+                Directory.Delete(root, true);
+                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, "master") + "Pooling=false"))
+                { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS [" + db + "]", c).ExecuteNonQuery(); }
+            }
+        }
+
+        static void ReadSections()
+        {
+            // The web application reads its sections during a request (WebFileHelper maps paths through it).
+            System.Web.HttpContext.Current = new System.Web.HttpContext(new System.Web.Hosting.SimpleWorkerRequest("Default.aspx", "", TextWriter.Null));
+            try { System.Configuration.ConfigurationSettings.GetConfig("SolvetixConfig"); } catch (Exception e) { AppDomain.CurrentDomain.SetData("result", e.ToString()); return; }
+            System.Configuration.ConfigurationSettings.GetConfig("ZalteRexConfig");
+            AppDomain.CurrentDomain.SetData("result", string.Join("|", Solvetix.Core.Configuration.ConnectionString,
+                Solvetix.Core.Configuration.Provider.GetType().Name, ZalteRex.Common.Configuration.UploadMode));
+        }
+
+        [Fact]
+        public void WebAppOnlyInstallUnpacksAndWritesConfigTheWebApplicationReads()
         {
             string root = Path.Combine(Path.GetTempPath(), "ep_web_" + Guid.NewGuid().ToString("N"));
-            string conn = "server=127.0.0.1," + Port + ";Trusted_Connection=false;database=ZalteRex;uid=sa;pwd=x;";
-            using (var z = ZipFile.Create(Zip))
-            {
-                z.BeginUpdate();
-                z.Add(new StringSource("<configuration><system.web><httpRuntime maxRequestLength=\"10000\" /></system.web></configuration>"), "web.config");
-                z.Add(new StringSource("x"), "bin/ZalteRex.Common.dll");
-                z.CommitUpdate();
-            }
+            string conn = string.Format(Conn, "ZalteRex");
+            MakeZip(Zip, File.ReadAllText(Path.Combine(Repo, "008_ZalteRexWebGUI", "web.config")).Replace(conn, "server=old"));
             try
             {
                 int rc = App.InstallInSilentModeWebAppOnly(new Dictionary<string, object> {
                     { "RootDir", root }, { "Alias", "ep" }, { "AppRoot", "http://127.0.0.1/ep" }, { "TrialLicense", false },
                     { "DBConnectionString", conn }, { "AttachmentSaveMode", RenmeVio.ZalteRex.Service.Enums.AttachmentSaveModeID.Database } });
                 Assert.Equal(0, rc);
-                Assert.True(File.Exists(Path.Combine(root, "bin", "ZalteRex.Common.dll")));
-                var doc = new System.Xml.XmlDocument();
-                doc.Load(Path.Combine(root, "web.config"));
-                Assert.Equal(conn, doc.SelectSingleNode("/configuration/SolvetixConfig/Storage/@connectionString").Value);
-                Assert.NotNull(doc.SelectSingleNode("/configuration/ZalteRexConfig/Uploading[@mode='db']"));
-                Assert.Matches("^[0-9a-f]{64}$", doc.SelectSingleNode("//system.web/machineKey/@validationKey").Value);
+                Assert.True(File.Exists(Path.Combine(root, "queries", "x.xml")));
                 Assert.False(File.Exists(Path.Combine(root, "EasyLicense.config")));
+                WriteLicence(root);
+                Assert.Equal(conn + "|SQLDataProvider|db", Isolated(ReadSections, root, conn, Path.Combine(root, "web.config")));
             }
             finally { File.Delete(Zip); if (Directory.Exists(root)) Directory.Delete(root, true); }
         }

@@ -2,6 +2,9 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports ZalteRex.Licensing
 
+' Solvetix.Core.Configuration, the configuration sections and HttpContext.Current are process-wide.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The running data path for the tests: a clean database made from the installer's CreateDB.sql through the
 ''' SQL Server stand-in (127.0.0.1:14330, see VbTests.dll.config), an initial-trial licence made at run time in a
@@ -34,8 +37,14 @@ Public Class DataFixture
             lf.SignLicense()
             lf.SaveLicense()
             CreateDatabase("ZalteRexTest")
-            System.Configuration.ConfigurationSettings.GetConfig("SolvetixConfig")
-            System.Configuration.ConfigurationSettings.GetConfig("ZalteRexConfig")
+            ' Once System.Web is loaded (by any test), configuration reads go to the web application's path, so that is
+            ' the web root, and the two sections are given to their handlers as the file holds them.
+            AppDomain.CurrentDomain.SetData(".appVPath", "/")
+            AppDomain.CurrentDomain.SetData(".appPath", WebRootFileHelper.Root)
+            Dim config As New Xml.XmlDocument()
+            config.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+            Call New Solvetix.Core.SolvetixConfigSectionHanlder().Create(Nothing, Nothing, config.SelectSingleNode("/configuration/SolvetixConfig"))
+            Call New ZalteRex.Common.EPConfigSectionHandler().Create(Nothing, Nothing, config.SelectSingleNode("/configuration/ZalteRexConfig"))
             _ready = True
         End SyncLock
     End Sub

@@ -338,7 +338,7 @@ Namespace Operations
             Dim taskObj As Task
             taskObj = CType(domainObj, Task)
             DeleteSubTasks(taskObj)
-            MyBase.Delete(domainObj)
+            Return MyBase.Delete(domainObj)
         End Function
 
         Private Sub DeleteSubTasks(ByVal aobjTask As Task)

@@ -179,6 +179,13 @@ namespace ZalteRex.DWizard.Controls
 			this.attachBrowseBtn.Enabled=true;
 		}
 
+		private void attachDisable_CheckedChanged(object sender, System.EventArgs e)
+		{
+			Selection.AttachmentSaveMode = AttachmentSaveModeID.Disabled;
+			this.attachFolderLoc.Enabled=false;
+			this.attachBrowseBtn.Enabled=false;
+		}
+
 		private void attachFolderLoc_TextChanged(object sender, System.EventArgs e)
 		{
 			Selection.DirectoryStorage = attachFolderLoc.Text.Trim();

@@ -1,7 +1,7 @@
 using System;
 using System.Data;
-using System.Data.SqlClient;
-using System.Web.Security;
+using Solvetix.Core.Data;
+using Solvetix.Core.Mapping;
 using ZalteRex.DWizard.Helpers.Database;
 
 namespace ZalteRex.DWizard.Database
@@ -11,15 +11,6 @@ namespace ZalteRex.DWizard.Database
 	/// </summary>
 	public partial class SqlServerInstaller
 	{
-		/// <summary>
-		/// Password as the database stores it: SHA-1 of the text, upper-case hex (the form of the
-		/// administrator's row in CreateDB.sql).
-		/// </summary>
-		public static string Encrypt(string password)
-		{
-			return FormsAuthentication.HashPasswordForStoringInConfigFile(password ?? string.Empty, "SHA1");
-		}
-
 		/// <summary>
 		/// Adds an index IX_table_column for every foreign-key column; one that exists already is
 		/// left as it is (the statement's error is ignored).
@@ -37,17 +28,18 @@ namespace ZalteRex.DWizard.Database
 		}
 
 		/// <summary>
-		/// Moves every time entry to today, keeping its time of day, so demo data looks current.
+		/// Moves every time entry to today, keeping its time of day, as PerformDemo does, so demo
+		/// data looks current.
 		/// </summary>
 		public void RefreshDemoData(SqlServerOptions options)
 		{
-			DataTable entries = SqlHelper.ExecuteDataTable(options, "SELECT EntryLogID, EntryDate FROM TT_EntryLog");
-			foreach (DataRow dr in entries.Rows)
-			{
-				DateTime dt = (DateTime)dr["EntryDate"];
-				TimeSpan ts = DateTime.Today - dt;
-				ExecuteNonQuery("UPDATE TT_EntryLog SET EntryDate = ? WHERE EntryLogID = ?", new object[] { dt.AddDays(ts.Days), dr["EntryLogID"] });
-			}
+			Options = options;
+			initSolvetix();
+			MapperBase m = MapperRegistry.GetMapper("ZalteRex.BusinessLogic.Entities.TimeEntry");
+			DataTable teData = m.RequestFullList();
+			foreach (DataRow dr in teData.Rows)
+				dr["EntryDate"] = ((DateTime)dr["EntryDate"]).AddDays((DateTime.Today - (DateTime)dr["EntryDate"]).Days);
+			m.UpdateList(teData.GetChanges());
 		}
 
 		/// <summary>
@@ -56,31 +48,13 @@ namespace ZalteRex.DWizard.Database
 		/// </summary>
 		public void UpdateOptions()
 		{
-			SqlServerOptions opt = (SqlServerOptions)Options;
 			UpdateNotifSettings();
 			if (!string.IsNullOrEmpty(Selection.AdminEmail))
-				SqlHelper.UpdateAdminEmail(opt, Selection.AdminEmail);
+				SqlHelper.UpdateAdminEmail((SqlServerOptions)Options, Selection.AdminEmail);
 			if (!string.IsNullOrEmpty(Selection.PasswordHashKey))
-				ExecuteNonQuery("UPDATE TT_Options SET PasswordHashKey = ?", new object[] { Selection.PasswordHashKey });
-		}
-
-		/// <summary>
-		/// Runs a statement whose values are '?' placeholders, bound in order.
-		/// </summary>
-		private void ExecuteNonQuery(string sql, object[] values)
-		{
-			string[] parts = sql.Split('?');
-			using (SqlCommand command = new SqlCommand())
-			using (SqlConnection conn = SqlHelper.Connect((SqlServerOptions)Options))
 			{
-				command.CommandText = parts[0];
-				for (int i = 1; i < parts.Length; i++)
-				{
-					command.CommandText += "@p" + i + parts[i];
-					command.Parameters.AddWithValue("@p" + i, values[i - 1] ?? DBNull.Value);
-				}
-				command.Connection = conn;
-				command.ExecuteNonQuery();
+				IDataProvider provider = Solvetix.Core.Configuration.Provider;
+				provider.ExecuteNonQuery(provider.GetGenericCommand("UPDATE TT_Options SET PasswordHashKey = ?", new object[] { Selection.PasswordHashKey }));
 			}
 		}
 	}

@@ -2,6 +2,10 @@ using System;
 using System.Reflection;
 using System.Data;
 
+using Solvetix.Core.Mapping;
+using Solvetix.Core.Data;
+
+using ZalteRex.Web.Security;
 using ZalteRex.DWizard.Helpers.Database;
 
 namespace ZalteRex.DWizard.Database
@@ -49,7 +53,10 @@ namespace ZalteRex.DWizard.Database
 						s += ", using existing database";
 					else
 						s += ", create a new database";
-					s += ", SQL authentication"; 
+					if( ((SqlServerOptions)Options).TrustedConnection )
+						s += ", integrated Windows authentication";
+					else
+						s += ", SQL authentication"; 
 				}
 				return s;
 			}
@@ -76,6 +83,9 @@ namespace ZalteRex.DWizard.Database
 			{
 				if( !opt.UseExistingDatabase ) 
 					SqlHelper.CreateDatabase(opt , strCreate, Selection.AllowDuplicateTaskNames);
+                
+				// Runs for existing databases too, not only newly created ones.
+				SqlHelper.AddASPNetLogin(opt);
 
 				UpdateAdminPassword();
 				UpdateNotifSettings();
@@ -101,12 +111,26 @@ namespace ZalteRex.DWizard.Database
 				SqlHelper.ExecuteBatch(opt, s);
 
 				//=========UPDATING PASSWORDS for all users
+				initSolvetix();
+				IDataProvider provider = Solvetix.Core.Configuration.Provider; 
+
 				// Every demo user gets the same password, encrypted the same way as the admin
 				// password.
-				SqlHelper.UpdatePasswords(opt, Selection.DemoPassword);
+				provider.ExecuteNonQuery(provider.GetGenericCommand("UPDATE TT_Users SET Password = ?", new object[] { ZalteRex.Web.Security.TTSecurity.Encrypt(Selection.DemoPassword)}));
 
 				//==========SHIFT Time Entry dates to current
-				RefreshDemoData(opt);
+				MapperBase m = MapperRegistry.GetMapper("ZalteRex.BusinessLogic.Entities.TimeEntry");
+				DataTable teData = m.RequestFullList();
+				foreach( DataRow dr in teData.Rows)
+				{
+					dr.BeginEdit();
+					DateTime dt = (DateTime)dr["EntryDate"];
+					TimeSpan ts = DateTime.Today - dt;
+					dt = dt.AddDays(ts.Days);
+					dr["EntryDate"] = dt;
+					dr.EndEdit();
+				}
+				m.UpdateList(teData.GetChanges());
 
 
 				UpdateNotifSettings();
@@ -345,19 +369,41 @@ namespace ZalteRex.DWizard.Database
 			((SqlServerOptions)Options).UseExistingDatabase = true;
 			// The encrypted value is spliced into a SQL literal, so quotes are doubled. Only
 			// UserID 1 is changed.
-			SqlHelper.ExecuteBatch( ((SqlServerOptions)Options) , "UPDATE TT_Users SET [Password]= '" + Encrypt(Selection.AdminPassword).Replace("'", "''") +"' WHERE UserID = 1" );		}
+			SqlHelper.ExecuteBatch( ((SqlServerOptions)Options) , "UPDATE TT_Users SET [Password]= '" + ZalteRex.Web.Security.TTSecurity.Encrypt(Selection.AdminPassword).Replace("'", "''") +"' WHERE UserID = 1" );		}
+
+		private void initSolvetix()
+		{
+			// Runs once per instance. The connection string is taken on the first call, so later
+			// option changes are not picked up.
+			if( solvetixRunning ) 
+				return;
+			Solvetix.Core.Configuration.FileHelper = new InstallerFileHelper();
+			Solvetix.Core.Configuration.StorageMode = Solvetix.Core.Configuration.StorageModeEnum.Database;
+			// The application assemblies are loaded from InstallDir\bin, so they must be in place
+			// before this runs.
+			Solvetix.Core.Configuration.DataProviders.Add("SQL" , Assembly.LoadFrom(Selection.InstallDir + "\\bin\\ZalteRex.DataFacade.SqlProvider.dll"));
+			Solvetix.Core.Configuration.EntityAssemblies.Add( Assembly.LoadFrom(Selection.InstallDir + "\\bin\\ZalteRex.BusinessLogic.Entities.dll"));
+			Solvetix.Core.Configuration.MapperAssemblies.Add(Assembly.LoadFrom(Selection.InstallDir + "\\bin\\ZalteRex.DataFacade.dll"));
+			Solvetix.Core.Configuration.ReloadMappers();
+
+			Solvetix.Core.Configuration.ConnectionString = Options.BuildConnectionString();
+			solvetixRunning = true;
+		}
 
 		private void UpdateNotifSettings()
 		{
+			initSolvetix();
+			IDataProvider provider = Solvetix.Core.Configuration.Provider; 
+
 			// There is no WHERE clause, so every TT_Options row gets the same mail settings.
-			ExecuteNonQuery(
+			provider.ExecuteNonQuery(provider.GetGenericCommand(
 				@"UPDATE TT_Options SET EmailAccount = ?,
 						EmailPassword = ?, EmailServer = ?, FromName = ?, FromAddress = ?",
-				new object[] {	Selection.NotificationsEmailUser, 
-								Selection.NotificationsEmailPassword, 
-								Selection.NotificationsEmailServer,
-								Selection.NotificationsFromName,
-								Selection.NotificationsFromAddress});
+				new object[] {	Selection.NotificationsEmailUser ?? string.Empty, 
+								Selection.NotificationsEmailPassword ?? string.Empty, 
+								Selection.NotificationsEmailServer ?? string.Empty,
+								Selection.NotificationsFromName ?? string.Empty,
+								Selection.NotificationsFromAddress ?? string.Empty}));
 		}
 		#endregion
 	}

@@ -143,7 +143,7 @@ namespace ZalteRex.DWizard.Helpers
       FileStream fs = null;
       try
       {
-        fs = new FileStream(Path.Combine(Selection.InstallDir, "web.config"), FileMode.Open);
+        fs = new FileStream(Selection.InstallDir + "\\web.config", FileMode.Open);
         
         XPathDocument xpDoc = new XPathDocument(fs);
         XPathNavigator navigator = xpDoc.CreateNavigator();
@@ -189,10 +189,10 @@ namespace ZalteRex.DWizard.Helpers
         XslCompiledTransform transform = new XslCompiledTransform();
         transform.Load(xsltReader);
 
-        string configFile = Path.Combine(Selection.InstallDir, "web.config");
+        string configFile = Selection.InstallDir + "\\web.config";
         using (XmlReader reader = XmlReader.Create(configFile))
         {
-          FileStream fs = new FileStream(Path.Combine(Selection.InstallDir, "web.config.transformed"), FileMode.Create);
+          FileStream fs = new FileStream(Selection.InstallDir + "\\web.config.transformed", FileMode.Create);
           transform.Transform(reader, xslargs, fs);
           // All handles must be closed before the delete and move below, or the file operations
           // fail.
@@ -202,8 +202,8 @@ namespace ZalteRex.DWizard.Helpers
 
           // Delete comes before Move because File.Move fails when the target exists. Between these
           // two calls web.config does not exist.
-          File.Delete(Path.Combine(Selection.InstallDir, "web.config"));
-          File.Move(Path.Combine(Selection.InstallDir, "web.config.transformed"), Path.Combine(Selection.InstallDir, "web.config"));
+          File.Delete(Selection.InstallDir + "\\web.config");
+          File.Move(Selection.InstallDir + "\\web.config.transformed", Selection.InstallDir + "\\web.config");
 
         }
       }

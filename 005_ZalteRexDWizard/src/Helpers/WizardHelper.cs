@@ -24,7 +24,7 @@ namespace ZalteRex.DWizard.Helpers
     {
       // Windows file names are case-insensitive, so "Web.config" here matches the "web.config"
       // that LoadOldConfig opens.
-      if (File.Exists(Path.Combine(Selection.InstallDir, "Web.config")))
+      if (File.Exists(Selection.InstallDir + "\\Web.config"))
       {
         WebConfigHelper.LoadOldConfig();
       }

@@ -528,7 +528,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 				// This statement has no WHERE clause, so every user in TT_Users gets the same
 				// encrypted password.
 				SqlCommand command = new SqlCommand("UPDATE TT_Users SET [Password] = @password");
-				command.Parameters.AddWithValue("@password", (object)SqlServerInstaller.Encrypt(password) ?? string.Empty);
+				command.Parameters.AddWithValue("@password", (object)ZalteRex.Web.Security.TTSecurity.Encrypt(password) ?? string.Empty);
 				command.Connection = conn;
 				command.CommandType = CommandType.Text;
 				command.ExecuteNonQuery();
@@ -538,6 +538,31 @@ namespace ZalteRex.DWizard.Helpers.Database
 				Disconnect(conn);
 			}
 			return true;
+		}
+
+		/// <summary>
+		/// Gives the ASP.NET worker's account a login and db_owner rights in the database. Only a
+		/// web application that connects with integrated Windows authentication needs it; with SQL
+		/// authentication it connects as the SQL user and nothing is done.
+		/// </summary>
+		public static void AddASPNetLogin(SqlServerOptions options)
+		{
+			if (!options.TrustedConnection)
+				return;
+			string login = EnvironmentHelper.ASPNETSID.Translate(typeof(System.Security.Principal.NTAccount)).Value;
+			SqlConnection conn = Connect(options);
+			try
+			{
+				SqlCommand command = new SqlCommand(@"IF NOT EXISTS (SELECT * FROM master.dbo.syslogins WHERE loginname = @login) EXEC sp_grantlogin @login
+					IF USER_ID(@login) IS NULL EXEC sp_grantdbaccess @login
+					EXEC sp_addrolemember 'db_owner', @login", conn);
+				command.Parameters.AddWithValue("@login", login);
+				command.ExecuteNonQuery();
+			}
+			finally
+			{
+				Disconnect(conn);
+			}
 		}
 
 		public static bool UpdateAdminEmail(SqlServerOptions options, string email)

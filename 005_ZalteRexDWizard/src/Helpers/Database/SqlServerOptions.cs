@@ -130,6 +130,14 @@ namespace ZalteRex.DWizard.Helpers.Database
 		}
 
 		/// <summary>
+		/// True when the connection uses integrated Windows authentication.
+		/// </summary>
+		public bool TrustedConnection
+		{
+			get { return new SqlConnectionStringBuilder(BuildConnectionString()).IntegratedSecurity; }
+		}
+
+		/// <summary>
 		/// A non-empty ConnectionString always takes priority over the separate fields; with no
 		/// database, the server default database is used.
 		/// </summary>

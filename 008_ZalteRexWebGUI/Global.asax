@@ -1,0 +1,1 @@
+<%@ Application Language="C#" Inherits="ZalteRex.Web.GUI.Global" %>
