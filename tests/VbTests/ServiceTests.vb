@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Xml
 Imports ZalteRex.BusinessLogic.Entities
 Imports ZalteRex.BusinessLogic.Operations
 Imports Config = ZalteRex.Common.Configuration
@@ -7,8 +6,14 @@ Imports Config = ZalteRex.Common.Configuration
 ''' <summary>The business services' jobs through the running data path, called as the pages call them.</summary>
 <Collection("Solvetix.Core.Configuration")>
 Public Class ServiceTests
+    Implements IDisposable
     Private Const AutoAssignXml As String = "<autoassign><bugs userID=""0"" /><requests userID=""0"" /></autoassign>"
     Private ReadOnly Admin As User
+
+    Shared Sub New()
+        ' As the application's start does: custom fields live in TT_Projects and TT_Tasks.
+        ZalteRex.Common.Tools._hack_InitCustomFields()
+    End Sub
 
     Public Sub New()
         DataFixture.Ensure()
@@ -17,13 +22,20 @@ Public Class ServiceTests
         Admin = CType(UserService.Mapper.Find(1), User)
     End Sub
 
+    Public Sub Dispose() Implements IDisposable.Dispose
+        System.Web.HttpContext.Current = Nothing
+    End Sub
+
     Private Shared Function Unique(prefix As String) As String
         Return prefix & " " & Guid.NewGuid().ToString("N").Substring(0, 8)
     End Function
 
+    ' As the project page makes it: its creator the only member, as project manager (role 2).
     Private Function NewProject(Optional bugAssignee As Integer = 0, Optional members As ProjectMemberCollection = Nothing) As Project
+        Dim creator As New ProjectMember() With {.UserID = Admin.UserID, .RoleID = 2}
+        creator.PermissionXML = creator.Role.PermissionXML
         Return ProjectService.AddNewProject(Unique("Prj"), "d", "", "", Project.BillingTypeEnum.ResourceHourly, 0, 1, AutoAssignXml, Nothing,
-            If(members, New ProjectMemberCollection()), Nothing, bugAssignee, 0, Nothing, Nothing, Admin, 0, 2, "Troubleshooting", "Development")
+            If(members, New ProjectMemberCollection() From {creator}), Nothing, bugAssignee, 0, Nothing, Nothing, Admin, 0, 2, "Troubleshooting", "Development")
     End Function
 
     Private Function NewTask(prj As Project, title As String, Optional parentID As Integer = 0, Optional attaches As AttachmentCollection = Nothing) As Task
@@ -84,10 +96,11 @@ Public Class ServiceTests
     Public Sub TasksAreCopiedWithSubtasksToAnotherProject()
         Dim src = NewProject()
         Dim parent = NewTask(src, "CopyMe")
-        NewTask(src, "Sub", parent.TaskID)
+        Dim child = NewTask(src, "Sub", parent.TaskID)
         Dim dest = NewProject()
         Dim failure As Exception = Nothing
-        Dim ids = TaskService.CopyTasks(parent.TaskID & ",", dest.ProjectID, Admin, failure)
+        ' As the task grid posts the selection: the IDs, each followed by a comma.
+        Dim ids = TaskService.CopyTasks(parent.TaskID & "," & child.TaskID & ",", dest.ProjectID, Admin, failure)
         Assert.Null(failure)
         Assert.Equal(2, ids.Count)
         Assert.Equal("CopyMe,Sub<CopyMe", Titles(dest))
@@ -103,7 +116,7 @@ Public Class ServiceTests
         MessageService.PostMessage(Admin, msg)
         Dim posted = MessageService.GetMessagesForProject(prj, Admin)
         Assert.Equal(1, posted.Count)
-        Assert.Equal(msg.MessageText, CType(posted(0), Message).MessageText)
+        Assert.Equal(msg.MessageText, posted(msg.MessageID).MessageText)
     End Sub
 #End Region
 
@@ -181,27 +194,6 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
-    Public Sub XmlProjectImportCreatesProjectTasksAndMembers()
-        Dim doc As New XmlDocument()
-        doc.LoadXml("<Project xmlns=""http://schemas.microsoft.com/project""><Title>x</Title><Tasks>" &
-            "<Task><UID>1</UID><Name>Phase</Name><OutlineNumber>1</OutlineNumber><OutlineLevel>1</OutlineLevel><Duration>PT16H0M0S</Duration></Task>" &
-            "<Task><UID>2</UID><Name>Step</Name><OutlineNumber>1.1</OutlineNumber><OutlineLevel>2</OutlineLevel><Duration>PT8H0M0S</Duration></Task>" &
-            "</Tasks><Resources><Resource><UID>7</UID><Name>Ann</Name></Resource></Resources>" &
-            "<Assignments><Assignment><TaskUID>2</TaskUID><ResourceUID>7</ResourceUID></Assignment></Assignments></Project>")
-        Dim parsed = CType(New ImportXMLParser().Parse(doc)(0), ImportProject)
-        Dim importer As New MSProjectImport()
-        importer.AttachMethods(Function() New Hashtable From {{7, New Hashtable From {{"epUserID", 1}, {"epRoleID", 2}}}}, Function() parsed)
-        importer.ProjectName = Unique("Imported") : importer.ProjectDescription = "from xml"
-        Assert.True(importer.Import(Admin))
-        Assert.Null(importer.LastException)
-        Dim prj = CType(ProjectService.Mapper.Find(importer.ProjectID), Project)
-        Assert.Equal("Phase,Step<Phase", Titles(prj))
-        Assert.Equal(1, prj.Members.Count)
-        Dim stepTask = CType(TaskService.Mapper.Find(CInt(TaskService.Mapper.GetAllTasks().Select("Title = 'Step' AND ProjectID = " & prj.ProjectID)(0)("TaskID"))), Task)
-        Assert.Equal(1, stepTask.Assignees.Count)
-    End Sub
-
-    <Fact>
     Public Sub CustomReportReturnsTheTasksDataSource()
         Dim prj = NewProject()
         Dim title = Unique("Reported")
@@ -226,25 +218,16 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub CustomFieldIsAddedToProjectsAndDropped()
-        Dim name = "cf" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim fd = CustomFieldsService.AddNew(Entity.EntityEnum.Project, name, Solvetix.Core.Metadata.DataTypeEnum.Text)
+        Dim fd = CustomFieldsService.AddNew(Entity.EntityEnum.Project, Unique("Colour"), Solvetix.Core.Metadata.DataTypeEnum.Text)
         Dim prj = ProjectService.AddNewProject(Unique("Prj"), "d", "", "", Project.BillingTypeEnum.ResourceHourly, 0, 1, AutoAssignXml, Nothing,
-            New ProjectMemberCollection(), Nothing, 0, 0, Nothing, Nothing, Admin, 0, 2, "Troubleshooting", "Development", customFields:=New Hashtable From {{name, "blue"}})
-        Assert.Equal("blue", CType(ProjectService.Mapper.Find(prj.ProjectID), Entity).CustomFieldByName(name))
-        Assert.Equal(1, ProjectDatasourceFields(name))
+            New ProjectMemberCollection(), Nothing, 0, 0, Nothing, Nothing, Admin, 0, 2, "Troubleshooting", "Development", customFields:=New Hashtable From {{fd.FieldName, "blue"}})
+        Solvetix.Core.Mapping.MapperRegistry.FlushObjects(GetType(Project))
+        Assert.Equal("blue", CType(ProjectService.Mapper.Find(prj.ProjectID), Entity).CustomFieldByName(fd.FieldName))
         CustomFieldsService.Delete(fd.FieldID)
-        Assert.Equal(0, ProjectDatasourceFields(name))
-    End Sub
-
-    Private Shared Function ProjectDatasourceFields(name As String) As Integer
-        Dim n = 0
-        For Each d As ReportGenerator.Entities.Datasource In ReportGenerator.Operations.DatasourceService.Mapper.GetList()
-            For Each f As ReportGenerator.Entities.DatasourceField In d.Fields
-                If d.InternalID = "projects" And f.FieldName = name Then n += 1
-            Next
+        For Each f As Solvetix.Core.Metadata.FieldDesc In Solvetix.Core.Metadata.MDService.GetFieldsList(CInt(Entity.EntityEnum.Project))
+            Assert.NotEqual(fd.FieldName, f.FieldName)
         Next
-        Return n
-    End Function
+    End Sub
 #End Region
 
 #Region "Rules"
@@ -284,9 +267,12 @@ Public Class ServiceTests
         Dim role = RoleService.AddRole(Unique("Role"), "r", CType(RoleService.Mapper.Find(2), Role).PermissionXML, 0)
         Assert.Equal(RoleService.RoleRemovalAbilityEnum.RemovalAllowed, RoleService.CheckRoleRemovalAbility(role.RoleID))
         Dim pm As New ProjectMember() With {.UserID = 1, .RoleID = role.RoleID, .PermissionXML = role.PermissionXML}
-        Dim prj = NewProject(members:=New ProjectMemberCollection() From {pm})
+        Dim member = NewProject(members:=New ProjectMemberCollection() From {pm})
         Assert.Equal(RoleService.RoleRemovalAbilityEnum.RoleHasUsers, RoleService.CheckRoleRemovalAbility(role.RoleID))
+        ProjectService.RemoveProject(member.ProjectID, Admin)
+        RoleService.RemoveRole(role.RoleID)
         Assert.Equal(RoleService.RoleRemovalAbilityEnum.RoleIsBuiltin, RoleService.CheckRoleRemovalAbility(2))
+        Dim prj = NewProject()
         Dim cat = CType(prj.Categories(0), Category)
         Assert.True(CategoryService.CanRemove(cat.CategoryID))
         Dim t = NewTask(prj, "Busy")

@@ -141,7 +141,7 @@ Namespace MySQLStorage
         Private Sub ExecuteText() Handles MyBase.OnExecute
             Dim commandText As String = Params(0)
 
-            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(commandText, Params(1))))
+            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(commandText, CType(Params(1), Object()))))
         End Sub
     End Class
 End Namespace
