@@ -9,8 +9,9 @@ using ZalteRex.Licensing;
 
 namespace CsTests
 {
-    // The installer keeps its settings in static fields, so these tests run one after another; the
-    // installs run in their own AppDomain, as they set Solvetix.Core.Configuration process-wide.
+    // The installer keeps its settings in static fields, so these tests run one after another (and not
+    // beside the wizard's); the installs that set Solvetix.Core.Configuration run in their own AppDomain.
+    [Collection("Installer statics")]
     public class InstallerTests
     {
         // The runner shadow-copies assemblies; the installer looks for the package beside its own.
@@ -20,19 +21,15 @@ namespace CsTests
         static readonly string Repo = Path.GetFullPath(Path.Combine(Bin, "..", "..", "..", "..", ".."));
         static readonly string Conn = "server=127.0.0.1,14330;Trusted_Connection=false;database={0};uid=sa;pwd=x;";
 
-        static string Isolated(CrossAppDomainDelegate body, string root, string conn, string configFile = null)
+        static string Isolated(CrossAppDomainDelegate body, string root, string conn)
         {
             var setup = AppDomain.CurrentDomain.SetupInformation;
-            if (configFile != null) setup.ConfigurationFile = configFile;
             setup.ShadowCopyFiles = "false";
             var d = AppDomain.CreateDomain("inst" + Guid.NewGuid().ToString("N"), null, setup);
             try
             {
                 d.SetData("root", root);
                 d.SetData("conn", conn);
-                // The web application's root for HttpRuntime, as its host sets it.
-                d.SetData(".appPath", root + Path.DirectorySeparatorChar);
-                d.SetData(".appVPath", "/");
                 d.DoCallBack(body);
                 return (string)d.GetData("result");
             }
@@ -87,6 +84,8 @@ namespace CsTests
             SilentHelper.RootDir = (string)AppDomain.CurrentDomain.GetData("root");
             int rc = App.InstallInSilentModeDatabaseOnly(new Dictionary<string, object> {
                 { "DBInstallType", "Clean" }, { "DBConnectionString", (string)AppDomain.CurrentDomain.GetData("conn") } });
+            // The web application's query files, as its ZalteRexConfig section names them.
+            ZalteRex.Common.Configuration.CommandFolder = Path.Combine(Repo, "008_ZalteRexWebGUI", "queries");
             var users = ZalteRex.BusinessLogic.Operations.UserService.Instance;
             AppDomain.CurrentDomain.SetData("result", rc + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("admin"))
                 + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("x")));
@@ -117,10 +116,15 @@ namespace CsTests
 
         static void ReadSections()
         {
-            // The web application reads its sections during a request (WebFileHelper maps paths through it).
+            // The web application reads its sections during a request, whose folder WebFileHelper maps.
+            string root = (string)AppDomain.CurrentDomain.GetData("root");
+            AppDomain.CurrentDomain.SetData(".appPath", root + Path.DirectorySeparatorChar);
+            AppDomain.CurrentDomain.SetData(".appVPath", "/");
             System.Web.HttpContext.Current = new System.Web.HttpContext(new System.Web.Hosting.SimpleWorkerRequest("Default.aspx", "", TextWriter.Null));
-            try { System.Configuration.ConfigurationSettings.GetConfig("SolvetixConfig"); } catch (Exception e) { AppDomain.CurrentDomain.SetData("result", e.ToString()); return; }
-            System.Configuration.ConfigurationSettings.GetConfig("ZalteRexConfig");
+            var doc = new System.Xml.XmlDocument();
+            doc.Load(Path.Combine(root, "web.config"));
+            new Solvetix.Core.SolvetixConfigSectionHanlder().Create(null, null, doc.SelectSingleNode("/configuration/SolvetixConfig"));
+            new ZalteRex.Common.EPConfigSectionHandler().Create(null, null, doc.SelectSingleNode("/configuration/ZalteRexConfig"));
             AppDomain.CurrentDomain.SetData("result", string.Join("|", Solvetix.Core.Configuration.ConnectionString,
                 Solvetix.Core.Configuration.Provider.GetType().Name, ZalteRex.Common.Configuration.UploadMode));
         }
@@ -140,7 +144,7 @@ namespace CsTests
                 Assert.True(File.Exists(Path.Combine(root, "queries", "x.xml")));
                 Assert.False(File.Exists(Path.Combine(root, "EasyLicense.config")));
                 WriteLicence(root);
-                Assert.Equal(conn + "|SQLDataProvider|db", Isolated(ReadSections, root, conn, Path.Combine(root, "web.config")));
+                Assert.Equal(conn + "|SQLDataProvider|db", Isolated(ReadSections, root, null));
             }
             finally { File.Delete(Zip); if (Directory.Exists(root)) Directory.Delete(root, true); }
         }
