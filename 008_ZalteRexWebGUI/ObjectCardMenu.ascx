@@ -6,5 +6,5 @@
 <td id="tdSaveNAdd" runat="server"><sc:MyImageButton id="SaveNAdd" AlternateText="Save and add" runat="server" /></td>
 <td id="tdDelete" runat="server"><sc:MyImageButton id="Delete" AlternateText="Delete" CausesValidation="false" runat="server" /></td>
 <td id="tdCancel" runat="server"><sc:MyImageButton id="Cancel" AlternateText="Cancel" CausesValidation="false" runat="server" /></td>
-<td><asp:HyperLink id="hlPrev" Text="&lt; Previous" runat="server" /> <asp:HyperLink id="hlNext" Text="Next &gt;" runat="server" /></td>
+<td><asp:HyperLink id="hlPrev" Text="Previous" runat="server" /> <asp:HyperLink id="hlNext" Text="Next" runat="server" /></td>
 </tr></table>

@@ -11,7 +11,7 @@ Public Class External
         MyBase.OnClick(e)
         Dim userName As TextBox = CType(NamingContainer.FindControl("userName"), TextBox)
         Dim password As TextBox = CType(NamingContainer.FindControl("password"), TextBox)
-        Dim name As String = New BusinessLogic.Operations.UserService().Authenticate(userName.Text, password.Text)
+        Dim name As String = New BusinessLogic.Operations.UserService().Authenticate(userName.Text, ZalteRex.Web.Security.TTSecurity.Encrypt(password.Text))
         If name <> "" Then FormsAuthentication.RedirectFromLoginPage(name, False)
     End Sub
 End Class

@@ -855,7 +855,7 @@ Public Class ProjectDetails
     ''' project has the name.
     ''' </summary>
     Private Function DoSave() As Boolean
-        Validate()
+        Validate("")
         If Not IsValid Then Return False
         If Not ProjectService.IsProjNameNotExist(ProjectName.Text.Trim, CurrentProject.ProjectID) Then
             ErrorMessage.Text = RM.GetResourceString("err19")

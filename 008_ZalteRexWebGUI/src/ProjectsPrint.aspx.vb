@@ -266,7 +266,7 @@ Public Class ProjectsPrint
     Private Sub TaskEstVsActGridItemDataBound(ByVal sender As Object, ByVal e As DataGridItemEventArgs)
         If e.Item.ItemType = ListItemType.AlternatingItem Or e.Item.ItemType = ListItemType.Item Then
             Dim row As DataRowView = CType(e.Item.DataItem, DataRowView)
-            If Not IsDBNull(row("TimeOnTask")) Then
+            If Not IsDBNull(row("TimeOnTask")) AndAlso Not IsDBNull(row("EstDuration")) Then
                 If row("TimeOnTask") > row("EstDuration") Then
                     e.Item.BackColor = Color.FromArgb(170, 170, 170)
                 End If

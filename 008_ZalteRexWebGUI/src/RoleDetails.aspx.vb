@@ -80,6 +80,7 @@ Partial Public Class RoleDetails
             ' Delete stays enabled only when the removal check returns zero; HasUsers and
             ' IsBuiltin each disable it and show their own notice row below.
             topButtons.ButtonEnabled(ObjectCardMenu.ButtonType.Delete) = (removalAbility = 0)
+            bottomButtons.ButtonEnabled(ObjectCardMenu.ButtonType.Delete) = (removalAbility = 0)
 
             If removalAbility = RoleService.RoleRemovalAbilityEnum.RoleHasUsers Then
                 trCantRemoveHasUsers.Visible = True

@@ -90,9 +90,9 @@ Partial Public Class TEDetails
     Public Overrides Sub Bind()
         MyBase.Bind()
         objectCard.Tables(0).TableName = "TT_EntryLog"
-        objectCard.Tables(1).TableName = "TT_Users"
+        objectCard.Tables(1).TableName = "TT_Projects"
         objectCard.Tables(2).TableName = "TT_Tasks"
-        objectCard.Tables(3).TableName = "TT_Projects"
+        objectCard.Tables(3).TableName = "TT_Users"
 
         entryRec.Merge(objectCard)
         objectCard = entryRec

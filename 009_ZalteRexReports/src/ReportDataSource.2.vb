@@ -337,10 +337,10 @@ Public MustInherit Class ReportDataSourceCommand
 
 		Dim pvals(_params.Count - 1) As Object
 		For i As Integer = 0 To _params.Count - 1
-			pvals(i) = CType(_params(i), RDSParameter).ParamValue
+			pvals(i) = CType(_params.Item(i), RDSParameter).ParamValue
 			' Only Nothing is rejected. DBNull.Value passes through as a value.
 			If pvals(i) Is Nothing Then
-				Throw New ReportsException("Value for parameter '" + CType(_params(i), RDSParameter).ParamName + "' not supplied")
+				Throw New ReportsException("Value for parameter '" + CType(_params.Item(i), RDSParameter).ParamName + "' not supplied")
 			End If
            Next
 

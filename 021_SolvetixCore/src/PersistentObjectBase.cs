@@ -32,7 +32,7 @@ namespace Solvetix.Core
 		/// </summary>
 		public object InvokeMapperMember(MapperBase mapper, string memberName, object[] args)
 		{
-			return mapper.GetType().InvokeMember(memberName, BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, mapper, args);
+			return mapper.GetType().InvokeMember(memberName, BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance | BindingFlags.Static, null, mapper, args);
 		}
 
 		public object InvokeMapperMember(string memberName, object[] args)

@@ -1,7 +1,7 @@
 // Stand-in for Crownwood.Magic.Controls.WizardControl (not served by NuGet): a header with the page's
 // title, the selected page, and Back / Next / Finish / Cancel buttons. Next validates the page's controls
-// and raises NextClick (cancelable) before it moves on; Back raises BackClick; Finish and Cancel raise
-// their events only.
+// and raises NextClick (cancelable) before it moves on; Back moves back; Finish and Cancel raise their
+// events only.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -12,20 +12,19 @@ namespace Crownwood.Magic.Controls
 {
     public class WizardControl : UserControl
     {
-        protected Panel _panelTop = new Panel();
-        protected Panel _panelPage = new Panel();
+        private Panel _panelTop = new Panel();
+        private Panel _panelPage = new Panel();
         protected Panel _panelBottom = new Panel();
-        protected Label _labelTitle = new Label();
-        protected Label _labelSubTitle = new Label();
-        protected Button _buttonBack = new Button();
-        protected Button _buttonNext = new Button();
-        protected Button _buttonFinish = new Button();
+        private Label _labelTitle = new Label();
+        private Label _labelSubTitle = new Label();
+        private Button _buttonBack = new Button();
+        private Button _buttonNext = new Button();
+        private Button _buttonFinish = new Button();
         protected Button _buttonCancel = new Button();
         private readonly List<WizardPage> _pages = new List<WizardPage>();
         private int _selectedIndex = -1;
 
         public event CancelEventHandler NextClick;
-        public event CancelEventHandler BackClick;
         public event EventHandler FinishClick;
         public event EventHandler CancelClick;
         public event EventHandler SelectionChanged;
@@ -55,7 +54,7 @@ namespace Crownwood.Magic.Controls
             _buttonNext.Text = "Next >";
             _buttonFinish.Text = "Finish";
             _buttonCancel.Text = "Cancel";
-            _buttonBack.Click += delegate { OnBackClick(new CancelEventArgs()); };
+            _buttonBack.Click += delegate { SelectedIndex = _selectedIndex - 1; };
             _buttonNext.Click += delegate { OnNextClick(new CancelEventArgs()); };
             _buttonFinish.Click += delegate { if (FinishClick != null) FinishClick(this, EventArgs.Empty); };
             _buttonCancel.Click += delegate { if (CancelClick != null) CancelClick(this, EventArgs.Empty); };
@@ -68,7 +67,6 @@ namespace Crownwood.Magic.Controls
         public Button BackButton { get { return _buttonBack; } }
         public Button NextButton { get { return _buttonNext; } }
         public Button FinishButton { get { return _buttonFinish; } }
-        public Button CancelButton { get { return _buttonCancel; } }
         public WizardPage SelectedPage { get { return _selectedIndex < 0 ? null : _pages[_selectedIndex]; } }
 
         public int SelectedIndex
@@ -100,14 +98,6 @@ namespace Crownwood.Magic.Controls
                 NextClick(this, e);
             if (!e.Cancel)
                 SelectedIndex = _selectedIndex + 1;
-        }
-
-        public virtual void OnBackClick(CancelEventArgs e)
-        {
-            if (BackClick != null)
-                BackClick(this, e);
-            if (!e.Cancel)
-                SelectedIndex = _selectedIndex - 1;
         }
     }
 }

@@ -17,7 +17,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim sDateFr As Date = Params(0)
             Dim sDateTo As Date = Params(1)
             Dim assign As Integer = Params(2)

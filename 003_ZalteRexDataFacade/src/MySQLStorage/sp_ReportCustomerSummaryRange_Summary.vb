@@ -17,7 +17,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim Dset As DataSet
             Dim sql As String = "" & _
             "	SELECT lg.ProjectID AS ProjectID, Sum(Duration) AS TotalDuration, pj.Name AS ProjectName, cust.CompanyName as Customer" & _

@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             ' The Params layout is 0 range flag, 1 ProjectID, 2 UserID, 3 project ID list, 4 start
             ' date, 5 end date.
             Dim Range As Integer = Params(0)

@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim sql As String = "SELECT pj.Name as ProjectTitle, lg.EntryDate, lg.Duration, lg.TaskID as TaskID, ts.Title AS TaskTitle, us.UserID, us.DisplayName AS UserDisplayName,lg.Description AS Descr, lg.Billable AS lgBill " & _
             "FROM TT_EntryLog AS lg " & _
             "INNER Join TT_Users AS us ON us.UserID=lg.UserID " & _

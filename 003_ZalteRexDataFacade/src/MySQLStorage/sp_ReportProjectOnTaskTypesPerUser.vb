@@ -17,7 +17,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim Dset As New DataSet
             Dim resManager = ZalteRex.Common.Configuration.ResourceProvider
             ' A single project ID is wrapped in an array so that IN ? always gets a list.

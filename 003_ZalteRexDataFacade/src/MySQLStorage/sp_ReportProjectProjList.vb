@@ -17,7 +17,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim Dset As DataSet
             Dim sql As String = "SELECT pj.ProjectID, pj.Name as ProjectTitle, pj.EstCompletionDate, pj.EstDuration, st.StatusName as StatusName, cd.CompanyName" & _
             " FROM TT_Projects as pj" & _

@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
 
             Dim sql As String = "SELECT Sum(lg.Duration) AS TotalDuration, lg.UserID, lg.TaskID, pj.Name as ProjectTitle, ts.Title AS TaskTitle, us.DisplayName AS UserDisplayName, cd.CompanyName" & _
             " FROM TT_EntryLog AS lg" & _

@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
 
             Dim sql As String = "SELECT lg.ProjectID as ProjectID, Sum(Duration) AS TotalDuration, pj.Name AS ProjectName" & _
             " FROM TT_EntryLog AS lg" & _

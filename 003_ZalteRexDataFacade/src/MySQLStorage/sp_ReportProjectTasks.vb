@@ -15,7 +15,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             ' Wrapping a single ID lets the Integer() assignment below succeed.
             If Not (Params(0).GetType.IsArray) Then
                 Params(0) = New Integer() {Params(0)}

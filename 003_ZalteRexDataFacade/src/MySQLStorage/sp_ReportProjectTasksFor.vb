@@ -14,7 +14,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             Dim RangeType As Integer = Params(0)
             Dim UserID As Integer = Params(1)
 

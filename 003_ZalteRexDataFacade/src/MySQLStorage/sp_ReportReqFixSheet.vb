@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             ' The Params layout is 0 report type, 1 start date, 2 end date, 3 ProjectID, 4 project
             ' ID list.
             Dim ReportType As Integer = Params(0)

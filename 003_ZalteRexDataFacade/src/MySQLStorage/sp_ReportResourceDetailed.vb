@@ -16,7 +16,7 @@ Namespace MySQLStorage
         End Sub
 
         Private Sub GetReport()
-            Dim sqlCmd As SQLDataCommand
+            Dim sqlCmd As IDbCommand
             ' The Params layout is 0 user, 1 start date, 2 end date, 3 project IDs, 4 compl flag,
             ' 5 current user.
             Dim UserID As Integer = Params(0)

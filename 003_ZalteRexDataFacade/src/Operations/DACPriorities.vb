@@ -79,7 +79,7 @@ Public Class DACPriorities
 	Public Function Insert(ByRef aobjPr As Object) As Boolean
         ' The new number is one above the current maximum. For example, a maximum of 4 gives 5.
         aobjPr.Number = GetMaxNumber() + 1
-        aobjPr.StatusID = storage.ExecuteCommand("sp_AddDefPriority", aobjPr.Number, aobjPr.Name)
+        aobjPr.PriorityID = storage.ExecuteCommand("sp_AddDefPriority", aobjPr.Number, aobjPr.Name)
         Return aobjPr.PriorityID > 0
 	End Function
 

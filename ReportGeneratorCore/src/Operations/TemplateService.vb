@@ -135,9 +135,10 @@ Namespace Operations
 
         ''' <summary>
         ''' The default filters a report can offer for the field: a range only for dates and
-        ''' numbers.
+        ''' numbers; all of them for no field (a grid row rebuilt on postback, its list then comes from view state).
         ''' </summary>
         Public Shared Function GetAllowedDefFilterTypes(ByVal field As TemplateField) As DefaultFilterTypeEnum()
+            If field Is Nothing Then Return New DefaultFilterTypeEnum() {DefaultFilterTypeEnum.None, DefaultFilterTypeEnum.ExactValue, DefaultFilterTypeEnum.Dropdown, DefaultFilterTypeEnum.Range}
             Select Case field.Datatype
                 Case DataTypeEnum.DateTime, DataTypeEnum.Decimal, DataTypeEnum.Integer
                     Return New DefaultFilterTypeEnum() {DefaultFilterTypeEnum.None, DefaultFilterTypeEnum.ExactValue, DefaultFilterTypeEnum.Dropdown, DefaultFilterTypeEnum.Range}

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" Inherits="ZalteRex.Web.GUI.TimeEntryBarChart" AutoEventWireup="false" %>

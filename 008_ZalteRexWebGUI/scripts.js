@@ -1,0 +1,34 @@
+// Client functions the project, task, message and attachment pages call (their code-behinds write the calls).
+var flag = '2';
+function popup(url, name) { var w = window.open(url, name, 'width=720,height=520,resizable=yes,scrollbars=yes'); if (w) w.focus(); }
+function OpenAttachments(id, type) { popup('Attachments.aspx?id=' + id + '&type=' + type, 'attachments'); }
+function OpenMsgBoard(id, type) { popup('MessageBoard.aspx?id=' + id + '&type=' + type, 'msgboard'); }
+function OpenMessages(id) { popup('ProjectMessages.aspx?id=' + id, 'messages'); }
+function btnDuplicate_Click(id) {
+  var n = prompt('Name of the new project:', '');
+  if (n == null || n == '') return false;
+  document.getElementById('projName').value = n;
+  document.getElementById('hProjID').value = id;
+  document.getElementById('doDuplicate').value = 'true';
+  return true;
+}
+function byId(id) { return document.getElementById(id); }
+function PercentCompleteCheck_PD() {
+  var p = byId('tbPercent'); if (p && p.value != '' && (isNaN(p.value) || p.value < 0 || p.value > 100)) p.value = '';
+}
+function PercentCompleteCheck_TDWithMessage(msg) {
+  var p = byId('taskProgress'); if (p && p.value == '100' && !confirm(msg)) p.value = '99';
+}
+function SetPercentCompleted(v) { var p = byId('taskProgress'); if (p) p.value = v; }
+function toggleBillingOptions() {
+  var c = byId('chkBillable'), on = c && c.checked, ids = ['rbtnHourly', 'rbtnFixed', 'Amount'];
+  for (var i = 0; i < ids.length; i++) { var e = byId(ids[i]); if (e) e.disabled = !on; }
+}
+function BillingEnabler() {}
+function PrepareControls() { flag = '0'; }
+function ClearMessage() { var e = byId('ErrLbl'); if (e) e.innerHTML = ''; }
+function checkOthers(id, kind) {}
+function checkProjects(id, own) {}
+function checkOwnProject(id) {}
+function checkTEs(id) {}
+function checkOwnItems(id) {}

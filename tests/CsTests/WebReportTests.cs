@@ -1,0 +1,131 @@
+using System;
+using System.Collections.Generic;
+using System.Data.SqlClient;
+using System.Globalization;
+using System.Net;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace CsTests
+{
+    // Time log and reports over HTTP (issue 10): one hour entry logged in the week view, then seen by the reports.
+    [Collection("Web")]
+    public class WebReportTests : IClassFixture<LicensedWebServer>
+    {
+        readonly LicensedWebServer server;
+        readonly string run = DateTime.Now.Ticks.ToString("x").Substring(5);
+        static readonly string Today = DateTime.Today.ToString("M/d/yyyy", CultureInfo.InvariantCulture);
+        public WebReportTests(LicensedWebServer server) { this.server = server; }
+
+        static object Sql(string sql, params object[] values)
+        {
+            using (var c = new SqlConnection("server=127.0.0.1,14330;Trusted_Connection=false;database=ZalteRexWebTest;uid=sa;pwd=x;Pooling=false"))
+            using (var cmd = new SqlCommand(sql, c))
+            {
+                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                c.Open();
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        // The page's form as a browser posts it, changed by name/value pairs; an image button is clicked as "name.x".
+        static string Click(Browser b, string page, string image, params string[] changes)
+        {
+            var f = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
+            {
+                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
+                if (name == null || name.StartsWith("__") || type == "submit" || type == "image") continue;
+                if ((type == "checkbox" || type == "radio") && !a.Contains("checked")) continue;
+                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
+            }
+            foreach (Match m in Regex.Matches(page, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+            {
+                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
+                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
+            }
+            for (int i = 0; i < changes.Length; i += 2) f[changes[i]] = changes[i + 1];
+            f[image + ".x"] = "1"; f[image + ".y"] = "1";
+            var list = new List<string>();
+            foreach (var kv in f) { list.Add(kv.Key); list.Add(kv.Value); }
+            return b.Submit(b.Location.AbsoluteUri, page, list.ToArray());
+        }
+
+        static string Attr(string a, string name)
+        {
+            Match m = Regex.Match(a, "\\b" + name + "=\"([^\"]*)\"");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
+        }
+
+        static string Link(string page, string target) => WebUtility.HtmlDecode(Regex.Match(page, "(?:href|src)=\"(" + target + "[^\"]*)\"").Groups[1].Value);
+
+        // A project with one task assigned to the administrator (its project manager); then 2.5 hours logged on it
+        // today through the time log's week view. Returns the browser, project name and entry description.
+        (Browser b, string project, string entry) LogTime()
+        {
+            string project = "Rep" + run, entry = "worked " + run;
+            int p = Convert.ToInt32(Sql("INSERT INTO TT_Projects (Name, Status, Priority, PercentCompleted) VALUES (@p0, 1, 1, 0); SELECT @@IDENTITY", project));
+            int c = Convert.ToInt32(Sql("INSERT INTO TT_Categories (ProjectID, Name, Abbreviation, EstDuration) VALUES (@p0, 'Development', 'dev', 0); SELECT @@IDENTITY", p));
+            int t = Convert.ToInt32(Sql("INSERT INTO TT_Tasks (ProjectID, ParentID, Title, Description, CategoryID, Status, Priority, EstDuration, PercentCompleted, TaskType, Billable) " +
+                "VALUES (@p0, 0, @p1, 'd', @p2, 1, 1, 0, 0, 1, 1); SELECT @@IDENTITY", p, "Task " + run, c));
+            Sql("INSERT INTO TT_TaskAssignee (TaskID, UserID) VALUES (@p0, 1)", t);
+            Sql("INSERT INTO TT_ProjectMembers (ProjectID, UserID, RoleID, Security) SELECT @p0, 1, RoleID, Security FROM TT_Roles WHERE RoleID = 2", p);
+            var b = new Browser();
+            string login = b.Get(server.Url + "Default.aspx");
+            b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
+            Click(b, b.Get(server.Url + "UserOptions.aspx"), "buttonApply_User"); // empties the caches of lists and permissions
+
+            string page = b.Get(server.Url + "TimeEntry.aspx");
+            page = Click(b, page, "btnAddEntry", "ProjectList", p.ToString(), "TaskValue", t.ToString(), "DaysPicker_textBoxDate", Today,
+                "Hours", "2.5", "tbPercent", "10", "Description", entry);
+            Assert.Contains(entry, page);
+            return (b, project, entry);
+        }
+
+        [Fact]
+        public void TimeLoggedInTheWeekViewShowsInItsDayViewAndBarChart()
+        {
+            var (b, _, entry) = LogTime();
+            string day = Click(b, b.Get(server.Url + "TimeEntry.aspx"), "btnRefresh", "periodStart_textBoxDate", Today, "periodEnd_textBoxDate", Today);
+            Assert.Contains(entry, day);
+            string next = DateTime.Today.AddDays(1).ToString("M/d/yyyy", CultureInfo.InvariantCulture);
+            Assert.DoesNotContain(entry, Click(b, day, "btnRefresh", "periodStart_textBoxDate", next, "periodEnd_textBoxDate", next));
+            Assert.StartsWith("\uFFFDPNG", b.Get(server.Url + Link(day, "TimeEntryBarChart.aspx")));
+        }
+
+        [Fact]
+        public void SummaryResourcesAndCustomerReportsShowTheHoursAndExportThem()
+        {
+            var (b, project, _) = LogTime();
+            Assert.Matches(project + "</td><td[^>]*>2.50<", b.Get(server.Url + "Reports.aspx"));
+            string res = b.Get(server.Url + "ResourcesRep.aspx");
+            Assert.Contains(project, res);
+            Assert.Contains(project, b.Get(server.Url + Link(res, "ResourcesPrint.aspx[^\"]*export=html")));
+            string cust = b.Get(server.Url + "CustomerRep.aspx");
+            Assert.Contains(project, cust);
+            Assert.Contains(project, b.Get(server.Url + Link(cust, "CustRepPrint.aspx")));
+        }
+
+        [Fact]
+        public void GanttImageIsAPng()
+        {
+            var (b, _, _) = LogTime();
+            Assert.StartsWith("\uFFFDPNG", b.Get(server.Url + "GanttRepImage.aspx?type=1&dFrom=" + Today + "&dTo=" + Today + "&projID=0"));
+        }
+
+        [Fact]
+        public void CustomReportIsCreatedRunAndExported()
+        {
+            var (b, _, entry) = LogTime();
+            string page = Click(b, b.Get(server.Url + "CustomReports.aspx"), "buttonCreateNewReport");
+            string source = Regex.Match(page, "<option value=\"(\\d+)\">Time Entries<").Groups[1].Value;
+            page = Click(b, page, "buttonSelectDataSource", "listBoxDataSource", source);
+            page = Click(b, page, "buttonSaveAndRun_1", "textBoxReportTitle", "Hours " + run, "listBoxDataSource", source);
+            Assert.StartsWith("/CustomReportRun.aspx", b.Location.AbsolutePath);
+            Assert.Contains(entry, page);
+            Assert.Contains(entry, b.Get(server.Url + "CustomReportRun.aspx?export=html"));
+            Assert.Contains("Hours " + run, b.Get(server.Url + "CustomReports.aspx"));
+        }
+    }
+}
