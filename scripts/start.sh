@@ -34,7 +34,7 @@ if [ -z "$(mysql -Nse "select 1 from information_schema.tables where table_schem
       { \"DBInstallType\", \"Clean\" },
       { \"DBConnectionString\", \"server=127.0.0.1,${SQLSTANDIN_PORT:-14330};Trusted_Connection=false;database=$db;uid=sa;pwd=x;\" } }));
     } catch (System.Exception e) { print(e.GetBaseException().Message); }" > "$run/install.log" 2>&1 || true
-  cat "$run/install.log"
+  echo "installer: $(tail -1 "$run/install.log")"
   [ -n "$(mysql -Nse "select 1 from $db.TT_Users where UserID = 1")" ] || { echo "database $db was not created"; exit 1; }
 fi
 

@@ -7,13 +7,16 @@ using Xunit;
 
 namespace CsTests
 {
+    // Its own ports, so that it never meets the shutdown of another class's server.
+    public class AdminWebServer : WebServer { public AdminWebServer() : base(18083, true) { } }
+
     // Users, customers, roles, permissions, options, default lists, custom fields and search over HTTP.
     [Collection("Web")]
-    public class WebAdminTests : IClassFixture<LicensedWebServer>
+    public class WebAdminTests : IClassFixture<AdminWebServer>
     {
-        readonly LicensedWebServer server;
+        readonly AdminWebServer server;
         readonly string run = DateTime.Now.Ticks.ToString("x").Substring(6);
-        public WebAdminTests(LicensedWebServer server) { this.server = server; }
+        public WebAdminTests(AdminWebServer server) { this.server = server; }
 
         // The page's form as a browser posts it (inputs, checked boxes, selected options), changed by name/value pairs
         // (a null value leaves the field out); an image button is clicked as "name.x".
@@ -92,7 +95,7 @@ namespace CsTests
             int p = Convert.ToInt32(Sql("INSERT INTO TT_Projects (Name, Status, Priority) VALUES (@p0, 1, 1); SELECT @@IDENTITY", name));
             Sql("INSERT INTO TT_Workflow (OwnerID, EntryDate, ObjectID, UserID, ObjectType, Action) VALUES (1, @p0, @p1, 1, 1, 1)", DateTime.Now, p);
             if (taskTitle == null) return p;
-            int t = Convert.ToInt32(Sql("INSERT INTO TT_Tasks (ProjectID, Title, Description, Status, Priority, TaskType) VALUES (@p0, @p1, @p2, 1, 1, 1); SELECT @@IDENTITY", p, taskTitle, taskDescription));
+            int t = Convert.ToInt32(Sql("INSERT INTO TT_Tasks (ProjectID, ParentID, Title, Description, Status, Priority, TaskType) VALUES (@p0, 0, @p1, @p2, 1, 1, 1); SELECT @@IDENTITY", p, taskTitle, taskDescription));
             Sql("INSERT INTO TT_Workflow (OwnerID, EntryDate, ObjectID, UserID, ObjectType, Action) VALUES (1, @p0, @p1, 1, 3, 1)", DateTime.Now, t);
             return t;
         }

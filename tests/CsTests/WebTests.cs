@@ -63,7 +63,11 @@ namespace CsTests
             foreach (string name in new[] { "fcgi.pid", "nginx.pid" })
             {
                 string pid = Path.Combine("/tmp/zalterex-" + port, name);
-                if (File.Exists(pid)) Process.Start("kill", File.ReadAllText(pid).Trim()).WaitForExit();
+                if (!File.Exists(pid)) continue;
+                string id = File.ReadAllText(pid).Trim();
+                Process.Start("kill", id).WaitForExit();
+                // The next server may take these ports as soon as they are free.
+                for (int i = 0; i < 100 && Directory.Exists("/proc/" + id); i++) System.Threading.Thread.Sleep(100);
             }
             Directory.Delete(root, true);
         }

@@ -15,7 +15,7 @@ namespace CsTests
     public class InstallerStatics { }
 
     // The wizard's forms run on their own STA thread on the X display :99 (Xvfb); message boxes are
-    // closed by a timer and their titles and texts collected.
+    // closed by a timer and their texts collected.
     [Collection("Installer statics")]
     public class WizardTests
     {
@@ -56,26 +56,14 @@ namespace CsTests
             if (error != null) throw new Exception("UI thread " + error + "\n" + string.Join("\n", Messages));
         }
 
-        static T Find<T>(Control root, string name = null) where T : Control
-        {
-            foreach (Control c in root.Controls)
-            {
-                if (c is T && (name == null || c.Name == name || c.Text == name)) return (T)c;
-                var found = Find<T>(c, name);
-                if (found != null) return found;
-            }
-            return null;
-        }
-
         static List<T> All<T>(Control root) where T : Control
         {
-            var list = new List<T>();
-            foreach (Control c in root.Controls)
-            {
-                if (c is T) list.Add((T)c);
-                list.AddRange(All<T>(c));
-            }
-            return list;
+            return root.Controls.Cast<Control>().SelectMany(c => (c is T ? new[] { (T)c } : new T[0]).Concat(All<T>(c))).ToList();
+        }
+
+        static T Find<T>(Control root, string name = null) where T : Control
+        {
+            return All<T>(root).FirstOrDefault(c => name == null || c.Name == name || c.Text == name);
         }
 
         static object Sel(string name)
