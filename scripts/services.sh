@@ -14,3 +14,5 @@ if ! open "$port"; then
 fi
 open "$port" || { cat /tmp/sqlstandin.log; exit 1; }
 bash scripts/mail.sh
+# A display for the installer's Windows Forms tests.
+[ -e /tmp/.X11-unix/X99 ] || (nohup Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &)

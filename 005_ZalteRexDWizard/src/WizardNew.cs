@@ -18,7 +18,7 @@ namespace ZalteRex.DWizard
 		private readonly MyWizardControl wizard = new MyWizardControl();
 		private readonly MSDEControl msdeControl = new MSDEControl();
 		private readonly TextBox installDir = new TextBox(), dbName = new TextBox(), dbUser = new TextBox(), dbPassword = new TextBox();
-		private readonly Label status = new Label();
+		private readonly Label status = new Label(), summary = new Label();
 		private readonly ProgressBar progress = new ProgressBar();
 		private readonly SqlServerOptions options;
 
@@ -40,13 +40,14 @@ namespace ZalteRex.DWizard
 			AddPage("Attachments", "Where attachments are stored", new AttachControl());
 			status.Dock = DockStyle.Top;
 			progress.Dock = DockStyle.Top;
-			AddPage("Install", "Click Finish to install", progress, status);
+			summary.Dock = DockStyle.Fill;
+			AddPage("Install", "Click Finish to install", summary, progress, status);
 
 			// MSDEControl leaves Next disabled once its list is loaded.
 			msdeControl.Load += delegate { EnableForwardNavigation(true); };
 			wizard.Dock = DockStyle.Fill;
 			wizard.NextClick += wizard_NextClick;
-			wizard.SelectionChanged += delegate { wizard.FinishButton.Enabled = wizard.SelectedIndex == wizard.WizardPages.Count - 1; };
+			wizard.SelectionChanged += wizard_SelectionChanged;
 			wizard.FinishClick += wizard_FinishClick;
 			wizard.CancelClick += delegate { App.AppClosing = true; Close(); };
 			Controls.Add(wizard);
@@ -117,6 +118,13 @@ namespace ZalteRex.DWizard
 				if (e.Cancel)
 					MessageBox.Show("You must specify the database name", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
 			}
+		}
+
+		private void wizard_SelectionChanged(object sender, EventArgs e)
+		{
+			wizard.FinishButton.Enabled = wizard.SelectedIndex == wizard.WizardPages.Count - 1;
+			if (wizard.FinishButton.Enabled)
+				summary.Text = Selection.GetSelectionReport();
 		}
 
 		private void wizard_FinishClick(object sender, EventArgs e)

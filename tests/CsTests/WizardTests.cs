@@ -134,7 +134,7 @@ namespace CsTests
                     Click(w, "Next >");
                     Messages.Clear();
                     var progress = Find<ProgressBar>(w);
-                    var label = progress.Parent.Controls.OfType<Label>().Single();
+                    var label = progress.Parent.Controls.OfType<Label>().Last();
                     Click(w, "Finish");
                     status = label.Text; step = progress.Value;
                 });
