@@ -11,7 +11,7 @@ open() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 mkdir -p $root/smtp/{tmp,new,cur} $root/pop3/bugs/Maildir/{tmp,new,cur}
 chown -R mail:mail $root/pop3
 if ! open "$port"; then
-  nohup /usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$port" -c aiosmtpd.handlers.Mailbox $root/smtp > $root/smtpd.log 2>&1 &
+  setsid nohup /usr/bin/python3 -m aiosmtpd -n -l "127.0.0.1:$port" -c aiosmtpd.handlers.Mailbox $root/smtp > $root/smtpd.log 2>&1 &
 fi
 open 1110 || dovecot -c "$PWD/scripts/dovecot.conf"
 for i in $(seq 30); do open "$port" && open 1110 && break; sleep 1; done

@@ -9,10 +9,10 @@ install -m 644 stubs/SqlServerStandIn/mariadb.cnf /etc/mysql/mariadb.conf.d/90-s
 if [ "$(mysql -Nse 'select @@lower_case_table_names' 2>/dev/null)" != 1 ]; then service mariadb restart >/dev/null; fi
 if ! open "$port"; then
   dotnet build -c Release stubs/SqlServerStandIn -o /tmp/sqlstandin >/dev/null
-  SQLSTANDIN_PORT=$port nohup dotnet /tmp/sqlstandin/SqlServerStandIn.dll > /tmp/sqlstandin.log 2>&1 &
+  SQLSTANDIN_PORT=$port setsid nohup dotnet /tmp/sqlstandin/SqlServerStandIn.dll > /tmp/sqlstandin.log 2>&1 &
   for i in $(seq 60); do open "$port" && break; sleep 1; done
 fi
 open "$port" || { cat /tmp/sqlstandin.log; exit 1; }
 bash scripts/mail.sh
 # A display for the installer's Windows Forms tests.
-[ -e /tmp/.X11-unix/X99 ] || (nohup Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &)
+[ -e /tmp/.X11-unix/X99 ] || (setsid nohup Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &)
