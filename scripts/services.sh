@@ -15,4 +15,4 @@ fi
 open "$port" || { cat /tmp/sqlstandin.log; exit 1; }
 bash scripts/mail.sh
 # A display for the installer's Windows Forms tests.
-[ -e /tmp/.X11-unix/X99 ] || (setsid nohup Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &)
+kill -0 $(cat /tmp/.X99-lock 2>/dev/null) 2>/dev/null || (setsid nohup Xvfb :99 -screen 0 1024x768x24 >/dev/null 2>&1 &)

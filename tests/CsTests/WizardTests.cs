@@ -23,11 +23,17 @@ namespace CsTests
 
         static WizardTests()
         {
-            if (Environment.GetEnvironmentVariable("DISPLAY") == null)
+            if ((Environment.GetEnvironmentVariable("DISPLAY") ?? ":99") == ":99")
             {
-                if (!File.Exists("/tmp/.X11-unix/X99"))
+                // A killed Xvfb leaves its socket and lock file behind: :99 is up while the lock's process lives;
+                // a new Xvfb takes over the stale lock and makes the socket anew.
+                string sock = "/tmp/.X11-unix/X99";
+                DateTime started = DateTime.UtcNow.AddSeconds(-1);
+                if (!File.Exists("/tmp/.X99-lock") || !Directory.Exists("/proc/" + File.ReadAllText("/tmp/.X99-lock").Trim()))
+                {
                     Process.Start("Xvfb", ":99 -screen 0 1024x768x24");
-                for (int i = 0; i < 50 && !File.Exists("/tmp/.X11-unix/X99"); i++) Thread.Sleep(100);
+                    while (File.GetLastWriteTimeUtc(sock) < started && DateTime.UtcNow < started.AddSeconds(6)) Thread.Sleep(100);
+                }
                 Environment.SetEnvironmentVariable("DISPLAY", ":99");
             }
         }
