@@ -19,16 +19,12 @@ function PercentCompleteCheck_PD() {
 function PercentCompleteCheck_TDWithMessage(msg) {
   var p = byId('taskProgress'); if (p && p.value == '100' && !confirm(msg)) p.value = '99';
 }
-function SetPercentCompleted(v) { var p = byId('taskProgress'); if (p) p.value = v; }
 function toggleBillingOptions() {
   var c = byId('chkBillable'), on = c && c.checked, ids = ['rbtnHourly', 'rbtnFixed', 'Amount'];
-  for (var i = 0; i < ids.length; i++) { var e = byId(ids[i]); if (e) e.disabled = !on; }
+  for (var i = 0; i < ids.length; i++) { var e = byId(ids[i]); if (e) e.style.opacity = on ? 1 : 0.4; }
 }
-function BillingEnabler() {}
+function BillingEnabler(n) {
+  var h = byId('projectBilling_spanHourly'), f = byId('projectBilling_spanFixed');
+  if (h) h.disabled = n != 2; if (f) f.disabled = n != 3;
+}
 function PrepareControls() { flag = '0'; }
-function ClearMessage() { var e = byId('ErrLbl'); if (e) e.innerHTML = ''; }
-function checkOthers(id, kind) {}
-function checkProjects(id, own) {}
-function checkOwnProject(id) {}
-function checkTEs(id) {}
-function checkOwnItems(id) {}

@@ -170,7 +170,7 @@ Public MustInherit Class MessageBoardControl
 
 
                     GetMessagesData()
-                    oMsg = CType(_msgbrd(e.Item.ItemIndex), Message)
+                    oMsg = CType(_msgbrd.Item(e.Item.ItemIndex), Message)
 
                     oOldValueCopy = CType(oMsg.Clone(), Message)
 
@@ -198,7 +198,7 @@ Public MustInherit Class MessageBoardControl
 
                 GetMessagesData()
 
-                Dim oMsg As Message = CType(_msgbrd(e.Item.ItemIndex), Message)
+                Dim oMsg As Message = CType(_msgbrd.Item(e.Item.ItemIndex), Message)
 
 
                 Select Case oMsg.ParentObjectType

@@ -478,7 +478,6 @@ Public Class TaskNav2
         ddlProjects.Items.Clear()
         ' Value 0 means all projects; TakeFilterData turns it into projectID with CInt.
         ddlProjects.Items.Add(New ListItem(RM.GetResourceString("all_items"), 0))
-        Projects.Items.Clear()
         Dim dv As DataView = BusinessLogic.Operations.ProjectService.TGRequestList(CurrentUser).DefaultView
         ' Sized to the project count, so zero projects gives an empty array for RequestCategories.
         Dim aProjectIDs(dv.Count - 1) As Integer
@@ -486,7 +485,6 @@ Public Class TaskNav2
         Dim i As Integer
         For i = 0 To dv.Count - 1
             ddlProjects.Items.Add(New ListItem(dv(i)("Title"), dv(i)("ID")))
-            Projects.Items.Add(New ListItem(dv(i)("Title"), dv(i)("ID")))
             aProjectIDs(i) = dv(i)("ID")
         Next
         ' Each list is filled before its stored selection is restored, so the saved value can

@@ -263,6 +263,7 @@ Public MustInherit Class UploadControl
 						.Type = fl.ContentType
 					End With
 					Entities.Attachment.ReadFile(fileAttach.PostedFile.InputStream, at)
+					fileAttach.PostedFile.InputStream.Position = 0
 					fl.ReadFileFromInputStream(fileAttach.PostedFile.InputStream)
 
 					Dim acolAtt As New Entities.AttachmentCollection
@@ -330,7 +331,7 @@ Public MustInherit Class UploadControl
 	End Sub
 
 	''' <summary>
-	''' Saves one attachment record, logs a workflow entry, then raises AttachAdded.
+	''' Saves one attachment record (in db mode the caller has saved it), logs a workflow entry, then raises AttachAdded.
 	''' AttachmentParent must be non-null here.
 	''' </summary>
 	Private Sub UpdateAttachDBInfo(ByVal fl As UploadedFile)
@@ -351,7 +352,7 @@ Public MustInherit Class UploadControl
 			.Type = fl.ContentType
 		End With
 		acolAtt.Add(at)
-		AttachmentService.SaveAttachments(acolAtt, AttachmentParent, CType(UserService.Mapper.Find(TTSecurity.GetUserID()), Entities.User))
+		If Configuration.UploadMode <> "db" Then AttachmentService.SaveAttachments(acolAtt, AttachmentParent, CType(UserService.Mapper.Find(TTSecurity.GetUserID()), Entities.User))
 
            Dim ent As Entities.Entity = AttachmentParent
            WorkflowService.AddWorkflowEntry(ent, Entities.WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_AttachAdded"), TTSecurity.GetUserID(), TTSecurity.GetUserID())

@@ -167,7 +167,7 @@ Public Class StringFormatter
             End If
         Next
 
-        Return String.Join("<br>", arr.ToArray(GetType(String)))
+        Return String.Join("<br>", CType(arr.ToArray(GetType(String)), String()))
     End Function
 
     Private Function IndexOf(ByVal dt As DataTable, ByVal row As DataRow) As Integer

@@ -52,6 +52,9 @@ namespace SqlServerStandIn
                 {
                     int b = i; i++;
                     while (i < n && (char.IsLetterOrDigit(s[i]) || s[i] == '.')) i++;
+                    // "1GROUP BY": T-SQL ends a number where a keyword starts, MariaDB does not
+                    var m = System.Text.RegularExpressions.Regex.Match(s.Substring(b, i - b), @"^[0-9.]+(?=[A-DF-WYZa-df-wyz_][A-Za-z_]+$)");
+                    if (m.Success) { i = b + m.Length; r.Add(new Tok(K.Num, s.Substring(b, i - b), sp) { Pos = b0 }); sp = true; continue; }
                     t = new Tok(K.Num, s.Substring(b, i - b));
                 }
                 else

@@ -1,0 +1,242 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net;
+using System.Text;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace CsTests
+{
+    public class ProjectWebServer : WebServer { public ProjectWebServer() : base(18085, true) { } }
+
+    // Projects, tasks, bugs, requests, messages, attachments, copies and notification rules through the pages.
+    [Collection("Web")]
+    public class WebProjectTests : IClassFixture<ProjectWebServer>
+    {
+        readonly ProjectWebServer server;
+        readonly string run = DateTime.Now.Ticks.ToString("x").Substring(6);
+        readonly Browser b = new Browser();
+        public WebProjectTests(ProjectWebServer server)
+        {
+            this.server = server;
+            string login = b.Get(server.Url + "Authentication.aspx");
+            b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
+        }
+
+        // The page's form as a browser posts it, changed by name/value pairs; an image button is clicked as "name.x".
+        static string[] Form(string page, params string[] changes)
+        {
+            var f = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
+            {
+                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
+                if (name == null || name.StartsWith("__") || type == "submit" || type == "image" || type == "file") continue;
+                if ((type == "checkbox" || type == "radio") && !a.Contains("checked")) continue;
+                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
+            }
+            foreach (Match m in Regex.Matches(page, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+            {
+                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
+                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
+            }
+            for (int i = 0; i < changes.Length; i += 2) f[changes[i]] = changes[i + 1];
+            var list = new List<string>();
+            foreach (var kv in f) { list.Add(kv.Key); list.Add(kv.Value); }
+            return list.ToArray();
+        }
+
+        static string Attr(string a, string name)
+        {
+            Match m = Regex.Match(a, "\\b" + name + "=\"([^\"]*)\"");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
+        }
+
+        string Post(string page, params string[] changes) => b.Submit(b.Location.AbsoluteUri, page, Form(page, changes));
+        string Click(string page, string image, params string[] changes)
+        {
+            var all = new List<string>(changes) { image + ".x", "1", image + ".y", "1" };
+            return Post(page, all.ToArray());
+        }
+
+        int NewProject(string name)
+        {
+            string page = b.Get(server.Url + "ProjectDetails.aspx");
+            page = Click(page, "SaveBtn1", "ProjectName", name);
+            Assert.Contains("ProjectDetails.aspx?id=", b.Location.AbsoluteUri);
+            return int.Parse(b.Location.Query.Substring(4));
+        }
+
+        int NewItem(string type, string title, int projectId)
+        {
+            string page = b.Get(server.Url + "TaskDetails.aspx?pgtype=" + type);
+            page = Post(page, "projectList", projectId.ToString(), "__EVENTTARGET", "projectList");
+            page = Click(page, "topButtons$SaveNClose", "taskTitle", title, "dgAss$ctl01$chkUser", "on");
+            return int.Parse(Regex.Match(b.Get(server.Url + "TaskNav2.aspx?expanded=all"),
+                "TaskDetails.aspx\\?id=(\\d+)\">" + Regex.Escape(title) + "<").Groups[1].Value);
+        }
+
+        [Fact]
+        public void ProjectIsCreatedListedDuplicatedAndDeleted_EmptyAndTakenNamesAreRefused()
+        {
+            int pid = NewProject("0P" + run);
+            string page = b.Get(server.Url + "ProjectList.aspx");
+            string dup = Regex.Match(page.Substring(page.IndexOf(">0P" + run + "</a>")), "name=\"(ProjectsGrid\\$ctl\\d+\\$btnDuplicate)\"").Groups[1].Value;
+            page = Click(page, dup, "doDuplicate", "true", "projName", "0Q" + run, "hProjID", pid.ToString());
+            Assert.Contains(">0Q" + run + "</a>", page);
+            page = Click(b.Get(server.Url + "ProjectDetails.aspx"), "SaveBtn1", "ProjectName", "");
+            Assert.EndsWith("/ProjectDetails.aspx", b.Location.AbsolutePath);
+            Assert.Contains("Enter a project name.", page);
+            page = Click(b.Get(server.Url + "ProjectDetails.aspx"), "SaveBtn1", "ProjectName", "0P" + run);
+            Assert.Equal("", b.Location.Query);
+            Assert.Matches("<span id=\"ErrorMessage\" class=\"err\">[^<]+</span>", page);
+            Click(b.Get(server.Url + "ProjectDetails.aspx?id=" + pid), "DeleteBtn1");
+            Assert.DoesNotContain(">0P" + run + "</a>", b.Get(server.Url + "ProjectList.aspx"));
+        }
+
+        [Fact]
+        public void TaskSubtaskBugAndRequestAreFiledAndListed()
+        {
+            int pid = NewProject("T" + run);
+            int task = NewItem("task", "Task" + run, pid);
+            string page = b.Get(server.Url + "TaskDetails.aspx?subtaskid=-" + task);
+            Click(page, "topButtons$SaveNClose", "taskTitle", "Sub" + run, "dgAss$ctl01$chkUser", "on");
+            Assert.Contains(">Sub" + run + "<", b.Get(server.Url + "TaskNav2.aspx?expanded=all"));
+            NewItem("bug", "Bug" + run, pid);
+            NewItem("request", "Req" + run, pid);
+            Assert.Contains(">Bug" + run + "</a>", b.Get(server.Url + "BugList.aspx"));
+            Assert.Contains(">Req" + run + "</a>", b.Get(server.Url + "RequestList.aspx"));
+            page = Click(b.Get(server.Url + "TaskDetails.aspx?pgtype=task"), "topButtons$SaveNClose", "taskTitle", "");
+            Assert.Contains("Enter a title.", page);
+        }
+
+        [Fact]
+        public void MessageIsPostedAndDeleted()
+        {
+            int task = NewItem("task", "Msg" + run, NewProject("M" + run));
+            string url = server.Url + "MessageBoard.aspx?id=" + task + "&type=1";
+            string page = Click(b.Get(url), "MsgBoard$Post", "MsgBoard$NewMessage", "Hello " + run);
+            Assert.Contains("Hello " + run, page);
+            page = Click(page, "MsgBoard$dgMessages$ctl01$btnDelete");
+            Assert.DoesNotContain("Hello " + run, b.Get(url));
+        }
+
+        [Fact]
+        public void AttachmentIsUploadedDownloadedAndDeleted()
+        {
+            int pid = NewProject("A" + run);
+            string url = server.Url + "Attachments.aspx?id=" + pid + "&type=2";
+            string page = b.Get(url);
+            var form = Hidden(page, Form(page, "Uploader$UploadBtn.x", "1", "Uploader$UploadBtn.y", "1"));
+            page = Upload(url, form, "Uploader$fileAttach", "notes" + run + ".txt", "attached " + run);
+            Assert.Contains(">notes" + run + ".txt</td>", page);
+            string download = Regex.Matches(page, "__doPostBack\\(&#39;(Uploader\\$dgFiles[^&]*)&#39;|__doPostBack\\('(Uploader\\$dgFiles[^']*)'")[1].Value;
+            download = Regex.Match(download, "Uploader\\$dgFiles[^&']*").Value;
+            Assert.Equal("attached " + run, b.Submit(url, page, Form(page, "__EVENTTARGET", download, "__EVENTARGUMENT", "")));
+            page = b.Get(url);
+            Assert.Contains(">notes" + run + ".txt</td>", page);
+            b.Submit(url, page, Form(page, "__EVENTTARGET", download.Replace("ctl01$ctl01", "ctl01$ctl00"), "__EVENTARGUMENT", ""));
+            Assert.DoesNotContain(">notes" + run + ".txt</td>", b.Get(url));
+        }
+
+        [Fact]
+        public void TasksAreCopiedThroughTheCopyLoop()
+        {
+            int pid = NewProject("C" + run);
+            int task = NewItem("task", "Copy" + run, pid);
+            string page = Click(b.Get(server.Url + "TaskNav2.aspx"), "btnCopy", "ids", task + ",", "Projects", pid.ToString());
+            Assert.Contains("TaskDetails.aspx?id=", b.Location.AbsoluteUri);
+            Assert.NotEqual("?id=" + task, b.Location.Query);
+            Click(page, "topButtons$SaveNClose", "dgAss$ctl01$chkUser", "on");
+            Assert.Equal(2, Regex.Matches(b.Get(server.Url + "TaskNav2.aspx?expanded=all"), ">Copy" + run + "<").Count);
+        }
+
+        [Fact]
+        public void NotificationRuleIsAdded()
+        {
+            int pid = NewProject("N" + run);
+            string page = Click(b.Get(server.Url + "NotificationList.aspx?id=" + pid), "buttonCreateNewNotification");
+            Assert.Contains("NotificationDetails.aspx?id=0", b.Location.AbsoluteUri);
+            Assert.Contains("Enter a title.", Click(page, "buttonSave_1", "textBoxTitle", ""));
+            page = Click(b.Get(b.Location.AbsoluteUri), "buttonSave_1", "textBoxTitle", "Rule" + run, "radio", "PM", "checkBoxAddTask", "on");
+            Assert.Contains(">Rule" + run + "</a>", page);
+        }
+
+        [Fact]
+        public void MemberIsAddedAndGetsProjectPermissions()
+        {
+            int pid = NewProject("U" + run);
+            Click(b.Get(server.Url + "UserDetail.aspx"), "topButtons$SaveNClose", "UserName", "u" + run, "DisplayName", "User " + run,
+                "Email", "u" + run + "@example.com", "Password", "pw", "ConfirmPassword", "pw", "Roles", "3");
+            string page = Click(b.Get(server.Url + "ProjectDetails.aspx?id=" + pid), "MembersListBtn");
+            string row = Regex.Match(page, "name=\"(dgProjectUsers\\$ctl\\d+\\$)cbCheckUser\"[^>]*/>(?:(?!<tr).)*?</td><td>User " + run + "</td>", RegexOptions.Singleline).Groups[1].Value;
+            Click(page, "btnSave", row + "cbCheckUser", "on", row + "ddlUserRole", "3");
+            Assert.Contains("<td>User " + run + "</td>", b.Get(server.Url + "ProjectDetails.aspx?id=" + pid));
+            string link = Regex.Match(b.Get(server.Url + "ProjectMembers.aspx?id=" + pid), "href=\"(EditSecurity.aspx\\?type=3[^\"]*)\"").Groups[1].Value;
+            Assert.Contains("name=\"", b.Get(server.Url + WebUtility.HtmlDecode(link)));
+            Assert.Contains("/EditSecurity.aspx", b.Location.AbsolutePath);
+        }
+
+        [Fact]
+        public void CustomFieldOfTheProjectCardIsSaved()
+        {
+            string page = Post(b.Get(server.Url + "CustomFieldsSetup.aspx"), "ddlEntity", "1", "__EVENTTARGET", "ddlEntity");
+            Click(page, "btnFieldAdd", "tbName", "F" + run, "ddlType", "1");
+            string url = server.Url + "ProjectDetails.aspx?id=" + NewProject("F" + run);
+            page = b.Get(url);
+            string row = Regex.Match(page.Substring(page.IndexOf(">F" + run + "<")), "name=\"(custFields\\$dgFields\\$ctl\\d+\\$textBoxString)\"").Groups[1].Value;
+            Click(page, "SaveBtn1", row, "value " + run);
+            Assert.Contains("value=\"value " + run + "\"", b.Get(url));
+        }
+
+        [Fact]
+        public void TasksAreImportedFromCsv()
+        {
+            int pid = NewProject("I" + run);
+            string url = server.Url + "TaskImportCsv.aspx";
+            string page = b.Get(url);
+            page = Upload(url, Hidden(page, Form(page, "submitCSV.x", "1", "submitCSV.y", "1", "cbSkipFirstLine", "on")), "AttachedCSV", "t.csv", "Name;Description\nCsv" + run + ";From the file\n");
+            Click(page, "acceptCollumns", "ddlProjects", pid.ToString(), "dgCollumns$ctl01$ddlCollumn", "0", "dgCollumns$ctl02$ddlCollumn", "1");
+            Assert.Contains("TaskDetails.aspx?id=", b.Location.AbsoluteUri);
+            Assert.Contains(">Csv" + run + "<", b.Get(server.Url + "TaskNav2.aspx?expanded=all"));
+        }
+
+        [Fact]
+        public void ProjectIsImportedFromAProjectFile()
+        {
+            string xml = "<Project><Title>X" + run + "</Title><Subject>From a file</Subject><Tasks><Task><UID>1</UID><Name>Design" + run +
+                "</Name><OutlineNumber>1</OutlineNumber><OutlineLevel>1</OutlineLevel><Duration>PT16H0M0S</Duration></Task></Tasks>" +
+                "<Resources><Resource><UID>1</UID><Name>Ann</Name></Resource></Resources><Assignments><Assignment><TaskUID>1</TaskUID><ResourceUID>1</ResourceUID></Assignment></Assignments></Project>";
+            string url = server.Url + "ProjectImportFile.aspx";
+            string page = b.Get(url);
+            page = Upload(url, Hidden(page, Form(page, "submitXML.x", "1", "submitXML.y", "1")), "AttachedXML", "p.xml", xml);
+            Assert.Contains(">Ann</td>", page);
+            b.Submit(url, page, Form(page, "acceptUsers.x", "1", "acceptUsers.y", "1"));
+            Assert.Contains("ProjectDetails.aspx?id=", b.Location.AbsoluteUri);
+            Assert.Contains(">Design" + run + "<", b.Get(server.Url + "TaskNav2.aspx?expanded=all"));
+        }
+
+        static List<string> Hidden(string page, string[] form)
+        {
+            var list = new List<string>(form);
+            foreach (Match m in Regex.Matches(page, "name=\"(__VIEWSTATE|__EVENTVALIDATION)\" id=\"\\w+\" value=\"([^\"]*)\""))
+            { list.Add(m.Groups[1].Value); list.Add(WebUtility.HtmlDecode(m.Groups[2].Value)); }
+            return list;
+        }
+
+        string Upload(string url, List<string> fields, string fileField, string fileName, string content)
+        {
+            var cookies = (CookieContainer)typeof(Browser).GetField("cookies", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(b);
+            string boundary = "----zx" + run, body = "";
+            for (int i = 0; i < fields.Count; i += 2)
+                body += "--" + boundary + "\r\nContent-Disposition: form-data; name=\"" + fields[i] + "\"\r\n\r\n" + fields[i + 1] + "\r\n";
+            body += "--" + boundary + "\r\nContent-Disposition: form-data; name=\"" + fileField + "\"; filename=\"" + fileName + "\"\r\nContent-Type: text/plain\r\n\r\n" + content + "\r\n--" + boundary + "--\r\n";
+            var rq = (HttpWebRequest)WebRequest.Create(url);
+            rq.CookieContainer = cookies; rq.Method = "POST"; rq.ContentType = "multipart/form-data; boundary=" + boundary;
+            byte[] data = Encoding.UTF8.GetBytes(body);
+            using (var s = rq.GetRequestStream()) s.Write(data, 0, data.Length);
+            using (var r = new StreamReader(rq.GetResponse().GetResponseStream())) return r.ReadToEnd();
+        }
+    }
+}
