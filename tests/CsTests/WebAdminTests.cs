@@ -12,11 +12,14 @@ namespace CsTests
 
     // Users, customers, roles, permissions, options, default lists, custom fields and search over HTTP.
     [Collection("Web")]
-    public class WebAdminTests : IClassFixture<AdminWebServer>
+    public class WebAdminTests : IClassFixture<AdminWebServer>, IDisposable
     {
         readonly AdminWebServer server;
         readonly string run = DateTime.Now.Ticks.ToString("x").Substring(6);
         public WebAdminTests(AdminWebServer server) { this.server = server; }
+
+        // The trial licence lists 5 users and 5 customers at most, so each test removes the users it added.
+        public void Dispose() { Sql("DELETE FROM TT_Users WHERE UserName LIKE @p0", "%" + run); }
 
         // The page's form as a browser posts it (inputs, checked boxes, selected options), changed by name/value pairs
         // (a null value leaves the field out); an image button is clicked as "name.x".
