@@ -20,8 +20,17 @@ namespace CsTests
         public string Url => "http://127.0.0.1:" + port + "/";
         public string Root => root;
 
+        // The test database is made anew once a run, by the first server's start.
+        static bool fresh;
+
         protected WebServer(int port, bool licence)
         {
+            if (!fresh)
+            {
+                using (var c = new System.Data.SqlClient.SqlConnection("server=127.0.0.1,14330;Trusted_Connection=false;database=master;uid=sa;pwd=x;Pooling=false"))
+                { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS ZalteRexWebTest", c).ExecuteNonQuery(); }
+                fresh = true;
+            }
             this.port = port;
             string src = Path.Combine(Repo, "008_ZalteRexWebGUI");
             foreach (string f in Directory.GetFiles(src, "*", SearchOption.AllDirectories))
