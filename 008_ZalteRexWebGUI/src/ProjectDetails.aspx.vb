@@ -1030,7 +1030,7 @@ Public Class ProjectDetails
         Response.Redirect("StatusManager.aspx?id=" & CurrentProject.ProjectID)
     End Sub
 
-    Private Sub AddButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs)
+    Private Sub AddButton_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles AddButton.Click
 
         If Not PermissionService.CanCreateRight(CurrentUser, ObjectTypeEnum.Project) Then
             Response.Redirect("AccessDenied.aspx?Index=-1", True)
