@@ -560,11 +560,12 @@ namespace ZalteRex.DWizard
 			{
 				if (SilentHelper.SilentMode)
 				{
-					// In silent mode the web and database parts run concurrently, so neither part
-					// may depend on state the other sets in Selection during the run.
+					// The database part runs after the web part: it loads the unpacked bin\ and the
+					// machine key that the web part sets.
+					Task web = Task.Factory.StartNew(() => InstallWebApp());
 					Task[] installParts = { 
-						Task.Factory.StartNew(() => InstallWebApp()),
-						Task.Factory.StartNew(() => InstallDatabase())
+						web,
+						web.ContinueWith(t => InstallDatabase(), TaskContinuationOptions.OnlyOnRanToCompletion)
 					};
 
 					try

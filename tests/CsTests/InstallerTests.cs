@@ -149,6 +149,45 @@ namespace CsTests
             finally { File.Delete(Zip); if (Directory.Exists(root)) Directory.Delete(root, true); }
         }
 
+        static void InstallAll()
+        {
+            AppDomain.CurrentDomain.SetData("result", App.InstallInSilentMode(new Dictionary<string, object> {
+                { "DBInstallType", "Clean" }, { "RootDir", AppDomain.CurrentDomain.GetData("root") }, { "Alias", "ep" },
+                { "AppRoot", "http://127.0.0.1:18087/" }, { "TrialLicense", false }, { "DBConnectionString", AppDomain.CurrentDomain.GetData("conn") },
+                { "AttachmentSaveMode", RenmeVio.ZalteRex.Service.Enums.AttachmentSaveModeID.Database } }).ToString());
+        }
+
+        [Fact]
+        public void WholeInstallServesTheLoginPage()
+        {
+            string db = "ep_full_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            string root = Path.Combine(Path.GetTempPath(), "ep_full_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(root);
+            WriteLicence(root);
+            // The package the installer's build makes from the web root.
+            File.Copy(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
+            try
+            {
+                Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db)));
+                var psi = new System.Diagnostics.ProcessStartInfo("bash", Path.Combine(Repo, "scripts", "start.sh")) { UseShellExecute = false, RedirectStandardOutput = true };
+                string[] env = { "WEBROOT", root, "WEBPORT", "18087", "FCGIPORT", "19087", "DBNAME", db, "NOBUILD", "1" };
+                for (int i = 0; i < env.Length; i += 2) psi.EnvironmentVariables[env[i]] = env[i + 1];
+                using (var p = System.Diagnostics.Process.Start(psi)) { p.StandardOutput.ReadToEnd(); p.WaitForExit(); Assert.Equal(0, p.ExitCode); }
+                string page = new Browser().Get("http://127.0.0.1:18087/Authentication.aspx");
+                Assert.Contains("name=\"userName\"", page);
+                Assert.Contains("name=\"password\"", page);
+            }
+            finally
+            {
+                foreach (string name in new[] { "/tmp/zalterex-18087/fcgi.pid", "/tmp/zalterex-18087/nginx.pid" })
+                    if (File.Exists(name)) System.Diagnostics.Process.Start("kill", File.ReadAllText(name).Trim()).WaitForExit();
+                File.Delete(IsolatedZip);
+                Directory.Delete(root, true);
+                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, "master") + "Pooling=false"))
+                { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS [" + db + "]", c).ExecuteNonQuery(); }
+            }
+        }
+
         class StringSource : IStaticDataSource
         {
             readonly string text;
