@@ -28,7 +28,7 @@ namespace ZalteRex.DWizard.Database
 		}
 
 		/// <summary>
-		/// Moves every time entry to today, keeping its time of day, as PerformDemo does, so demo
+		/// Moves every time entry to today, keeping its time of day, so demo
 		/// data looks current.
 		/// </summary>
 		public void RefreshDemoData(SqlServerOptions options)
@@ -37,8 +37,15 @@ namespace ZalteRex.DWizard.Database
 			initSolvetix();
 			MapperBase m = MapperRegistry.GetMapper("ZalteRex.BusinessLogic.Entities.TimeEntry");
 			DataTable teData = m.RequestFullList();
-			foreach (DataRow dr in teData.Rows)
-				dr["EntryDate"] = ((DateTime)dr["EntryDate"]).AddDays((DateTime.Today - (DateTime)dr["EntryDate"]).Days);
+			foreach( DataRow dr in teData.Rows)
+			{
+				dr.BeginEdit();
+				DateTime dt = (DateTime)dr["EntryDate"];
+				TimeSpan ts = DateTime.Today - dt;
+				dt = dt.AddDays(ts.Days);
+				dr["EntryDate"] = dt;
+				dr.EndEdit();
+			}
 			m.UpdateList(teData.GetChanges());
 		}
 

@@ -119,18 +119,7 @@ namespace ZalteRex.DWizard.Database
 				provider.ExecuteNonQuery(provider.GetGenericCommand("UPDATE TT_Users SET Password = ?", new object[] { ZalteRex.Web.Security.TTSecurity.Encrypt(Selection.DemoPassword)}));
 
 				//==========SHIFT Time Entry dates to current
-				MapperBase m = MapperRegistry.GetMapper("ZalteRex.BusinessLogic.Entities.TimeEntry");
-				DataTable teData = m.RequestFullList();
-				foreach( DataRow dr in teData.Rows)
-				{
-					dr.BeginEdit();
-					DateTime dt = (DateTime)dr["EntryDate"];
-					TimeSpan ts = DateTime.Today - dt;
-					dt = dt.AddDays(ts.Days);
-					dr["EntryDate"] = dt;
-					dr.EndEdit();
-				}
-				m.UpdateList(teData.GetChanges());
+				RefreshDemoData(opt);
 
 
 				UpdateNotifSettings();
