@@ -28,16 +28,24 @@ if [ -z "$(mysql -Nse "select 1 from information_schema.tables where table_schem
   echo "Creating database $db through the installer's silent database install"
   # The install ends by writing the mail settings through the web application's data provider, which checks the
   # web root's licence: without one it stops there, after the schema and the default data are in place.
-  MONO_PATH=/tmp/zalterex-installer MONO_IOMAP=all csharp -r:/tmp/zalterex-installer/ZalteRex.DWizard.exe -e "
+  # Run from the run folder: the installer writes its resources (CreateDB.sql, ConfigTransform.xslt) where it runs.
+  (cd "$run" && MONO_PATH=/tmp/zalterex-installer MONO_IOMAP=all csharp -r:/tmp/zalterex-installer/ZalteRex.DWizard.exe -e "
     ZalteRex.DWizard.Helpers.SilentHelper.RootDir = \"$root\";
+    // The notification settings it writes to TT_Options (a database-only install takes none from its dictionary):
+    // the SMTP server of scripts/mail.sh, without authentication.
+    ZalteRex.DWizard.Helpers.SilentHelper.NotifServer = \"127.0.0.1\"; ZalteRex.DWizard.Helpers.SilentHelper.NotifUser = \"\";
+    ZalteRex.DWizard.Helpers.SilentHelper.NotifFromName = \"Administrator\";
+    ZalteRex.DWizard.Helpers.SilentHelper.NotifFromEMail = \"admin@localhost\";
     try { print(ZalteRex.DWizard.App.InstallInSilentModeDatabaseOnly(new System.Collections.Generic.Dictionary<string, object> {
       { \"DBInstallType\", \"Clean\" },
       { \"DBConnectionString\", \"server=127.0.0.1,${SQLSTANDIN_PORT:-14330};Trusted_Connection=false;database=$db;uid=sa;pwd=x;\" } }));
-    } catch (System.Exception e) { print(e.GetBaseException().Message); }" > "$run/install.log" 2>&1 || true
+    } catch (System.Exception e) { print(e.GetBaseException().Message); }") > "$run/install.log" 2>&1 || true
   echo "installer: $(tail -1 "$run/install.log")"
   [ -n "$(mysql -Nse "select 1 from $db.TT_Users where UserID = 1")" ] || { echo "database $db was not created"; exit 1; }
 fi
 
+# The attachments folder of web.config's Uploading element (folder mode).
+mkdir -p "$root/attachments"
 if ! open "$fcgiport"; then
   MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$root" /socket=tcp:127.0.0.1:"$fcgiport" \
     > "$run/fcgi.log" 2>&1 & echo $! > "$run/fcgi.pid"

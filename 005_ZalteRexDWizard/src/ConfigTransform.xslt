@@ -73,7 +73,7 @@
     </configuration>
   </xsl:template>
 
-  <xsl:template match="system.web">
+  <xsl:template match="/configuration/system.web">
     <xsl:copy>
       <xsl:apply-templates select="@*|node()"/>
       <xsl:if test="$passwordHashKey != '' and not(machineKey)">

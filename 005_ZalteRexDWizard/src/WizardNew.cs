@@ -1,23 +1,27 @@
 using System;
 using System.ComponentModel;
 using System.Drawing;
+using System.Linq;
 using System.Windows.Forms;
 using Crownwood.Magic.Controls;
 using ZalteRex.DWizard.Controls;
 using ZalteRex.DWizard.Database;
+using ZalteRex.DWizard.Helpers;
 using ZalteRex.DWizard.Helpers.Database;
 
 namespace ZalteRex.DWizard
 {
 	/// <summary>
-	/// The installer's wizard: install folder, database server, database, notifications and
-	/// attachments; Finish runs Installer.Install and shows its progress on the last page.
+	/// The installer's wizard: install folder, database server, database, IIS web site and virtual
+	/// folder, notifications and attachments; Finish runs Installer.Install and shows its progress on the last page.
 	/// </summary>
 	public class WizardNew : Form
 	{
+		private const string MSG_VDIR_NOT_CREATED = "You must specify virtual folder for ZalteRex .NET before continuing";
 		private readonly MyWizardControl wizard = new MyWizardControl();
 		private readonly MSDEControl msdeControl = new MSDEControl();
-		private readonly TextBox installDir = new TextBox(), dbName = new TextBox(), dbUser = new TextBox(), dbPassword = new TextBox();
+		private readonly TextBox installDir = new TextBox(), dbName = new TextBox(), dbUser = new TextBox(), dbPassword = new TextBox(), vdirName = new TextBox();
+		private readonly ComboBox webSite = new ComboBox { DropDownStyle = ComboBoxStyle.DropDownList };
 		private readonly Label status = new Label(), summary = new Label();
 		private readonly ProgressBar progress = new ProgressBar();
 		private readonly SqlServerOptions options;
@@ -36,6 +40,8 @@ namespace ZalteRex.DWizard
 			AddPage("Install folder", "Folder the web application is installed to", Fields("Install folder", installDir));
 			AddPage("Database server", "SQL Server to install the database on", msdeControl);
 			AddPage("Database", "Name of the new database and the SQL Server login", Fields("Database name", dbName, "User name", dbUser, "Password", dbPassword));
+			AddPage("Internet Information Services Setup", "Web site and virtual folder the web application is configured in", Fields("Web site", webSite, "Virtual folder", vdirName));
+			webSite.SelectedIndexChanged += delegate { Selection.ParentVirtualFolder = IISHelper.GetRootVDir((WebSiteInfo)webSite.SelectedItem); };
 			AddPage("Notifications", "E-mail notification settings", new NotifControl());
 			AddPage("Attachments", "Where attachments are stored", new AttachControl());
 			status.Dock = DockStyle.Top;
@@ -118,10 +124,30 @@ namespace ZalteRex.DWizard
 				if (e.Cancel)
 					MessageBox.Show("You must specify the database name", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
 			}
+			else if (wizard.SelectedIndex == 3)
+			{
+				// Both a web site (its root folder is the parent) and a non-empty name are required.
+				Selection.VirtualFolderName = vdirName.Text.Trim();
+				e.Cancel = Selection.ParentVirtualFolder == null || Selection.VirtualFolderName == "";
+				if (e.Cancel)
+					MessageBox.Show(MSG_VDIR_NOT_CREATED, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+			}
 		}
 
 		private void wizard_SelectionChanged(object sender, EventArgs e)
 		{
+			if (wizard.SelectedIndex == 3 && webSite.Items.Count == 0)
+			{
+				if (vdirName.Text == "")
+					vdirName.Text = Selection.InstallDir.TrimEnd('\\', '/').Split('\\', '/').Last();
+				// Without IIS (or its ADSI interface) the list stays empty, and Next asks for a web site.
+				try
+				{
+					foreach (WebSiteInfo site in IISHelper.GetWebSiteList().Values)
+						webSite.Items.Add(site);
+				}
+				catch (Exception) { }
+			}
 			wizard.FinishButton.Enabled = wizard.SelectedIndex == wizard.WizardPages.Count - 1;
 			if (wizard.FinishButton.Enabled)
 				summary.Text = Selection.GetSelectionReport();

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Text.RegularExpressions;
 using ICSharpCode.SharpZipLib.Zip;
 using Xunit;
 using ZalteRex.DWizard;
@@ -169,6 +170,7 @@ namespace CsTests
             try
             {
                 Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db)));
+                Assert.Single(Regex.Matches(File.ReadAllText(Path.Combine(root, "web.config")), "<machineKey "));
                 var psi = new System.Diagnostics.ProcessStartInfo("bash", Path.Combine(Repo, "scripts", "start.sh")) { UseShellExecute = false, RedirectStandardOutput = true };
                 string[] env = { "WEBROOT", root, "WEBPORT", "18087", "FCGIPORT", "19087", "DBNAME", db, "NOBUILD", "1" };
                 for (int i = 0; i < env.Length; i += 2) psi.EnvironmentVariables[env[i]] = env[i + 1];

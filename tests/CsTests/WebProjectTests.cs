@@ -116,10 +116,18 @@ namespace CsTests
         {
             int task = NewItem("task", "Msg" + run, NewProject("M" + run));
             string url = server.Url + "MessageBoard.aspx?id=" + task + "&type=1";
-            string page = Click(b.Get(url), "MsgBoard$Post", "MsgBoard$NewMessage", "Hello " + run);
-            Assert.Contains("Hello " + run, page);
+            string page = Click(b.Get(url), "MsgBoard$Post", "MsgBoard$NewMessage", "Hello <b>" + run + "</b>");
+            Assert.Contains("Hello &ltb&gt" + run, page); // the board's own tag filter
             page = Click(page, "MsgBoard$dgMessages$ctl01$btnDelete");
-            Assert.DoesNotContain("Hello " + run, b.Get(url));
+            Assert.DoesNotContain("Hello ", b.Get(url));
+        }
+
+        [Fact]
+        public void DescriptionWithBoldTextIsSaved()
+        {
+            int task = NewItem("task", "Bold" + run, NewProject("D" + run));
+            Click(b.Get(server.Url + "TaskDetails.aspx?id=" + task), "topButtons$SaveNClose", "description", "<p><strong>" + run + "</strong></p>");
+            Assert.Contains("&lt;p&gt;&lt;strong&gt;" + run, b.Get(server.Url + "TaskDetails.aspx?id=" + task));
         }
 
         [Fact]

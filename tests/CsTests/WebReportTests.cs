@@ -61,23 +61,29 @@ namespace CsTests
         static string Link(string page, string target) => WebUtility.HtmlDecode(Regex.Match(page, "(?:href|src)=\"(" + target + "[^\"]*)\"").Groups[1].Value);
 
         // A project with one task assigned to the administrator (its project manager); then 2.5 hours logged on it
-        // today through the time log's week view. Returns the browser, project name and entry description.
-        (Browser b, string project, string entry) LogTime()
+        // today through the time log's week view, signed in anew or in the given browser's visit. Returns the
+        // browser, project name and entry description.
+        (Browser b, string project, string entry) LogTime(Browser b = null)
         {
-            string project = "Rep" + run, entry = "worked " + run;
+            string project = "Rep" + run + (b == null ? "" : "b"), entry = "worked " + project;
             int p = Convert.ToInt32(Sql("INSERT INTO TT_Projects (Name, Status, Priority, PercentCompleted) VALUES (@p0, 1, 1, 0); SELECT @@IDENTITY", project));
             int c = Convert.ToInt32(Sql("INSERT INTO TT_Categories (ProjectID, Name, Abbreviation, EstDuration) VALUES (@p0, 'Development', 'dev', 0); SELECT @@IDENTITY", p));
             int t = Convert.ToInt32(Sql("INSERT INTO TT_Tasks (ProjectID, ParentID, Title, Description, CategoryID, Status, Priority, EstDuration, PercentCompleted, TaskType, Billable) " +
                 "VALUES (@p0, 0, @p1, 'd', @p2, 1, 1, 0, 0, 1, 1); SELECT @@IDENTITY", p, "Task " + run, c));
             Sql("INSERT INTO TT_TaskAssignee (TaskID, UserID) VALUES (@p0, 1)", t);
             Sql("INSERT INTO TT_ProjectMembers (ProjectID, UserID, RoleID, Security) SELECT @p0, 1, RoleID, Security FROM TT_Roles WHERE RoleID = 2", p);
-            var b = new Browser();
-            string login = b.Get(server.Url + "Default.aspx");
-            b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
+            if (b == null)
+            {
+                b = new Browser();
+                string login = b.Get(server.Url + "Default.aspx");
+                b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
+            }
             Click(b, b.Get(server.Url + "UserOptions.aspx"), "buttonApply_User"); // empties the caches of lists and permissions
 
+            // The page fills the Task list in the browser for the chosen project, so the posted task may be one it
+            // never rendered.
             string page = b.Get(server.Url + "TimeEntry.aspx");
-            page = Click(b, page, "btnAddEntry", "ProjectList", p.ToString(), "TaskValue", t.ToString(), "DaysPicker_textBoxDate", Today,
+            page = Click(b, page, "btnAddEntry", "ProjectList", p.ToString(), "TaskList", t.ToString(), "TaskValue", t.ToString(), "DaysPicker_textBoxDate", Today,
                 "Hours", "2.5", "tbPercent", "10", "Description", entry);
             Assert.Contains(entry, page);
             return (b, project, entry);
@@ -93,6 +99,9 @@ namespace CsTests
             Assert.DoesNotContain(entry, Click(b, day, "btnRefresh", "periodStart_textBoxDate", next, "periodEnd_textBoxDate", next));
             Assert.StartsWith("\uFFFDPNG", b.Get(server.Url + Link(day, "TimeEntryBarChart.aspx")));
         }
+
+        [Fact]
+        public void TimeIsLoggedOnTwoProjectsInOneVisit() => LogTime(LogTime().b);
 
         [Fact]
         public void SummaryResourcesAndCustomerReportsShowTheHoursAndExportThem()

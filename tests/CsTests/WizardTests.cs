@@ -99,6 +99,24 @@ namespace CsTests
             return w;
         }
 
+        static void ChooseWebSite() =>
+            typeof(App).Assembly.GetType("ZalteRex.DWizard.Selection").GetProperty("ParentVirtualFolder").SetValue(null, new VirtualDirectoryInfo());
+
+        // No IIS here: the web site list stays empty and Next keeps the user on the page with the wizard's message;
+        // with a web site's root folder chosen (as the list's choice sets it), Next goes on.
+        static void PastIisPage(WizardNew w, string folder)
+        {
+            Assert.Empty(Find<ComboBox>(w).Items);
+            Assert.Equal(folder, Find<TextBox>(w).Text);
+            Messages.Clear();
+            Click(w, "Next >");
+            Assert.Equal("You must specify virtual folder for ZalteRex .NET before continuing", Messages.Single());
+            Assert.Equal(folder, Find<TextBox>(w).Text);
+            ChooseWebSite();
+            Click(w, "Next >");
+            Assert.Equal(folder, Sel("VirtualFolderName"));
+        }
+
         [Fact]
         public void SteppingToFinishFillsSelectionAndRunsTheInstall()
         {
@@ -129,6 +147,7 @@ namespace CsTests
                     var boxes = All<TextBox>(w);
                     boxes[0].Text = "ep_wiz"; boxes[1].Text = "sa"; boxes[2].Text = "x";
                     Click(w, "Next >");
+                    PastIisPage(w, Path.GetFileName(root));
                     Find<CheckBox>(w, "enableNotif").Checked = true;
                     Find<TextBox>(w, "emailServer").Text = "127.0.0.1";
                     Find<TextBox>(w, "fromAddress").Text = "ep@example.com";
@@ -165,12 +184,18 @@ namespace CsTests
                 var w = AtDatabasePage("/tmp/ep_back", "127.0.0.1,14330");
                 All<TextBox>(w)[0].Text = "ep_back";
                 Click(w, "Next >");
+                Find<TextBox>(w).Text = "ep_vdir";
+                ChooseWebSite();
+                Click(w, "Next >");
                 Find<TextBox>(w, "emailServer").Text = "mail.example.com";
+                Click(w, "< Back");
+                Assert.Equal("ep_vdir", Find<TextBox>(w).Text);
                 Click(w, "< Back");
                 Click(w, "< Back");
                 Assert.Equal("127.0.0.1,14330", Find<ComboBox>(w).Text);
                 Click(w, "Next >");
                 Assert.Equal("ep_back", All<TextBox>(w)[0].Text);
+                Click(w, "Next >");
                 Click(w, "Next >");
                 Assert.Equal("mail.example.com", Find<TextBox>(w, "emailServer").Text);
                 w.Close();
