@@ -79,6 +79,14 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub TaskListReadOnAProjectShowsTasksAddedLater()
+        Dim prj = NewProject()
+        Assert.Equal(0, prj.Tasks.Count)
+        NewTask(prj, "First")
+        Assert.Equal(1, prj.Tasks.Count)
+    End Sub
+
+    <Fact>
     Public Sub TimeEntryIsAddedAndSetsTaskProgress()
         Dim prj = NewProject()
         Dim t = NewTask(prj, "Timed")

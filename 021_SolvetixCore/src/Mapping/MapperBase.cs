@@ -473,9 +473,8 @@ namespace Solvetix.Core.Mapping
             domainObj.ObjectStatus = InnerObjectStatusEnum.Loaded;
             #endregion
 
-            // clear object ref-cache
-            if (domainObj is PersistentObjectBase)
-                MapperRegistry.FlushRefCache(domainObj as PersistentObjectBase);
+            // clear the cached reference lists of this type, which lack the new object
+            MapperRegistry.FlushRefCache(domainObj.GetType());
 
             // Listeners are notified unless LockEvents is set, which UpdateList does during batch
             // work.
@@ -521,9 +520,8 @@ namespace Solvetix.Core.Mapping
                 IDbCommand comm = Provider.GetDeleteCommand(domainObj);
 
                 bool result = Provider.ExecuteNonQuery(comm);
-                // clear object ref-cache
-                if (domainObj.GetType().IsSubclassOf(typeof(PersistentObjectBase)))
-                    MapperRegistry.FlushRefCache(domainObj as PersistentObjectBase);
+                // clear the cached reference lists of this type
+                MapperRegistry.FlushRefCache(domainObj.GetType());
                 OnDataSourceContentsChanged();
                 return result;
             }

@@ -74,11 +74,18 @@ namespace Solvetix.Core.Mapping
 
             return flushOccured;
         }
-        public static void FlushObjects(Type objtype)
+        /// <summary>
+        /// Asks every cached object in the global map to drop its cached lists of objects of objtype.
+        /// </summary>
+        public static void FlushRefCache(Type objtype)
         {
             foreach (MapEntry me in IdentityMap.GlobalMap.Items)
                 if (me.EntryObject is PersistentObjectBase)
                     (me.EntryObject as PersistentObjectBase).FlushRefCache(objtype);
+        }
+        public static void FlushObjects(Type objtype)
+        {
+            FlushRefCache(objtype);
 
             bool removeLoop;
             // Entries are removed one at a time and the enumeration is restarted each time,
