@@ -260,7 +260,7 @@ Public Class TimeEntry
         Dim d_mid As Date = CType(Me.DaysPicker.Date, Date)
         If d_start > d_mid Or d_end < d_mid Then
             d_start = d_mid
-            d_end = d_mid
+            d_end = d_mid.AddDays(1)
             While d_start.DayOfWeek <> ZalteRex.Common.Configuration.FirstWeekDay
                 d_start = d_start.AddDays(-1)
             End While

@@ -61,9 +61,9 @@ namespace CsTests
         static string Link(string page, string target) => WebUtility.HtmlDecode(Regex.Match(page, "(?:href|src)=\"(" + target + "[^\"]*)\"").Groups[1].Value);
 
         // A project with one task assigned to the administrator (its project manager); then 2.5 hours logged on it
-        // today through the time log's week view, signed in anew or in the given browser's visit. Returns the
-        // browser, project name and entry description.
-        (Browser b, string project, string entry) LogTime(Browser b = null)
+        // today (or on date) through the time log's week view, signed in anew or in the given browser's visit. Returns
+        // the browser, project name and entry description.
+        (Browser b, string project, string entry) LogTime(Browser b = null, string date = null)
         {
             string project = "Rep" + run + (b == null ? "" : "b"), entry = "worked " + project;
             int p = Convert.ToInt32(Sql("INSERT INTO TT_Projects (Name, Status, Priority, PercentCompleted) VALUES (@p0, 1, 1, 0); SELECT @@IDENTITY", project));
@@ -83,7 +83,7 @@ namespace CsTests
             // The page fills the Task list in the browser for the chosen project, so the posted task may be one it
             // never rendered.
             string page = b.Get(server.Url + "TimeEntry.aspx");
-            page = Click(b, page, "btnAddEntry", "ProjectList", p.ToString(), "TaskList", t.ToString(), "TaskValue", t.ToString(), "DaysPicker_textBoxDate", Today,
+            page = Click(b, page, "btnAddEntry", "ProjectList", p.ToString(), "TaskList", t.ToString(), "TaskValue", t.ToString(), "DaysPicker_textBoxDate", date ?? Today,
                 "Hours", "2.5", "tbPercent", "10", "Description", entry);
             Assert.Contains(entry, page);
             return (b, project, entry);
@@ -102,6 +102,13 @@ namespace CsTests
 
         [Fact]
         public void TimeIsLoggedOnTwoProjectsInOneVisit() => LogTime(LogTime().b);
+
+        [Fact]
+        public void EntryOnTheFirstWeekdayOfAnotherWeekShowsThatWeek()
+        {
+            DateTime monday = DateTime.Today.AddDays(-14 - ((int)DateTime.Today.DayOfWeek + 6) % 7);
+            LogTime(date: monday.ToString("M/d/yyyy", CultureInfo.InvariantCulture));
+        }
 
         [Fact]
         public void SummaryResourcesAndCustomerReportsShowTheHoursAndExportThem()
