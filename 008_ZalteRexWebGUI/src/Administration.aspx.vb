@@ -116,11 +116,13 @@ Public Class Administration
     ''' Cached for this request only, because the page object is rebuilt on every postback. A table
     ''' with no columns or no rows counts as not loaded, so an empty list is queried again on every
     ''' read. Setting Nothing forces the next read to reload.
+    ''' Each read from the database takes the stored sort, so row indexes match the grid's rows.
     ''' </summary>
     Private Property Statuses() As DataTable
         Get
             If _statuses Is Nothing OrElse _statuses.Columns.Count = 0 OrElse _statuses.Rows.Count = 0 Then
                 _statuses = StatusService.Mapper.GetStatusList
+                _statuses.DefaultView.Sort = currentSortField(SortEnum.Status) & " " & SortDirection(SortEnum.Status)
             End If
             Return _statuses
         End Get
@@ -136,6 +138,7 @@ Public Class Administration
         Get
             If _categories Is Nothing OrElse _categories.Columns.Count = 0 OrElse _categories.Rows.Count = 0 Then
                 _categories = CType(Dbstorage.ExecuteCommand("sp_GetDefaultCategories"), DataSet).Tables(0)
+                _categories.DefaultView.Sort = currentSortField(SortEnum.Category) & " " & SortDirection(SortEnum.Category)
             End If
             Return _categories
         End Get
@@ -151,6 +154,7 @@ Public Class Administration
         Get
             If _bugTypes Is Nothing OrElse _bugTypes.Columns.Count = 0 OrElse _bugTypes.Rows.Count = 0 Then
                 _bugTypes = CType(Dbstorage.ExecuteCommand("sp_GetDefaultBugTypes"), DataSet).Tables(0)
+                _bugTypes.DefaultView.Sort = currentSortField(SortEnum.BugType) & " " & SortDirection(SortEnum.BugType)
             End If
             Return _bugTypes
         End Get
@@ -166,6 +170,7 @@ Public Class Administration
         Get
             If _priorities Is Nothing OrElse _priorities.Columns.Count = 0 OrElse _priorities.Rows.Count = 0 Then
                 _priorities = PriorityService.Mapper.GetPrioritiesList
+                _priorities.DefaultView.Sort = currentSortField(SortEnum.Priority) & " " & SortDirection(SortEnum.Priority)
             End If
             Return _priorities
         End Get
@@ -414,9 +419,9 @@ Public Class Administration
                     Exit Sub
                 End If
                 Dim i As Int32 = 0, row As DataRow
-                ' i tracks each row's position in Rows. Comparing it to DataSetIndex keeps the
-                ' edited row from being reported as its own duplicate.
-                For Each row In Priorities.Rows
+                ' i tracks each row's position in the sorted view. Comparing it to DataSetIndex keeps
+                ' the edited row from being reported as its own duplicate.
+                For Each row In Priorities.DefaultView.ToTable().Rows
                     If row("Name") = value And e.Item.DataSetIndex <> i Then
                         CType(e.Item.FindControl("cvEdDuplicatePriorities"), CustomValidator).IsValid = False
                         Exit Sub
@@ -461,7 +466,7 @@ Public Class Administration
                     Exit Sub
                 End If
                 Dim row As DataRow, i As Int32 = 0
-                For Each row In Bugtypes.rows
+                For Each row In Bugtypes.DefaultView.ToTable().Rows
                     If row("Name") = bugTypeName And e.Item.DataSetIndex <> i Then
                         CType(e.Item.FindControl("cvEdDuplicateBugTypes"), CustomValidator).IsValid = False
                         Exit Sub
@@ -537,7 +542,7 @@ Public Class Administration
 
 
                 Dim row As DataRow, i As Int32 = 0
-                For Each row In Categories.Rows
+                For Each row In Categories.DefaultView.ToTable().Rows
                     ' The edited row is skipped by its DataSetIndex. A match on either name or
                     ' abbreviation rejects the update.
                     If (row("Name") = name Or row("Abbreviation") = abbrev) And e.Item.DataSetIndex <> i Then
@@ -594,7 +599,7 @@ Public Class Administration
                 End If
 
                 Dim i As Int32 = 0, row As DataRow
-                For Each row In Me.Statuses.Rows
+                For Each row In Me.Statuses.DefaultView.ToTable().Rows
                     ' Duplicates count only within the row's existing type; the type itself is not
                     ' edited here.
                     If row("StatusName") = statusName And row("StatusType") = Me.Statuses.DefaultView(e.Item.ItemIndex).Row("StatusType") And e.Item.DataSetIndex <> i Then
@@ -646,14 +651,14 @@ Public Class Administration
     End Sub
     ''' <summary>
     ''' Rows with an ID up to STATUSES_NUM lose both the edit button (Controls(1)) and the delete
-    ''' button (Controls(3)). Each row is looked up by its DataSetIndex in the table's Rows.
+    ''' button (Controls(3)). Each row is looked up by its DataSetIndex in the table's sorted view.
     ''' </summary>
     Private Sub dgStatus_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles dgStatus.PreRender
         Dim dgi As DataGridItem
         For Each dgi In dgStatus.Items
             If dgi.ItemType = ListItemType.Item Or dgi.ItemType = ListItemType.AlternatingItem Then
 
-                If Me.Statuses.Rows(dgi.DataSetIndex)("ID") <= STATUSES_NUM Then
+                If Me.Statuses.DefaultView(dgi.DataSetIndex)("ID") <= STATUSES_NUM Then
                     dgi.Cells(3).Controls(3).Visible = False
                     dgi.Cells(3).Controls(1).Visible = False
                 End If
@@ -711,7 +716,7 @@ Public Class Administration
     Private Sub dgBugTypes_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles dgBugTypes.ItemDataBound
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
 
-            If Not dbstorage.ExecuteCommand("sp_CanRemoveDDBugType", Bugtypes.Rows(e.Item.DataSetIndex)("Name")) Then
+            If Not dbstorage.ExecuteCommand("sp_CanRemoveDDBugType", Bugtypes.DefaultView(e.Item.DataSetIndex)("Name")) Then
                 With CType(e.Item.Cells(1).Controls(3), WebControls.ImageButton)
                     .Enabled = False
                     .ImageUrl = "images\delete_disabled.gif"
@@ -726,7 +731,7 @@ Public Class Administration
     Private Sub dgCategories_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles dgCategories.ItemDataBound
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
 
-            If Not dbstorage.ExecuteCommand("sp_CanRemoveDDCategory", Categories.Rows(e.Item.DataSetIndex)("Name"), Categories.Rows(e.Item.DataSetIndex)("Abbreviation")) Then
+            If Not dbstorage.ExecuteCommand("sp_CanRemoveDDCategory", Categories.DefaultView(e.Item.DataSetIndex)("Name"), Categories.DefaultView(e.Item.DataSetIndex)("Abbreviation")) Then
                 With CType(e.Item.Cells(3).Controls(3), WebControls.ImageButton)
                     .Enabled = False
                     .ImageUrl = "images\delete_disabled.gif"
@@ -752,7 +757,7 @@ Public Class Administration
     Private Sub dgStatus_ItemDataBound(ByVal sender As Object, ByVal e As System.Web.UI.WebControls.DataGridItemEventArgs) Handles dgStatus.ItemDataBound
         If e.Item.ItemType = ListItemType.Item Or e.Item.ItemType = ListItemType.AlternatingItem Then
 
-            If Not CBool(StatusService.Mapper.CanRemoveStatus(CType(Me.Statuses.Rows(e.Item.DataSetIndex)("StatusName"), String), CType(Me.Statuses.Rows(e.Item.DataSetIndex)("StatusType"), String))) Then
+            If Not CBool(StatusService.Mapper.CanRemoveStatus(CType(Me.Statuses.DefaultView(e.Item.DataSetIndex)("StatusName"), String), CType(Me.Statuses.DefaultView(e.Item.DataSetIndex)("StatusType"), String))) Then
                 With CType(e.Item.Cells(3).Controls(3), WebControls.ImageButton)
                     .Enabled = False
                     .ImageUrl = "images\delete_disabled.gif"

@@ -188,6 +188,17 @@ namespace CsTests
         }
 
         [Fact]
+        public void DeleteAfterSortingTakesTheRowClicked()
+        {
+            Browser admin = Admin();
+            string page = Click(admin, admin.Get(server.Url + "Administration.aspx"), "btnPRAdd", "tbPriorityName", "AA" + run);
+            page = Click(admin, page, "btnPRAdd", "tbPriorityName", "zz" + run);
+            page = Post(admin, page, "__EVENTTARGET", "dgPriorities$ctl01$ctl00"); // the Priority header: by name, descending
+            Click(admin, page, DeleteButton(Grid(page, "dgPriorities"), "zz" + run));
+            Assert.Equal("AA" + run, Sql("SELECT Name FROM DD_Priorities WHERE Name IN (@p0, @p1) ORDER BY Name DESC", "AA" + run, "zz" + run));
+        }
+
+        [Fact]
         public void AddedCustomFieldIsOnTheTaskCard()
         {
             Browser admin = Admin();
