@@ -28,10 +28,10 @@ Public Class ProjectFilter
                     pf = CType(i, ProjectFilter.FilterField)
                     Select Case pf
                         Case ProjectFilter.FilterField.Customer
-                            ' Int32.MaxValue selects projects with no customer. Any other value is
-                            ' matched against CustomerID.
+                            ' Int32.MaxValue selects projects with no customer: CustomerID 0 as the pages
+                            ' store it, or null. Any other value is matched against CustomerID.
                             If fVal(i) = Int32.MaxValue Then
-                                AddCondition("CustomerID IS NULL")
+                                AddCondition("(CustomerID IS NULL OR CustomerID = 0)")
                             Else
                                 AddCondition("CustomerID = " & GetStringValue(fVal(i)))
                             End If

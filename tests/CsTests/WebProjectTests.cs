@@ -96,6 +96,14 @@ namespace CsTests
         }
 
         [Fact]
+        public void NoCustomerFilterListsAProjectWithoutCustomer()
+        {
+            NewProject("0N" + run);
+            string page = b.Get(server.Url + "ProjectList.aspx");
+            Assert.Contains(">0N" + run + "</a>", Post(page, "ddlCustomer", int.MaxValue.ToString(), "__EVENTTARGET", "ddlCustomer"));
+        }
+
+        [Fact]
         public void TaskSubtaskBugAndRequestAreFiledAndListed()
         {
             int pid = NewProject("T" + run);
