@@ -212,6 +212,8 @@ Public Class ProjectImportFile
 		acceptUsers.Visible = True
 		ErrorMessageProjDesc.Text = ""
 		ErrorMessageProjName.Text = ""
+		ErrorMessageProjDesc.Visible = True
+		ErrorMessageProjName.Visible = True
 
 		' Checks run in order and only the first failure is reported: empty name, empty
 		' description, unsafe name, unsafe description, duplicate name.

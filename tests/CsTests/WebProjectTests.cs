@@ -228,6 +228,7 @@ namespace CsTests
             string page = b.Get(url);
             page = Upload(url, Hidden(page, Form(page, "submitXML.x", "1", "submitXML.y", "1")), "AttachedXML", "p.xml", xml);
             Assert.Contains(">Ann</td>", page);
+            Assert.Contains("Enter a project name.", b.Submit(url, page, Form(page, "acceptUsers.x", "1", "acceptUsers.y", "1", "tbProjName", "")));
             b.Submit(url, page, Form(page, "acceptUsers.x", "1", "acceptUsers.y", "1"));
             Assert.Contains("ProjectDetails.aspx?id=", b.Location.AbsoluteUri);
             Assert.Contains(">Design" + run + "<", b.Get(server.Url + "TaskNav2.aspx?expanded=all"));
