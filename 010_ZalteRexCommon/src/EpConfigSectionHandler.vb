@@ -140,7 +140,9 @@ Public Class EPConfigSectionHandler
                         Configuration.CommandFolder = Solvetix.Core.Configuration.FileHelper.GetFilePath(child.Attributes("path").Value)
 
                     Case "CacheProvider"
-                        Configuration.CacheProvider = CType(Me.CreateInstance(child.Attributes("assembly").Value, child.Attributes("type").Value), ICacheProvider)
+                        ' Mono reads the section again for each new request path. The provider knows the keys it
+                        ' has cached, so the first one is kept.
+                        If Configuration.CacheProvider Is Nothing Then Configuration.CacheProvider = CType(Me.CreateInstance(child.Attributes("assembly").Value, child.Attributes("type").Value), ICacheProvider)
 
                     Case "TemplateFolder"
                         Configuration.TemplateFolder = child.Attributes("path").Value

@@ -271,6 +271,19 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub UserOptionsAreStoredAfterTheSectionIsReadAgain()
+        Dim shown = Not Admin.UserOptions.ShowWflHistory
+        ' As Mono does for a request to a path it has not served before.
+        Dim doc As New Xml.XmlDocument()
+        doc.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile)
+        Call New ZalteRex.Common.EPConfigSectionHandler().Create(Nothing, Nothing, doc.SelectSingleNode("/configuration/ZalteRexConfig"))
+        Dim uo = Admin.UserOptions
+        Assert.True(UserOptionsService.Mapper.SaveUserOptions(uo.Tooltips, uo.ShowCompletedPjs, uo.ShowCompletedTasks, shown, Admin.UserID))
+        Dim stored As DataSet = ZalteRex.DataFacade.StorageProxy.Storage.ExecuteCommand("sp_GetUserOptions", Admin.UserID)
+        Assert.Equal(shown, CBool(stored.Tables(0).Rows(0)("ShowWflHistory")))
+    End Sub
+
+    <Fact>
     Public Sub RemovalIsRefusedWhileInUse()
         Dim role = RoleService.AddRole(Unique("Role"), "r", CType(RoleService.Mapper.Find(2), Role).PermissionXML, 0)
         Assert.Equal(RoleService.RoleRemovalAbilityEnum.RemovalAllowed, RoleService.CheckRoleRemovalAbility(role.RoleID))
