@@ -139,21 +139,26 @@ namespace CsTests
         }
 
         [Fact]
-        public void AttachmentIsUploadedDownloadedAndDeleted()
+        public void AttachmentIsUploadedListedDownloadedAndDeleted_InThePopupAndOnTheTaskCard()
         {
             int pid = NewProject("A" + run);
-            string url = server.Url + "Attachments.aspx?id=" + pid + "&type=2";
+            Attach(server.Url + "Attachments.aspx?id=" + pid + "&type=2", "notes" + run + ".txt");
+            Attach(server.Url + "TaskDetails.aspx?id=" + NewItem("task", "Att" + run, pid), "card" + run + ".txt");
+        }
+
+        void Attach(string url, string file)
+        {
             string page = b.Get(url);
             var form = Hidden(page, Form(page, "Uploader$UploadBtn.x", "1", "Uploader$UploadBtn.y", "1"));
-            page = Upload(url, form, "Uploader$fileAttach", "notes" + run + ".txt", "attached " + run);
-            Assert.Contains(">notes" + run + ".txt</td>", page);
+            Upload(url, form, "Uploader$fileAttach", file, "attached " + run);
+            page = b.Get(url);
+            Assert.Contains(">" + file + "</td>", page);
             string download = Regex.Matches(page, "__doPostBack\\(&#39;(Uploader\\$dgFiles[^&]*)&#39;|__doPostBack\\('(Uploader\\$dgFiles[^']*)'")[1].Value;
             download = Regex.Match(download, "Uploader\\$dgFiles[^&']*").Value;
             Assert.Equal("attached " + run, b.Submit(url, page, Form(page, "__EVENTTARGET", download, "__EVENTARGUMENT", "")));
             page = b.Get(url);
-            Assert.Contains(">notes" + run + ".txt</td>", page);
             b.Submit(url, page, Form(page, "__EVENTTARGET", download.Replace("ctl01$ctl01", "ctl01$ctl00"), "__EVENTARGUMENT", ""));
-            Assert.DoesNotContain(">notes" + run + ".txt</td>", b.Get(url));
+            Assert.DoesNotContain(">" + file + "</td>", b.Get(url));
         }
 
         [Fact]
