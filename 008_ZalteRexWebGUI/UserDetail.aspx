@@ -31,7 +31,7 @@
 <tr><td>Status</td><td><asp:RadioButtonList id="UserStatus" RepeatDirection="Horizontal" SelectedValue='<%# DataBinder.Eval(userEntity, "Tables[TT_Users].DefaultView.[0].Enabled") %>' runat="server"><asp:ListItem Value="True">Enabled</asp:ListItem><asp:ListItem Value="False">Disabled</asp:ListItem></asp:RadioButtonList>
  <asp:CustomValidator id="CustomvalidatorVisibility" ErrorMessage="The user's company is inactive; the user can't be enabled." Text="*" runat="server" /></td></tr>
 </table>
-<table id="Table4" class="card" runat="server"><tr><td>Company</td><td><asp:DropDownList id="CustList" DataSource='<%# userEntity.Tables["TT_CustomerDetails"] %>' DataTextField="CompanyName" DataValueField="CustomerID" runat="server" />
+<table id="Table4" class="card" runat="server"><tr><td>Company</td><td><asp:DropDownList id="CustList" DataSource='<%# AllowedCompanies %>' DataTextField="CompanyName" DataValueField="CustomerID" runat="server" />
  <asp:CustomValidator id="validateCustomer" ErrorMessage="Choose the customer's company." Text="*" runat="server" /></td></tr></table>
 <uc:ObjectCardMenu id="bottomButtons" runat="server" />
 </form></body></html>

@@ -226,6 +226,33 @@ namespace CsTests
             Assert.Contains("Nothing found.", page);
         }
 
+        // The name of a button in the grid row that shows the text.
+        static string RowButton(string page, string text, string id) =>
+            Regex.Match(page, "<td>" + text + "</td>.*?name=\"([^\"]*" + id + ")\"", RegexOptions.Singleline).Groups[1].Value;
+
+        [Fact]
+        public void CustomersAreAddedEditedAndDisabledAndTheUserFormOffersTheActiveOnes()
+        {
+            Browser admin = Admin();
+            string page = Click(admin, admin.Get(server.Url + "CustomerList.aspx"), "buttonSave", "CompanyName", "A" + run, "HourlyRate", "40");
+            page = Click(admin, page, "buttonSave", "CompanyName", "B" + run);
+            page = Click(admin, page, RowButton(page, "B" + run, "btnEdit"));
+            Assert.Contains("value=\"B" + run + "\"", page);
+            page = Click(admin, page, "buttonSave", "CompanyName", "C" + run);
+            Assert.Contains("<td>C" + run + "</td><td>Active</td>", page);
+            string c = Convert.ToString(Sql("SELECT CustomerID FROM TT_CustomerDetails WHERE CompanyName = @p0", "C" + run));
+            Assert.Contains(">C" + run + "</option>", admin.Get(server.Url + "UserDetail.aspx"));
+            AddUser(admin, server.Url, "c" + run, "4", c);
+
+            page = admin.Get(server.Url + "CustomerList.aspx");
+            page = Post(admin, page, RowButton(page, "C" + run, "btnStatus"), "Disable");
+            Assert.Contains("<td>C" + run + "</td><td>Disabled</td>", page);
+            Assert.False(Convert.ToBoolean(Sql("SELECT Enabled FROM TT_Users WHERE UserName = @p0", "c" + run)));
+            string form = admin.Get(server.Url + "UserDetail.aspx");
+            Assert.Contains(">A" + run + "</option>", form);
+            Assert.DoesNotContain("C" + run, form);
+        }
+
         [Fact]
         public void DuplicateUserNameAndRemovingABuiltInRoleAreRefused()
         {
