@@ -124,6 +124,21 @@ namespace CsTests
         }
 
         [Fact]
+        public void SummaryAndRequestsReportsPrintAndExportTheHours()
+        {
+            var (b, project, _) = LogTime();
+            Sql("UPDATE TT_Tasks SET TaskType = 3 WHERE Title = @p0", "Task " + run);
+            string summary = b.Get(server.Url + "Reports.aspx"), reqs = b.Get(server.Url + "ReqsRep.aspx");
+            Assert.Matches(project + "</td><td[^>]*>2.50<", b.Get(server.Url + Link(summary, "ReportsPrint.aspx")));
+            string export = b.Get(server.Url + Link(summary, "ReportsPrint.aspx[^\"]*export=html"));
+            Assert.StartsWith("<span>", export);
+            Assert.Matches(project + "</td><td[^>]*>2.50<", export);
+            string request = "Task " + run + "</td><td[^>]*>[^<]*</td><td[^>]*>2.50<";
+            Assert.Matches(request, b.Get(server.Url + Link(reqs, "ReqRepsPrint.aspx")));
+            Assert.Matches(request, b.Get(server.Url + Link(reqs, "ReqRepsPrint.aspx[^\"]*export=html")));
+        }
+
+        [Fact]
         public void GanttImageIsAPng()
         {
             var (b, _, _) = LogTime();
