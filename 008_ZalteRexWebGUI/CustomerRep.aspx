@@ -13,8 +13,8 @@
 <td><asp:RadioButton id="radioButtonReportTypeProjectSummary" GroupName="rtype" Text="Summary" Checked="true" runat="server" />
  <asp:RadioButton id="radioButtonReportDetailedTS" GroupName="rtype" Text="Detailed" runat="server" />
  <asp:RadioButton id="radioButtonReportTypeDetailedTS" GroupName="rtype2" Visible="false" runat="server" /></td>
-<td>Customer <asp:DropDownList id="listProject" runat="server" />
- <asp:RequiredFieldValidator id="RequiredFieldValidator1" ControlToValidate="listProject" ErrorMessage="Select a customer." Display="None" runat="server" /></td>
+<td>Project <asp:DropDownList id="listProject" runat="server" />
+ <asp:RequiredFieldValidator id="RequiredFieldValidator1" ControlToValidate="listProject" ErrorMessage="Select a project." Display="None" runat="server" /></td>
 <td>From <jsc:JSCalendarControl id="fromDate" runat="server" /></td><td>To <jsc:JSCalendarControl id="toDate" runat="server" /></td>
 <td><sc:MyImageButton id="buttonRefresh" ImageUrl="images/search.gif" AlternateText="Show report" runat="server" /></td></tr></table>
 <p class="links"><asp:Image id="PrinterIcon" ImageUrl="images/reports.gif" runat="server" /> <asp:HyperLink id="hlPrintReport" Text="Print" Target="_blank" runat="server" />

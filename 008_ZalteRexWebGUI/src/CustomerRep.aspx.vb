@@ -76,6 +76,7 @@ Partial Class CustomerRep
         PrinterIcon.Visible = hlPrintReport.Visible
 
         hlExport.Visible = hlPrintReport.Visible
+        hlExport.NavigateUrl = hlPrintReport.NavigateUrl & "&export=html"
         ExportIcon.Visible = hlPrintReport.Visible
 
 

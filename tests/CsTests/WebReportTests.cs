@@ -121,6 +121,7 @@ namespace CsTests
             string cust = b.Get(server.Url + "CustomerRep.aspx");
             Assert.Contains(project, cust);
             Assert.Contains(project, b.Get(server.Url + Link(cust, "CustRepPrint.aspx")));
+            Assert.Contains(project, b.Get(server.Url + Link(cust, "CustRepPrint.aspx[^\"]*export=html")));
         }
 
         [Fact]
