@@ -27,14 +27,15 @@
 <input type="hidden" name="inputAddedUsers" value=""><input type="hidden" name="inputRemovedUsers" value="">
 <sc:MyImageButton id="buttonAddNew" ImageUrl="images/up.gif" AlternateText="Add" Visible="false" runat="server" /></td></tr>
 <tr><td><asp:Label id="labelOptions" Text="Notify on" runat="server" /></td><td>
-<table class="grid"><tr><th></th><th>Add</th><th>Edit</th><th>Assign</th><th>Complete</th><th>Delete</th></tr>
+<table class="grid"><tr><th></th><th>Add</th><th>Edit</th><th>Assign</th><th>Complete</th><th>Delete</th><th>Assignees changed</th></tr>
 <asp:Repeater id="repeaterTask" DataSource='<%# taskTypes %>' runat="server"><ItemTemplate>
 <tr style="background-color:#<%# SetRowColor((string)Container.DataItem) %>"><td><%# Container.DataItem %></td>
 <td><input type="checkbox" name="checkBoxAdd<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Add") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Add") %>></td>
 <td><input type="checkbox" name="checkBoxEdit<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Edit") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Edit") %>></td>
 <td><input type="checkbox" name="checkBoxAssign<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Assign") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Assign") %>></td>
 <td><input type="checkbox" name="checkBoxComplete<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Complete") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Complete") %>></td>
-<td><input type="checkbox" name="checkBoxDelete<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Delete") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Delete") %>></td></tr>
+<td><input type="checkbox" name="checkBoxDelete<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "Delete") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "Delete") %>></td>
+<td><input type="checkbox" name="checkBoxAddComment<%# Container.DataItem %>" <%# SetChecked((string)Container.DataItem, "AddComment") ? "checked" : "" %> <%# SetEnable((string)Container.DataItem, "AddComment") %>></td></tr>
 </ItemTemplate></asp:Repeater></table>
 <sc:MyImageButton id="buttonReset" ImageUrl="images/down.gif" AlternateText="Reset" Visible="false" runat="server" /></td></tr>
 </table>

@@ -86,9 +86,7 @@ Public Class NotificationService
                 For Each action As Action In startingActions
                     Dim enabledNotificationsForProjectByAction As NotificationCollection = GetEnabledNotificationsForProjectByAction(projectID, action, True)
 
-                    ' Exit Sub leaves Notify entirely, so once one action has no enabled rules
-                    ' the later actions in startingActions are not checked.
-                    If enabledNotificationsForProjectByAction Is Nothing Or enabledNotificationsForProjectByAction.Count = 0 Then Exit Sub ' no action with notifications for current project
+                    If enabledNotificationsForProjectByAction Is Nothing Or enabledNotificationsForProjectByAction.Count = 0 Then Continue For ' no action with notifications for current project
 
                     For Each notification As Notification In enabledNotificationsForProjectByAction
                         ' Respondents accumulate on this notification object from members
@@ -125,7 +123,7 @@ Public Class NotificationService
         Dim changedProperty As Integer
         Dim changeOperation As Operation
         If Not (e.OldObject Is Nothing Or e.NewObject Is Nothing) Then
-            ' The comparison result is read as bit flags: 1 general change, 4 comment, 8
+            ' The comparison result is read as bit flags: 1 general change, 4 assignees, 8
             ' completion. For example 13 (8+4+1) can yield Complete, AddComment and Edit. Add
             ' and Delete leave it 0.
             changedProperty = Math.Abs((CType(e.OldObject, Entity)).CompareTo(e.NewObject))

@@ -117,7 +117,7 @@ Public Class EntityTests
     <Fact>
     Public Sub TextCommandRunsTheGivenSql()
         Dim actions = New DACActions().GetAllActions()
-        Assert.Equal(25, actions.Rows.Count)
+        Assert.Equal(28, actions.Rows.Count)
         Assert.Single(actions.Select("Target = 'Bug' AND Operation = 'Complete'"))
     End Sub
 
@@ -148,7 +148,7 @@ Public Class EntityTests
             Assert.Contains("Mail task", html)
             Assert.Contains("http://localhost/", html)
             Dim ex = Assert.Throws(Of ZalteRex.Templates.XSLTransformation.TemplateException)(
-                Function() New ZalteRex.Templates.XSLTransformation().MessageGenerate(Nothing, t, admin, New Action("Task", Operation.AddComment), New Hashtable))
+                Function() New ZalteRex.Templates.XSLTransformation().MessageGenerate(Nothing, t, admin, New Action("Project", Operation.Add), New Hashtable))
             Assert.IsType(Of IO.FileNotFoundException)(ex.InnerException)
         Finally
             System.Web.HttpContext.Current = Nothing

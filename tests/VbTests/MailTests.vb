@@ -95,6 +95,58 @@ Public Class MailTests
         Assert.Equal(4, mails.FindAll(Function(m) m.Contains("<b>Task " & token & " renamed</b>")).Count)
     End Sub
 
+    ' A project whose member gets the mails of one rule on the given Task actions, and a task in it without assignees.
+    Private Shared Function RuleAndTask(token As String, ByRef a As User, ParamArray ops() As Operation) As Task
+        a = UserService.AddNewUser("mail-r-" & token, 3, "r-" & token & "@localhost", "Rae " & token, "pw", 0D)
+        Dim prj = NewProject("Rule project " & token, a)
+        Dim actions As New ActionCollection
+        For Each act As Action In NotificationService.Instance.GetAllActions()
+            If act.Target = "Task" AndAlso Array.IndexOf(ops, act.Operation) >= 0 Then actions.Add(act)
+        Next
+        NotificationService.Instance.AddNewNotification(prj.ProjectID, True, False, True, "Rule " & token, actions, New UserCollection)
+        Return TaskService.AddNewTask(Admin(), "Details", "Task " & token, "", "", prj.ProjectID, 0, TaskStatus.DefaultStatuses.Available,
+            CType(prj.Categories(0), Category).CategoryID, New Integer() {}, Nothing, False, Task.BillingTypeEnum.None, 0D, "", 0, 3)
+    End Function
+
+    ' Saves the task with the given title and status and the member as its only assignee.
+    Private Shared Sub Assign(t As Task, member As User, title As String, status As Integer)
+        TaskService.UpdateTask(Admin(), t.TaskID, "Details", title, "", "", t.ProjectID, 0, status, t.CategoryID, New AttachmentCollection(),
+            False, Task.BillingTypeEnum.None, 0D, Date.MinValue, 0, 3, New Integer() {member.UserID})
+    End Sub
+
+    ' The sent messages that contain text, once count of them are there (or 30 s have passed) and a second more.
+    Private Shared Function SentAfter(text As String, count As Integer) As List(Of String)
+        Dim deadline = Date.Now.AddSeconds(30)
+        While Sent(text).Count < count AndAlso Date.Now < deadline
+            Threading.Thread.Sleep(200)
+        End While
+        Threading.Thread.Sleep(1000)
+        Return Sent(text)
+    End Function
+
+    <Fact>
+    Public Sub AssigneeChangeMailsTheRuleOfTheAssigneeAction()
+        Dim token = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim member As User = Nothing
+        Assign(RuleAndTask(token, member, Operation.AddComment), member, "Task " & token, TaskStatus.DefaultStatuses.Available)
+        Dim mails = SentAfter(token, 1)
+        Assert.Single(mails)
+        Assert.Contains("Task assignees changed by Administrator", mails(0))
+        Assert.Contains("r-" & token & "@localhost", mails(0))
+    End Sub
+
+    <Fact>
+    Public Sub ActionWithoutRuleDoesNotDropTheMailsOfTheOthers()
+        Dim token = Guid.NewGuid().ToString("N").Substring(0, 8)
+        ' Renaming, completing and assigning at once gives Complete, AddComment (no rule here) and Edit.
+        Dim member As User = Nothing
+        Assign(RuleAndTask(token, member, Operation.Edit, Operation.Complete), member, "Task " & token & " done", TaskStatus.DefaultStatuses.Complete)
+        Dim mails = SentAfter(token, 2)
+        Assert.Equal(2, mails.Count)
+        Assert.Single(mails.FindAll(Function(m) m.Contains("Task completed by Administrator")))
+        Assert.Single(mails.FindAll(Function(m) m.Contains("Task edited by Administrator")))
+    End Sub
+
     <Fact>
     Public Sub MailWithoutServerIsNotSentAndAFailedSendIsLogged()
         Dim ops = CType(Solvetix.Core.Mapping.MapperRegistry.GetMapper(GetType(UserOptions)), ZalteRex.DataFacade.Operations.DACUserOps)
