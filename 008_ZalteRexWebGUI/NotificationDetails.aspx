@@ -25,7 +25,8 @@
 <tr><td></td><td><table><tr><td>All users<br><asp:ListBox id="listBoxBrowseUsers" DataSource='<%# ListAllUsers %>' DataTextField="DisplayName" DataValueField="UserID" Rows="6" runat="server" /></td>
 <td>Added<br><asp:ListBox id="listBoxAddedUsers" DataSource='<%# ListAditionalUsers %>' DataTextField="DisplayName" DataValueField="UserID" Rows="6" runat="server" /></td></tr></table>
 <input type="hidden" name="inputAddedUsers" value=""><input type="hidden" name="inputRemovedUsers" value="">
-<sc:MyImageButton id="buttonAddNew" ImageUrl="images/up.gif" AlternateText="Add" Visible="false" runat="server" /></td></tr>
+<sc:MyImageButton id="buttonAddNew" ImageUrl="images/btn_add.svg" AlternateText="Add" OnClientClick="addUsers(); return false;" CausesValidation="false" runat="server" />
+<sc:MyImageButton id="buttonRemove" ImageUrl="images/btn_remove.svg" AlternateText="Remove" OnClientClick="removeUsers(); return false;" CausesValidation="false" runat="server" /></td></tr>
 <tr><td><asp:Label id="labelOptions" Text="Notify on" runat="server" /></td><td>
 <table class="grid"><tr><th></th><th>Add</th><th>Edit</th><th>Assign</th><th>Complete</th><th>Delete</th><th>Assignees changed</th></tr>
 <asp:Repeater id="repeaterTask" DataSource='<%# taskTypes %>' runat="server"><ItemTemplate>

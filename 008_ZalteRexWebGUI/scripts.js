@@ -28,3 +28,23 @@ function BillingEnabler(n) {
   if (h) h.disabled = n != 2; if (f) f.disabled = n != 3;
 }
 function PrepareControls() { flag = '0'; }
+// NotificationDetails: Add copies the users selected under "All users" to "Added", Remove takes the selected ones off
+// it; each change is noted in inputAddedUsers / inputRemovedUsers as "<user id>-<order of the change>", the order in
+// which the code-behind applies them.
+var userChanges = 0;
+function addUsers() {
+  var all = byId('listBoxBrowseUsers'), added = byId('listBoxAddedUsers'), f = document.forms[0];
+  for (var i = 0; i < all.options.length; i++) {
+    var o = all.options[i], found = false;
+    for (var j = 0; j < added.options.length; j++) if (added.options[j].value == o.value) found = true;
+    if (!o.selected || found) continue;
+    added.options[added.options.length] = new Option(o.text, o.value);
+    f.inputAddedUsers.value += ' ' + o.value + '-' + userChanges++;
+    f.checkBoxManageUsers.checked = true;
+  }
+}
+function removeUsers() {
+  var added = byId('listBoxAddedUsers'), f = document.forms[0];
+  for (var i = added.options.length - 1; i >= 0; i--)
+    if (added.options[i].selected) { f.inputRemovedUsers.value += ' ' + added.options[i].value + '-' + userChanges++; added.remove(i); }
+}

@@ -82,7 +82,7 @@ namespace CsTests
                 "Password", "pw", "ConfirmPassword", "pw", "Roles", role, "CustList", company);
         }
 
-        static object Sql(string sql, params object[] values)
+        internal static object Sql(string sql, params object[] values)
         {
             using (var c = new SqlConnection("server=127.0.0.1,14330;Trusted_Connection=false;database=ZalteRexWebTest;uid=sa;pwd=x;Pooling=false"))
             using (var cmd = new SqlCommand(sql, c))

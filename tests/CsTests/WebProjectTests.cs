@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Diagnostics;
 using System.IO;
 using System.Net;
 using System.Text;
@@ -180,8 +181,62 @@ namespace CsTests
             string page = Click(b.Get(server.Url + "NotificationList.aspx?id=" + pid), "buttonCreateNewNotification");
             Assert.Contains("NotificationDetails.aspx?id=0", b.Location.AbsoluteUri);
             Assert.Contains("Enter a title.", Click(page, "buttonSave_1", "textBoxTitle", ""));
-            page = Click(b.Get(b.Location.AbsoluteUri), "buttonSave_1", "textBoxTitle", "Rule" + run, "radio", "PM", "checkBoxAddTask", "on");
+            page = Click(b.Get(b.Location.AbsoluteUri), "buttonSave_1", "textBoxTitle", "Rule" + run, "radio", "PM", "checkBoxAddCommentTask", "on");
             Assert.Contains(">Rule" + run + "</a>", page);
+            string id = Regex.Match(page, "NotificationDetails.aspx\\?id=(\\d+)\">Rule" + run + "<").Groups[1].Value;
+            // The assignee action (AddComment) has its column.
+            Assert.Contains("name=\"checkBoxAddCommentTask\" checked", b.Get(server.Url + "NotificationDetails.aspx?id=" + id));
+        }
+
+        // The page as a browser runs it: headless Chromium loads it (scripts from the web root), runs the script and gives
+        // back the form as it would post it then, with the given image button clicked.
+        string[] InBrowser(string page, string script, string button)
+        {
+            string name = "zxchrome" + Guid.NewGuid().ToString("N"), file = Path.Combine(server.Root, name + ".html"), dir = Path.Combine(Path.GetTempPath(), name);
+            File.WriteAllText(file, page.Replace("<head>", "<head><base href=\"file://" + server.Root + "/\">") +
+                "<script>" + script + "; document.body.setAttribute('data-form', new URLSearchParams(new FormData(document.forms[0])));</script>");
+            var psi = new ProcessStartInfo("/usr/bin/chromium", "--headless --no-sandbox --disable-gpu --disable-background-networking --disable-component-update " +
+                "--disable-sync --no-first-run --user-data-dir=" + dir + " --dump-dom file://" + file) { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true };
+            string dom;
+            using (var p = Process.Start(psi)) { p.ErrorDataReceived += (s, e) => { }; p.BeginErrorReadLine(); dom = p.StandardOutput.ReadToEnd(); p.WaitForExit(); }
+            File.Delete(file); Directory.Delete(dir, true);
+            var form = new List<string> { button + ".x", "1", button + ".y", "1" };
+            foreach (string pair in WebUtility.HtmlDecode(Regex.Match(dom, "data-form=\"([^\"]*)\"").Groups[1].Value).Split('&'))
+                form.AddRange(Array.ConvertAll(pair.Split('='), WebUtility.UrlDecode));
+            return form.ToArray();
+        }
+
+        // The messages the SMTP server of scripts/mail.sh has written to the address that contain the text, after a wait.
+        static int Mails(string address, string text, int atLeast)
+        {
+            int n = 0;
+            for (int i = 0; i < 150 && (n < atLeast || i < 15); i++, System.Threading.Thread.Sleep(200))
+                n = Array.FindAll(Directory.GetFiles("/tmp/zalterex-mail/smtp/new"), f => { string m = File.ReadAllText(f); return m.Contains(address) && m.Contains(text); }).Length;
+            return n;
+        }
+
+        [Fact]
+        public void UserAddedToARuleOnThePageGetsItsMailsAndOneRemovedNoLonger()
+        {
+            int pid = NewProject("R" + run);
+            Click(b.Get(server.Url + "UserDetail.aspx"), "topButtons$SaveNClose", "UserName", "m" + run, "DisplayName", "Mail " + run,
+                "Email", "m" + run + "@localhost", "Password", "pw", "ConfirmPassword", "pw", "Roles", "3");
+            try
+            {
+                // Selects the user in one list and clicks a button; a new rule sends its Task Add mails to the users it lists.
+                string pick = "var l = byId('{0}'); for (var i = 0; i < l.options.length; i++) l.options[i].selected = l.options[i].text == 'Mail " + run +
+                    "'; byId('{1}').click(); document.forms[0].textBoxTitle.value = 'Mails" + run + "'";
+                string url = server.Url + "NotificationDetails.aspx?id=0&projectid=" + pid;
+                b.Submit(url, "", InBrowser(b.Get(url), string.Format(pick, "listBoxBrowseUsers", "buttonAddNew"), "buttonSave_1"));
+                NewItem("task", "Sent" + run, pid);
+                Assert.Equal(1, Mails("m" + run + "@localhost", "Sent" + run, 1));
+                string page = b.Get(server.Url + "NotificationList.aspx?id=" + pid);
+                url = server.Url + "NotificationDetails.aspx?id=" + Regex.Match(page, "NotificationDetails.aspx\\?id=(\\d+)\">Mails" + run + "<").Groups[1].Value;
+                b.Submit(url, "", InBrowser(b.Get(url), string.Format(pick, "listBoxAddedUsers", "buttonRemove"), "buttonSave_1"));
+                NewItem("task", "Kept" + run, pid);
+                Assert.Equal(0, Mails("m" + run + "@localhost", "Kept" + run, 0));
+            }
+            finally { WebAdminTests.Sql("DELETE FROM TT_Users WHERE UserName = @p0", "m" + run); }
         }
 
         [Fact]
