@@ -103,12 +103,16 @@ namespace Solvetix.Core
 
 		/// <summary>
 		/// Empties the mapper registry and creates one instance of every concrete MapperBase
-		/// subclass in the mapper assemblies; each registers itself while it is constructed.
+		/// subclass in the mapper assemblies and in the core itself (DACFieldDesc), whether or not
+		/// the configuration names it; each registers itself while it is constructed.
 		/// </summary>
 		public static void ReloadMappers()
 		{
 			MapperRegistry.Clear();
-			foreach (Assembly ass in MapperAssemblies)
+			ArrayList assemblies = new ArrayList(MapperAssemblies);
+			if (!assemblies.Contains(typeof(Configuration).Assembly))
+				assemblies.Add(typeof(Configuration).Assembly);
+			foreach (Assembly ass in assemblies)
 				foreach (Type t in ass.GetExportedTypes())
 					if (t.IsSubclassOf(typeof(MapperBase)) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null)
 						Activator.CreateInstance(t);

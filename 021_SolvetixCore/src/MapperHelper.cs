@@ -78,6 +78,10 @@ namespace Solvetix.Core
                 {
                 }
             }
+            // The core's own types (the metadata lists) are found whether or not the configuration names the core.
+            Type own = typeof(MapperHelper).Assembly.GetType(persistedType);
+            if (own != null)
+                return Activator.CreateInstance(own);
             throw new TypeLoadException("The type '" + persistedType + "' can not be loaded from entity assemblies");
         }
 
