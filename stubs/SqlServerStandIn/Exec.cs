@@ -2,7 +2,8 @@
 // and answers in TDS (COLMETADATA/ROW/DONE, ERROR), with the column types SqlClient callers expect.
 // Table-valued functions: CREATE FUNCTION f(@a ..) RETURNS TABLE AS RETURN (SELECT ..) is kept as T-SQL text in the
 // database's table standin_routines; a call in FROM (ep_requestOwnTasks) becomes a derived table of that SELECT with
-// the arguments in place of the parameters. sp_dbcmptlevel and sp_configure are answered here; another procedure
+// the arguments in place of the parameters. A procedure (CREATE PROCEDURE p [@a ..] AS <statements>) is kept there
+// too and a call runs its statements as a batch. sp_dbcmptlevel and sp_configure are answered here; another procedure
 // is CALLed when MariaDB has it, else answered as a no-op.
 using System;
 using System.Collections.Generic;
@@ -28,7 +29,7 @@ namespace SqlServerStandIn
         {
             var toks = TSql.Lex(text);
             if (Program.Log) Console.Error.WriteLine($"[{spid}:{curDb}] {text.Trim()}" + (ps == null ? "" : " | " + string.Join(", ", ps.Select(p => p.Name + "=" + p.Value))));
-            if (toks.Count > 2 && toks[0].Is("CREATE", "ALTER") && toks[1].Is("FUNCTION") && toks.Any(t => t.Is("RETURNS"))) return DefineRoutine(toks, text, inProc);
+            if (toks.Count > 2 && toks[0].Is("CREATE", "ALTER") && (toks[1].Is("FUNCTION") && toks.Any(t => t.Is("RETURNS")) || toks[1].Is("PROCEDURE", "PROC"))) return DefineRoutine(toks, text, inProc);
             try { toks = TSql.ExpandTvfs(toks, FindRoutine); } catch (MySqlException e) { return Fail(e.Number, e.Message); }
             var stmts = TSql.Split(toks);
             var known = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
@@ -316,6 +317,8 @@ namespace SqlServerStandIn
                         return true;
                     }
             }
+            var kept = FindRoutine(n);
+            if (kept != null) return Batch(kept.Body, args.Select((a, i) => new Param { Name = a.Name ?? kept.Params.ElementAtOrDefault(i), Value = a.Value }).ToList(), inProc);
             try
             {
                 using (var c = new MySqlCommand("SELECT COUNT(*) FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA=DATABASE() AND ROUTINE_NAME=@n AND ROUTINE_TYPE='PROCEDURE'", my))
@@ -351,20 +354,23 @@ namespace SqlServerStandIn
             return map.TryGetValue(Bare(name), out var rt) ? rt : null;
         }
 
-        // CREATE FUNCTION name (@a type, ...) RETURNS TABLE AS RETURN ( SELECT ... )
+        // CREATE FUNCTION name (@a type, ...) RETURNS TABLE AS RETURN ( SELECT ... ); CREATE PROCEDURE name [@a type, ...] AS ...
         bool DefineRoutine(List<Tok> t, string text, bool inProc)
         {
+            bool proc = t[1].Is("PROCEDURE", "PROC");
             int i = 2; string name = t[i].Text; while (i + 2 < t.Count && t[i + 1].IsOp(".")) { i += 2; name = t[i].Text; }
-            var pars = new List<string>(); int asAt = -1;
+            var pars = new List<string>(); int asAt = -1, first = i + 1;
             for (i++; i < t.Count; i++)
             {
-                if (t[i].Text.StartsWith("@") && (t[i - 1].IsOp("(") || t[i - 1].IsOp(","))) pars.Add(t[i].Text);
+                if (t[i].Text.StartsWith("@") && (t[i - 1].IsOp("(") || t[i - 1].IsOp(",") || i == first)) pars.Add(t[i].Text);
                 else if (t[i].Is("AS")) { asAt = i; break; }
             }
             int b = asAt + 1, end = t.Count - 1; while (end > b && t[end].IsOp(";")) end--;
-            if (asAt < 0 || b + 2 > end || !t[b].Is("RETURN") || !t[b + 1].IsOp("(") || !t[end].IsOp(")"))
+            if (proc && (asAt < 0 || b >= t.Count))
+                return Fail(40000, "The SQL Server stand-in keeps only procedures written CREATE PROCEDURE name [@a type, ...] AS <statements>.");
+            if (!proc && (asAt < 0 || b + 2 > end || !t[b].Is("RETURN") || !t[b + 1].IsOp("(") || !t[end].IsOp(")")))
                 return Fail(40000, "The SQL Server stand-in keeps only inline table-valued functions (RETURNS TABLE AS RETURN (SELECT ...)).");
-            string body = text.Substring(t[b + 2].Pos, t[end].Pos - t[b + 2].Pos);
+            string body = proc ? text.Substring(t[b].Pos) : text.Substring(t[b + 2].Pos, t[end].Pos - t[b + 2].Pos);
             try
             {
                 Exec("CREATE TABLE IF NOT EXISTS standin_routines (name VARCHAR(128) PRIMARY KEY, params TEXT, body LONGTEXT)");
