@@ -22,7 +22,7 @@ namespace CsTests
         static readonly string Repo = Path.GetFullPath(Path.Combine(Bin, "..", "..", "..", "..", ".."));
         static readonly string Conn = "server=127.0.0.1,14330;Trusted_Connection=false;database={0};uid=sa;pwd=x;";
 
-        static string Isolated(CrossAppDomainDelegate body, string root, string conn)
+        static string Isolated(CrossAppDomainDelegate body, string root, string conn, string type = "Clean")
         {
             var setup = AppDomain.CurrentDomain.SetupInformation;
             setup.ShadowCopyFiles = "false";
@@ -31,6 +31,7 @@ namespace CsTests
             {
                 d.SetData("root", root);
                 d.SetData("conn", conn);
+                d.SetData("type", type);
                 d.DoCallBack(body);
                 return (string)d.GetData("result");
             }
@@ -153,7 +154,7 @@ namespace CsTests
         static void InstallAll()
         {
             AppDomain.CurrentDomain.SetData("result", App.InstallInSilentMode(new Dictionary<string, object> {
-                { "DBInstallType", "Clean" }, { "RootDir", AppDomain.CurrentDomain.GetData("root") }, { "Alias", "ep" },
+                { "DBInstallType", AppDomain.CurrentDomain.GetData("type") }, { "RootDir", AppDomain.CurrentDomain.GetData("root") }, { "Alias", "ep" },
                 { "AppRoot", "http://127.0.0.1:18087/" }, { "TrialLicense", false }, { "DBConnectionString", AppDomain.CurrentDomain.GetData("conn") },
                 { "AttachmentSaveMode", RenmeVio.ZalteRex.Service.Enums.AttachmentSaveModeID.Database } }).ToString());
         }
@@ -182,6 +183,60 @@ namespace CsTests
             finally
             {
                 foreach (string name in new[] { "/tmp/zalterex-18087/fcgi.pid", "/tmp/zalterex-18087/nginx.pid" })
+                    if (File.Exists(name)) System.Diagnostics.Process.Start("kill", File.ReadAllText(name).Trim()).WaitForExit();
+                File.Delete(IsolatedZip);
+                Directory.Delete(root, true);
+                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, "master") + "Pooling=false"))
+                { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS [" + db + "]", c).ExecuteNonQuery(); }
+            }
+        }
+
+        static string SignIn(Browser b, string url, string user)
+        {
+            string login = b.Get(url + "Authentication.aspx");
+            b.Submit(b.Location.AbsoluteUri, login, "userName", user, "password", "epdemo", "External", "Sign in");
+            return b.Get(url + "ProjectList.aspx");
+        }
+
+        [Fact]
+        public void DemoInstallMakesTheDemoDataThatADemoSiteRestoresAfterSignOff()
+        {
+            string db = "ep_demo_" + Guid.NewGuid().ToString("N").Substring(0, 8), url = "http://127.0.0.1:18089/";
+            string root = Path.Combine(Path.GetTempPath(), "ep_demo_" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(root);
+            WriteLicence(root);
+            File.Copy(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
+            try
+            {
+                Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db), "Demo"));
+                // The demo time entries are dated today or yesterday (RefreshDemoData).
+                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, db) + "Pooling=false"))
+                {
+                    c.Open();
+                    var cmd = new System.Data.SqlClient.SqlCommand("SELECT COUNT(*) FROM TT_EntryLog WHERE EntryDate < @p0", c);
+                    cmd.Parameters.AddWithValue("@p0", DateTime.Today.AddDays(-1));
+                    Assert.Equal(0, (int)cmd.ExecuteScalar());
+                    Assert.NotEqual(0, (int)new System.Data.SqlClient.SqlCommand("SELECT COUNT(*) FROM TT_EntryLog", c).ExecuteScalar());
+                }
+                string config = Path.Combine(root, "web.config");
+                File.WriteAllText(config, File.ReadAllText(config).Replace("<ZalteRexConfig>", "<ZalteRexConfig><DemoMode value=\"yes\" />"));
+                var psi = new System.Diagnostics.ProcessStartInfo("bash", Path.Combine(Repo, "scripts", "start.sh")) { UseShellExecute = false, RedirectStandardOutput = true };
+                string[] env = { "WEBROOT", root, "WEBPORT", "18089", "FCGIPORT", "19089", "DBNAME", db, "NOBUILD", "1" };
+                for (int i = 0; i < env.Length; i += 2) psi.EnvironmentVariables[env[i]] = env[i + 1];
+                using (var p = System.Diagnostics.Process.Start(psi)) { p.StandardOutput.ReadToEnd(); p.WaitForExit(); Assert.Equal(0, p.ExitCode); }
+                // A demo user signs in with the demo password and deletes a project; signing off puts it back.
+                var b = new Browser();
+                string page = SignIn(b, url, "pmiller");
+                string id = System.Text.RegularExpressions.Regex.Match(page, "ProjectDetails.aspx\\?id=(\\d+)\">Mobile App<").Groups[1].Value;
+                page = b.Get(url + "ProjectDetails.aspx?id=" + id);
+                b.Submit(b.Location.AbsoluteUri, page, WebProjectTests.Form(page, "DeleteBtn1.x", "1", "DeleteBtn1.y", "1"));
+                Assert.DoesNotContain(">Mobile App<", b.Get(url + "ProjectList.aspx"));
+                b.Get(url + "DoLogoff.aspx");
+                Assert.Contains(">Mobile App<", SignIn(b, url, "pmiller"));
+            }
+            finally
+            {
+                foreach (string name in new[] { "/tmp/zalterex-18089/fcgi.pid", "/tmp/zalterex-18089/nginx.pid" })
                     if (File.Exists(name)) System.Diagnostics.Process.Start("kill", File.ReadAllText(name).Trim()).WaitForExit();
                 File.Delete(IsolatedZip);
                 Directory.Delete(root, true);

@@ -26,7 +26,7 @@ namespace CsTests
         }
 
         // The page's form as a browser posts it, changed by name/value pairs; an image button is clicked as "name.x".
-        static string[] Form(string page, params string[] changes)
+        internal static string[] Form(string page, params string[] changes)
         {
             var f = new Dictionary<string, string>();
             foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
