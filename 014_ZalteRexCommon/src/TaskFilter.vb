@@ -82,10 +82,10 @@ Public Class TaskFilter
                             AddCondition("CreationDate <= " & GetStringValue(tmpDateTime.ToString))
 
                         Case FilterField.Customer
-                            ' Int32.MaxValue marks the choice for tasks with no customer, which is
-                            ' matched with IS NULL instead of an ID.
+                            ' Int32.MaxValue marks the choice for tasks with no customer: CustomerID 0
+                            ' as the pages store a project without one, or null.
                             If fVal(i) = Int32.MaxValue Then
-                                AddCondition("CustomerID IS NULL")
+                                AddCondition("(CustomerID IS NULL OR CustomerID = 0)")
                             Else
                                 AddCondition("CustomerID = " & GetStringValue(fVal(i)))
                             End If

@@ -97,11 +97,13 @@ namespace CsTests
         }
 
         [Fact]
-        public void NoCustomerFilterListsAProjectWithoutCustomer()
+        public void NoCustomerFilterListsAProjectAndABugWithoutCustomer()
         {
-            NewProject("0N" + run);
+            NewItem("bug", "NoCust" + run, NewProject("0N" + run));
             string page = b.Get(server.Url + "ProjectList.aspx");
             Assert.Contains(">0N" + run + "</a>", Post(page, "ddlCustomer", int.MaxValue.ToString(), "__EVENTTARGET", "ddlCustomer"));
+            page = b.Get(server.Url + "BugList.aspx");
+            Assert.Contains(">NoCust" + run + "</a>", Post(page, "ddlCustomer", int.MaxValue.ToString(), "__EVENTTARGET", "ddlCustomer"));
         }
 
         [Fact]
