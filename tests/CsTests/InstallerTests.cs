@@ -159,36 +159,52 @@ namespace CsTests
                 { "AttachmentSaveMode", RenmeVio.ZalteRex.Service.Enums.AttachmentSaveModeID.Database } }).ToString());
         }
 
-        [Fact]
-        public void WholeInstallServesTheLoginPage()
+        // A whole silent install (database install type) into a new folder and database; installed gets the folder and
+        // the connection string, then scripts/start.sh serves the folder on the port and served gets the site's address.
+        // Site, folder and database are taken down afterwards.
+        static void WholeInstall(string type, int port, Action<string, string> installed, Action<string> served)
         {
-            string db = "ep_full_" + Guid.NewGuid().ToString("N").Substring(0, 8);
-            string root = Path.Combine(Path.GetTempPath(), "ep_full_" + Guid.NewGuid().ToString("N"));
+            string db = "ep_" + type.ToLower() + "_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            string root = Path.Combine(Path.GetTempPath(), "ep_" + type.ToLower() + "_" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(root);
             WriteLicence(root);
             // The package the installer's build makes from the web root.
             File.Copy(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
             try
             {
-                Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db)));
-                Assert.Single(Regex.Matches(File.ReadAllText(Path.Combine(root, "web.config")), "<machineKey "));
+                Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db), type));
+                installed(root, string.Format(Conn, db));
                 var psi = new System.Diagnostics.ProcessStartInfo("bash", Path.Combine(Repo, "scripts", "start.sh")) { UseShellExecute = false, RedirectStandardOutput = true };
-                string[] env = { "WEBROOT", root, "WEBPORT", "18087", "FCGIPORT", "19087", "DBNAME", db, "NOBUILD", "1" };
+                string[] env = { "WEBROOT", root, "WEBPORT", port.ToString(), "FCGIPORT", (port + 1000).ToString(), "DBNAME", db, "NOBUILD", "1" };
                 for (int i = 0; i < env.Length; i += 2) psi.EnvironmentVariables[env[i]] = env[i + 1];
                 using (var p = System.Diagnostics.Process.Start(psi)) { p.StandardOutput.ReadToEnd(); p.WaitForExit(); Assert.Equal(0, p.ExitCode); }
-                string page = new Browser().Get("http://127.0.0.1:18087/Authentication.aspx");
-                Assert.Contains("name=\"userName\"", page);
-                Assert.Contains("name=\"password\"", page);
+                served("http://127.0.0.1:" + port + "/");
             }
             finally
             {
-                foreach (string name in new[] { "/tmp/zalterex-18087/fcgi.pid", "/tmp/zalterex-18087/nginx.pid" })
-                    if (File.Exists(name)) System.Diagnostics.Process.Start("kill", File.ReadAllText(name).Trim()).WaitForExit();
+                foreach (string name in new[] { "fcgi.pid", "nginx.pid" })
+                {
+                    string pid = "/tmp/zalterex-" + port + "/" + name;
+                    if (File.Exists(pid)) System.Diagnostics.Process.Start("kill", File.ReadAllText(pid).Trim()).WaitForExit();
+                }
                 File.Delete(IsolatedZip);
                 Directory.Delete(root, true);
                 using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, "master") + "Pooling=false"))
                 { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS [" + db + "]", c).ExecuteNonQuery(); }
             }
+        }
+
+        [Fact]
+        public void WholeInstallServesTheLoginPage()
+        {
+            WholeInstall("Clean", 18087,
+                (root, conn) => Assert.Single(Regex.Matches(File.ReadAllText(Path.Combine(root, "web.config")), "<machineKey ")),
+                url =>
+                {
+                    string page = new Browser().Get(url + "Authentication.aspx");
+                    Assert.Contains("name=\"userName\"", page);
+                    Assert.Contains("name=\"password\"", page);
+                });
         }
 
         static string SignIn(Browser b, string url, string user)
@@ -201,16 +217,10 @@ namespace CsTests
         [Fact]
         public void DemoInstallMakesTheDemoDataThatADemoSiteRestoresAfterSignOff()
         {
-            string db = "ep_demo_" + Guid.NewGuid().ToString("N").Substring(0, 8), url = "http://127.0.0.1:18089/";
-            string root = Path.Combine(Path.GetTempPath(), "ep_demo_" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(root);
-            WriteLicence(root);
-            File.Copy(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
-            try
+            WholeInstall("Demo", 18089, (root, conn) =>
             {
-                Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db), "Demo"));
                 // The demo time entries are dated today or yesterday (RefreshDemoData).
-                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, db) + "Pooling=false"))
+                using (var c = new System.Data.SqlClient.SqlConnection(conn + "Pooling=false"))
                 {
                     c.Open();
                     var cmd = new System.Data.SqlClient.SqlCommand("SELECT COUNT(*) FROM TT_EntryLog WHERE EntryDate < @p0", c);
@@ -220,29 +230,18 @@ namespace CsTests
                 }
                 string config = Path.Combine(root, "web.config");
                 File.WriteAllText(config, File.ReadAllText(config).Replace("<ZalteRexConfig>", "<ZalteRexConfig><DemoMode value=\"yes\" />"));
-                var psi = new System.Diagnostics.ProcessStartInfo("bash", Path.Combine(Repo, "scripts", "start.sh")) { UseShellExecute = false, RedirectStandardOutput = true };
-                string[] env = { "WEBROOT", root, "WEBPORT", "18089", "FCGIPORT", "19089", "DBNAME", db, "NOBUILD", "1" };
-                for (int i = 0; i < env.Length; i += 2) psi.EnvironmentVariables[env[i]] = env[i + 1];
-                using (var p = System.Diagnostics.Process.Start(psi)) { p.StandardOutput.ReadToEnd(); p.WaitForExit(); Assert.Equal(0, p.ExitCode); }
+            }, url =>
+            {
                 // A demo user signs in with the demo password and deletes a project; signing off puts it back.
                 var b = new Browser();
                 string page = SignIn(b, url, "pmiller");
-                string id = System.Text.RegularExpressions.Regex.Match(page, "ProjectDetails.aspx\\?id=(\\d+)\">Mobile App<").Groups[1].Value;
+                string id = Regex.Match(page, "ProjectDetails.aspx\\?id=(\\d+)\">Mobile App<").Groups[1].Value;
                 page = b.Get(url + "ProjectDetails.aspx?id=" + id);
-                b.Submit(b.Location.AbsoluteUri, page, WebProjectTests.Form(page, "DeleteBtn1.x", "1", "DeleteBtn1.y", "1"));
+                b.Submit(b.Location.AbsoluteUri, page, Browser.Form(page, "DeleteBtn1.x", "1", "DeleteBtn1.y", "1"));
                 Assert.DoesNotContain(">Mobile App<", b.Get(url + "ProjectList.aspx"));
                 b.Get(url + "DoLogoff.aspx");
                 Assert.Contains(">Mobile App<", SignIn(b, url, "pmiller"));
-            }
-            finally
-            {
-                foreach (string name in new[] { "/tmp/zalterex-18089/fcgi.pid", "/tmp/zalterex-18089/nginx.pid" })
-                    if (File.Exists(name)) System.Diagnostics.Process.Start("kill", File.ReadAllText(name).Trim()).WaitForExit();
-                File.Delete(IsolatedZip);
-                Directory.Delete(root, true);
-                using (var c = new System.Data.SqlClient.SqlConnection(string.Format(Conn, "master") + "Pooling=false"))
-                { c.Open(); new System.Data.SqlClient.SqlCommand("DROP DATABASE IF EXISTS [" + db + "]", c).ExecuteNonQuery(); }
-            }
+            });
         }
 
         class StringSource : IStaticDataSource

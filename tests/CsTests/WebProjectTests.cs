@@ -25,34 +25,7 @@ namespace CsTests
             b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
         }
 
-        // The page's form as a browser posts it, changed by name/value pairs; an image button is clicked as "name.x".
-        internal static string[] Form(string page, params string[] changes)
-        {
-            var f = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
-            {
-                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
-                if (name == null || name.StartsWith("__") || type == "submit" || type == "image" || type == "file") continue;
-                if ((type == "checkbox" || type == "radio") && !a.Contains("checked")) continue;
-                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
-            }
-            foreach (Match m in Regex.Matches(page, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
-                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
-            }
-            for (int i = 0; i < changes.Length; i += 2) f[changes[i]] = changes[i + 1];
-            var list = new List<string>();
-            foreach (var kv in f) { list.Add(kv.Key); list.Add(kv.Value); }
-            return list.ToArray();
-        }
-
-        static string Attr(string a, string name)
-        {
-            Match m = Regex.Match(a, "\\b" + name + "=\"([^\"]*)\"");
-            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
-        }
+        static string[] Form(string page, params string[] changes) => Browser.Form(page, changes);
 
         string Post(string page, params string[] changes) => b.Submit(b.Location.AbsoluteUri, page, Form(page, changes));
         string Click(string page, string image, params string[] changes)

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using System.Data.SqlClient;
 using System.Globalization;
 using System.Net;
 using System.Text.RegularExpressions;
@@ -17,46 +16,11 @@ namespace CsTests
         static readonly string Today = DateTime.Today.ToString("M/d/yyyy", CultureInfo.InvariantCulture);
         public WebReportTests(LicensedWebServer server) { this.server = server; }
 
-        static object Sql(string sql, params object[] values)
-        {
-            using (var c = new SqlConnection("server=127.0.0.1,14330;Trusted_Connection=false;database=ZalteRexWebTest;uid=sa;pwd=x;Pooling=false"))
-            using (var cmd = new SqlCommand(sql, c))
-            {
-                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                c.Open();
-                return cmd.ExecuteScalar();
-            }
-        }
+        static object Sql(string sql, params object[] values) => WebAdminTests.Sql(sql, values);
 
-        // The page's form as a browser posts it, changed by name/value pairs; an image button is clicked as "name.x".
-        static string Click(Browser b, string page, string image, params string[] changes)
-        {
-            var f = new Dictionary<string, string>();
-            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
-            {
-                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
-                if (name == null || name.StartsWith("__") || type == "submit" || type == "image") continue;
-                if ((type == "checkbox" || type == "radio") && !a.Contains("checked")) continue;
-                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
-            }
-            foreach (Match m in Regex.Matches(page, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
-            {
-                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
-                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
-                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
-            }
-            for (int i = 0; i < changes.Length; i += 2) f[changes[i]] = changes[i + 1];
-            f[image + ".x"] = "1"; f[image + ".y"] = "1";
-            var list = new List<string>();
-            foreach (var kv in f) { list.Add(kv.Key); list.Add(kv.Value); }
-            return b.Submit(b.Location.AbsoluteUri, page, list.ToArray());
-        }
-
-        static string Attr(string a, string name)
-        {
-            Match m = Regex.Match(a, "\\b" + name + "=\"([^\"]*)\"");
-            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
-        }
+        // The page's form as a browser posts it, changed by name/value pairs, with the image button clicked.
+        static string Click(Browser b, string page, string image, params string[] changes) =>
+            b.Submit(b.Location.AbsoluteUri, page, Browser.Form(page, new List<string>(changes) { image + ".x", "1", image + ".y", "1" }.ToArray()));
 
         static string Link(string page, string target) => WebUtility.HtmlDecode(Regex.Match(page, "(?:href|src)=\"(" + target + "[^\"]*)\"").Groups[1].Value);
 

@@ -93,6 +93,37 @@ namespace CsTests
 
         public string Get(string url) => Send(url, null);
 
+        // The page's form as a browser posts it (inputs, checked boxes, selected options), changed by name/value pairs
+        // (a null value leaves the field out); an image button is clicked as "name.x".
+        public static string[] Form(string page, params string[] changes)
+        {
+            var f = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(page, "<input([^>]*)>"))
+            {
+                string a = m.Groups[1].Value, type = Attr(a, "type") ?? "text", name = Attr(a, "name");
+                if (name == null || name.StartsWith("__") || type == "submit" || type == "image" || type == "file") continue;
+                if ((type == "checkbox" || type == "radio") && !a.Contains("checked")) continue;
+                f[name] = Attr(a, "value") ?? (type == "checkbox" ? "on" : "");
+            }
+            foreach (Match m in Regex.Matches(page, "<select[^>]*name=\"([^\"]*)\"[^>]*>(.*?)</select>", RegexOptions.Singleline))
+            {
+                Match o = Regex.Match(m.Groups[2].Value, "<option selected=\"selected\" value=\"([^\"]*)\"");
+                if (!o.Success) o = Regex.Match(m.Groups[2].Value, "<option value=\"([^\"]*)\"");
+                if (o.Success) f[WebUtility.HtmlDecode(m.Groups[1].Value)] = WebUtility.HtmlDecode(o.Groups[1].Value);
+            }
+            for (int i = 0; i < changes.Length; i += 2)
+                if (changes[i + 1] == null) f.Remove(changes[i]); else f[changes[i]] = changes[i + 1];
+            var list = new List<string>();
+            foreach (var kv in f) { list.Add(kv.Key); list.Add(kv.Value); }
+            return list.ToArray();
+        }
+
+        static string Attr(string a, string name)
+        {
+            Match m = Regex.Match(a, "\\b" + name + "=\"([^\"]*)\"");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
+        }
+
         // Posts the page's form back with the given fields, as a click on a button of the page does.
         public string Submit(string url, string page, params string[] fields)
         {
