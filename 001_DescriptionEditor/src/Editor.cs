@@ -50,6 +50,7 @@ namespace DescriptionEditor {
             }
             MatchCollection matches;
             Regex r = new Regex("(?<=<)(\\w+)(?=[\\s/>])", RegexOptions.IgnoreCase);
+            Regex tagRegex = new Regex("<\\w+\\b(?:[^>\"']|\"[^\"]*\"|'[^']*')*>");
             string returnString = unfiltered;
 
             StringCollection tagsCollection = new StringCollection();
@@ -66,8 +67,17 @@ namespace DescriptionEditor {
                         }
                     }
                 }
+                returnString = tagRegex.Replace(returnString, new MatchEvaluator(RemoveEventAttributes));
             } while (returnString != previous);
             return returnString;
+        }
+
+        private static string RemoveEventAttributes(Match tag) {
+            return Regex.Replace(tag.Value, "([^\\s/>=\"']+)(\\s*=\\s*(\"[^\"]*\"|'[^']*'|[^\\s>]*))?", new MatchEvaluator(DropEventAttribute));
+        }
+
+        private static string DropEventAttribute(Match attr) {
+            return attr.Groups[1].Value.StartsWith("on", StringComparison.OrdinalIgnoreCase) ? "" : attr.Value;
         }
 		
         public string Text {
