@@ -4,6 +4,7 @@ using System.Data.SqlClient;
 using System.Collections;
 using System.Runtime.Remoting.Contexts;
 using System.Text;
+using System.Text.RegularExpressions;
 using Solvetix.Core;
 using Solvetix.Core.Interfaces;
 using Solvetix.Core.Mapping;
@@ -44,6 +45,7 @@ namespace Solvetix.Core.Data
 			object[] args = new object[1];
 			args[0] = ds;
 			PostProcessRequest.DynamicInvoke( args );
+			ds = (DataSet)args[0];
 		}
 
 		private void attachPostProcessHandler( PostProcessDataSetHandler target )
@@ -134,7 +136,7 @@ namespace Solvetix.Core.Data
 
 						Array a = (Array)val;
 						if(a.Length==0)
-							strSQL = strSQL.Replace("@p"+j.ToString(), "(0)");
+							strSQL = Regex.Replace(strSQL, "@p"+j.ToString()+"(?!\\d)", "(0)");
 						string strValList = "";
 						ArrayList elemParams = new ArrayList();
 						for(int k=0; k<a.Length; k++)
@@ -155,7 +157,7 @@ namespace Solvetix.Core.Data
 
 						if(!bBinaryDetected)
 						{
-							strSQL = strSQL.Replace("@p"+j.ToString(), "("+strValList+")");
+							strSQL = Regex.Replace(strSQL, "@p"+j.ToString()+"(?!\\d)", "("+strValList+")");
 							foreach(SqlParameter elemParam in elemParams)
 								cmd.Parameters.Add(elemParam);
 						}
@@ -169,6 +171,9 @@ namespace Solvetix.Core.Data
 					else if(val!=null)
 						cmd.Parameters.Add(
 							new SqlParameter(string.Format("@p{0}", j), val));
+					else
+						cmd.Parameters.Add(
+							new SqlParameter(string.Format("@p{0}", j), DBNull.Value));
 				}
 			
 			}
@@ -186,7 +191,7 @@ namespace Solvetix.Core.Data
 		{
 			get
 			{
-				return this._dtnotset.ToString("yy/MM/dd");
+				return this._dtnotset.ToString("yyyy/MM/dd");
 			}
 		}
 
@@ -229,7 +234,7 @@ namespace Solvetix.Core.Data
 					{
 						case "DateTime":
 							if(val != null)
-								if ( ((DateTime)val).ToString("yy/MM/dd") != this.DT_NOTSET)
+								if ( ((DateTime)val).ToString("yyyy/MM/dd") != this.DT_NOTSET)
 								{
 									strVals +=  string.Format("{0},", curProp.FieldName);
 									acceptedProps.Add( curProp );
@@ -256,7 +261,7 @@ namespace Solvetix.Core.Data
 
 						default:
 							if(val != null)
-								if(!curProp.Nillable || (curProp.Nillable && ((IComparable)val).CompareTo(curProp.NilValue)==0))
+								if(!curProp.Nillable || (curProp.Nillable && ((IComparable)val).CompareTo(curProp.NilValue)!=0))
 								{
 									strVals +=  string.Format("{0},", curProp.FieldName);
 									acceptedProps.Add( curProp );
@@ -296,7 +301,7 @@ namespace Solvetix.Core.Data
 					{
 						case "DateTime":
 							if(val != null)
-								if (((DateTime)val).ToString("yy/MM/dd") != this.DT_NOTSET)
+								if (((DateTime)val).ToString("yyyy/MM/dd") != this.DT_NOTSET)
 								{
 									strVals += strParamName  + ",";
 									cmd.Parameters.Add(
@@ -392,7 +397,7 @@ namespace Solvetix.Core.Data
 					switch(curProp.PropertyInfo.PropertyType.Name)
 					{
 						case "DateTime":
-							if(val == null || ((DateTime)val).ToString("yy/MM/dd") == this.DT_NOTSET)
+							if(val == null || ((DateTime)val).ToString("yyyy/MM/dd") == this.DT_NOTSET)
 								val = DBNull.Value;
 							break;
 
@@ -413,7 +418,7 @@ namespace Solvetix.Core.Data
 
 
 					if(curProp.Nillable)
-						if (((IComparable)val).CompareTo(curProp.NilValue)==0)
+						if (val == null || val == DBNull.Value || ((IComparable)val).CompareTo(curProp.NilValue)==0)
 							cmd.Parameters.Add(
 								new SqlParameter(strParamName, DBNull.Value));
 						else
@@ -610,6 +615,7 @@ namespace Solvetix.Core.Data
 
 			catch(Exception ex)
 			{
+				if(bClose) conn.Close();
 				throw ex;
 			}
 

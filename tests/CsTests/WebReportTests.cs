@@ -74,6 +74,10 @@ namespace CsTests
             LogTime(date: monday.ToString("M/d/yyyy", CultureInfo.InvariantCulture));
         }
 
+        // The first of January 2001 shares its two-digit year with the unset date (year 1), and is kept all the same.
+        [Fact]
+        public void EntryOnTheFirstOfJanuary2001IsKept() => LogTime(date: "1/1/2001");
+
         [Fact]
         public void SummaryResourcesAndCustomerReportsShowTheHoursAndExportThem()
         {
