@@ -341,8 +341,6 @@ namespace ZalteRex.DWizard
                 if (!File.Exists(Path.GetDirectoryName(ApplicationExecutablePath) + @"\ZalteRex.zip"))
                 {
                     SilentHelper.WriteError("No ZalteRex.zip file in installer dir");
-                    // Unlike the newer path, the result of Install is ignored here, so 0 is
-                    // returned even when the install does not succeed.
                     return 1;
                 }
 
@@ -379,7 +377,10 @@ namespace ZalteRex.DWizard
 
                 Selection.VirtualFolderName = Alias;
                 Installer inst = new Installer();
-                inst.Install();
+                if (Wizards.Success != inst.Install())
+                {
+                    return 1;
+                }
                 return 0;
             }
             catch (Exception ex)
