@@ -46,7 +46,7 @@ namespace ZalteRex.DWizard
             // itself.
             FileSystemAccessRule fsarASPNET = new FileSystemAccessRule(EnvironmentHelper.ASPNETSID, FileSystemRights.FullControl, InheritanceFlags.ObjectInherit | InheritanceFlags.ContainerInherit, PropagationFlags.InheritOnly, AccessControlType.Allow);
             SecurityIdentifier sidAuthenticatedUsers = new System.Security.Principal.SecurityIdentifier(WellKnownSidType.AuthenticatedUserSid, null);
-            FileSystemAccessRule fsarAuthenticatedUsers = new FileSystemAccessRule(sidAuthenticatedUsers, FileSystemRights.FullControl, InheritanceFlags.ObjectInherit | InheritanceFlags.ContainerInherit, PropagationFlags.InheritOnly, AccessControlType.Allow);
+            FileSystemAccessRule fsarAuthenticatedUsers = new FileSystemAccessRule(sidAuthenticatedUsers, FileSystemRights.ReadAndExecute, InheritanceFlags.ObjectInherit | InheritanceFlags.ContainerInherit, PropagationFlags.InheritOnly, AccessControlType.Allow);
  
             // SetAccessRule replaces any existing Allow rule for the same account rather than
             // adding a second one.
