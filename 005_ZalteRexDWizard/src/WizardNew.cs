@@ -49,8 +49,6 @@ namespace ZalteRex.DWizard
 			summary.Dock = DockStyle.Fill;
 			AddPage("Install", "Click Finish to install", summary, progress, status);
 
-			// MSDEControl leaves Next disabled once its list is loaded.
-			msdeControl.Load += delegate { EnableForwardNavigation(true); };
 			wizard.Dock = DockStyle.Fill;
 			wizard.NextClick += wizard_NextClick;
 			wizard.SelectionChanged += wizard_SelectionChanged;

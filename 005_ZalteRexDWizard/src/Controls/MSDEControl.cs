@@ -255,9 +255,8 @@ namespace ZalteRex.DWizard.Controls {
 
 			dbOps.Visible = true;
 			enumProgress.Visible = false;
-			// Forward navigation stays disabled after loading as well; something outside this
-			// control must enable it.
-			Wizard.EnableForwardNavigation(false);
+			// Forward navigation is enabled again once loading is done.
+			Wizard.EnableForwardNavigation(true);
 
 			// Update visual
 			Application.DoEvents();
