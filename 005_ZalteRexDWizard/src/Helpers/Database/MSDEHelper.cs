@@ -3,6 +3,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Windows.Forms;
 using System.Net;
+using System.Runtime.InteropServices;
 using System.Security.Principal;
 using System.ServiceProcess;
 
@@ -152,6 +153,11 @@ namespace ZalteRex.DWizard.Helpers.Database
 		{
 			OnDownloadFinished();
 			_abt = wasDownloadAborted;
+			if (!_abt && !isFileSigned(EnvironmentHelper.MSDESetupPath))
+			{
+				if (File.Exists(EnvironmentHelper.MSDESetupPath)) File.Delete(EnvironmentHelper.MSDESetupPath);
+				_abt = true;
+			}
 			if (!_abt)
 			{
                 // start installation
@@ -315,5 +321,55 @@ namespace ZalteRex.DWizard.Helpers.Database
 		#endregion // Methods
 
         private delegate void _installMsde(string path);
+
+		[StructLayout(LayoutKind.Sequential, CharSet=CharSet.Unicode)]
+		private class WinTrustFileInfo
+		{
+			public int cbStruct = Marshal.SizeOf(typeof(WinTrustFileInfo));
+			public string pcwszFilePath;
+			public IntPtr hFile = IntPtr.Zero;
+			public IntPtr pgKnownSubject = IntPtr.Zero;
+		}
+
+		[StructLayout(LayoutKind.Sequential)]
+		private class WinTrustData
+		{
+			public int cbStruct = Marshal.SizeOf(typeof(WinTrustData));
+			public IntPtr pPolicyCallbackData = IntPtr.Zero;
+			public IntPtr pSIPClientData = IntPtr.Zero;
+			public int dwUIChoice = 2;
+			public int fdwRevocationChecks = 0;
+			public int dwUnionChoice = 1;
+			public IntPtr pFile = IntPtr.Zero;
+			public int dwStateAction = 0;
+			public IntPtr hWVTStateData = IntPtr.Zero;
+			public IntPtr pwszURLReference = IntPtr.Zero;
+			public int dwProvFlags = 0;
+			public int dwUIContext = 0;
+		}
+
+		[DllImport("wintrust.dll", CharSet=CharSet.Unicode)]
+		private static extern int WinVerifyTrust(IntPtr hwnd, [MarshalAs(UnmanagedType.LPStruct)] Guid pgActionID, [In] WinTrustData pWVTData);
+
+		private static bool isFileSigned(string path)
+		{
+			if (!File.Exists(path)) return false;
+			WinTrustFileInfo fi = new WinTrustFileInfo();
+			fi.pcwszFilePath = path;
+			IntPtr pFi = Marshal.AllocHGlobal(fi.cbStruct);
+			try
+			{
+				Marshal.StructureToPtr(fi, pFi, false);
+				WinTrustData wd = new WinTrustData();
+				wd.pFile = pFi;
+				Guid action = new Guid("00AAC56B-CD44-11d0-8CC2-00C04FD430EE");
+				return WinVerifyTrust(IntPtr.Zero, action, wd) == 0;
+			}
+			finally
+			{
+				Marshal.DestroyStructure(pFi, typeof(WinTrustFileInfo));
+				Marshal.FreeHGlobal(pFi);
+			}
+		}
 	}
 }
