@@ -80,6 +80,14 @@ namespace CsTests
             Assert.Equal("Parameter Alias not found.", ex.Message);
         }
 
+        [Fact]
+        public void ConnectionStringKeepsAPasswordWithSemicolonAndEquals()
+        {
+            var options = new ZalteRex.DWizard.Helpers.Database.SqlServerOptions { Instance = "127.0.0.1,14330", Database = "ep", UserName = "sa", Password = "a;b=c" };
+            var built = new System.Data.SqlClient.SqlConnectionStringBuilder(options.BuildConnectionString());
+            Assert.Equal("a;b=c|ep", built.Password + "|" + built.InitialCatalog);
+        }
+
         static void InstallDatabaseAndSignIn()
         {
             // A database-only install sets up the database of a web application already in RootDir.

@@ -1,4 +1,5 @@
 using System;
+using System.Security;
 
 namespace ZalteRex.DWizard.Database
 {
@@ -100,8 +101,15 @@ namespace ZalteRex.DWizard.Database
         public string BuildConnectionString()
         {
             if (TrustedConnection)
-                return string.Format("server={0};Trusted_Connection=true;database={1};uid=;pwd=", Instance, Database);
-            return string.Format("server={0};Trusted_Connection=false;database={1};uid={2};pwd={3}", Instance, Database, UserName, Password);
+                return string.Format("server={0};Trusted_Connection=true;database={1};uid=;pwd=", QuoteValue(Instance), QuoteValue(Database));
+            return string.Format("server={0};Trusted_Connection=false;database={1};uid={2};pwd={3}", QuoteValue(Instance), QuoteValue(Database), QuoteValue(UserName), QuoteValue(Password));
+        }
+
+        private static string QuoteValue(string value)
+        {
+            if (value == null || value.IndexOfAny(new[] { ';', '=', '\'', '"' }) < 0)
+                return value;
+            return "\"" + value.Replace("\"", "\"\"") + "\"";
         }
 
         private const string SOLVETIX_PROVIDER_STRING = "<Storage mode=\"SQL\" connectionString=\"{0}\" />";
@@ -109,7 +117,7 @@ namespace ZalteRex.DWizard.Database
         {
             // The whole connection string, chosen by TrustedConnection, becomes the
             // connectionString attribute of the Storage element.
-            return string.Format(SOLVETIX_PROVIDER_STRING, BuildConnectionString());
+            return string.Format(SOLVETIX_PROVIDER_STRING, SecurityElement.Escape(BuildConnectionString()));
         }
     }
 }

@@ -85,7 +85,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 			}
 			// Pooling is off so that each test opens a fresh physical connection, and a later
 			// change of credentials is not hidden by a pooled connection.
-			sqlCon.ConnectionString = String.Format(CONN_STRING_FORMAT + ";Pooling=false", options.Instance, dbName, options.UserName, options.Password);
+			sqlCon.ConnectionString = String.Format(CONN_STRING_FORMAT + ";Pooling=false", SqlServerOptions.QuoteValue(options.Instance), SqlServerOptions.QuoteValue(dbName), SqlServerOptions.QuoteValue(options.UserName), SqlServerOptions.QuoteValue(options.Password));
 			try
 			{
 				sqlCon.Open();

@@ -148,15 +148,22 @@ namespace ZalteRex.DWizard.Helpers.Database
 				if (String.IsNullOrEmpty(Database))
 				{
 					return String.Format(SqlHelper.CONN_STRING_FORMAT_DB_EMPTY,
-						Instance, UserName, Password);
+						QuoteValue(Instance), QuoteValue(UserName), QuoteValue(Password));
 				}
 				else
 				{
 				return String.Format(SqlHelper.CONN_STRING_FORMAT, 
-					Instance, Database, UserName, Password);
+					QuoteValue(Instance), QuoteValue(Database), QuoteValue(UserName), QuoteValue(Password));
 				}
 			}
 			return ConnectionString;
+		}
+
+		internal static string QuoteValue(string value)
+		{
+			if (value == null || value.IndexOfAny(new[] { ';', '=', '\'', '"' }) < 0)
+				return value;
+			return "\"" + value.Replace("\"", "\"\"") + "\"";
 		}
 
 		public static SqlServerOptions ParseConnectionString(string conString)
