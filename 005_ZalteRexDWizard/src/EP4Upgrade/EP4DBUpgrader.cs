@@ -68,6 +68,8 @@ namespace ZalteRex.DWizard.EP4Upgrade
         {
             // Waits until the form has a window handle; Invoke before then would throw.
             logFormShown.WaitOne();
+            try
+            {
             using (SqlConnection connection = new SqlConnection(ep4ConnectionString))
             {
                 connection.Open();
@@ -123,6 +125,11 @@ namespace ZalteRex.DWizard.EP4Upgrade
                 MessageImport.ImportMessages(connection);
 
                 connection.Close();
+            }
+            }
+            catch (Exception ex)
+            {
+                EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Warning, "Upgrade failed: " + ex.Message);
             }
             EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Information, "Upgrade ended");
             // CompletionHold touches controls and sets DialogResult, so it has to run on the UI
