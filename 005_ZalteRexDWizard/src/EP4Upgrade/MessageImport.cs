@@ -341,15 +341,18 @@ namespace ZalteRex.DWizard.EP4Upgrade
                     parameters.Add("TaskAutoAssignUserID", null);
 
                     int autoAssignUserID;
-                    // A stored 0 means no autoassign. An ID that cannot be matched keeps its old
-                    // value and is still passed on, with only a warning.
+                    // A stored 0 means no autoassign. An ID that cannot be matched is reported
+                    // with a warning and passed on as null.
                     if (bugsUserID == 0) bugsUserID = null;
                     if (bugsUserID != null)
                     {
                         if (UserImport.UserIDMatch.TryGetValue(bugsUserID.Value, out autoAssignUserID))
                             bugsUserID = autoAssignUserID;
                         else
+                        {
                             EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Warning, String.Format("There's no user corresponding to ID={0} in issue autoassign config for '{1}' project, assuming no autoassign", bugsUserID.Value, row["Name"]));
+                            bugsUserID = null;
+                        }
                     }
                     parameters.Add("IssueAutoAssignUserID", bugsUserID);
 
@@ -359,7 +362,10 @@ namespace ZalteRex.DWizard.EP4Upgrade
                         if (UserImport.UserIDMatch.TryGetValue(requestsUserID.Value, out autoAssignUserID))
                             requestsUserID = autoAssignUserID;
                         else
+                        {
                             EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Warning, String.Format("There's no user corresponding to ID={0} in request autoassign config for '{1}' project, assuming no autoassign", requestsUserID.Value, row["Name"]));
+                            requestsUserID = null;
+                        }
                     }
                     parameters.Add("RequestAutoAssignUserID", requestsUserID);
                     #endregion
@@ -510,7 +516,7 @@ UNION ALL SELECT ExpID as ItemID, ExpDate as ItemDate, -Amount as Amount, Descri
                             // Old "Bug" targets map to "Issue" and "MessageBoard" maps to
                             // "Message". Only Target and Operation are trimmed before building the
                             // key, for example "Bug" with "Add" gives Notification_EventIssueAdd.
-                            string target = Convert.ToString(event_["Target"]) == "Bug" ? "Issue" : Convert.ToString(event_["Target"]).Trim();
+                            string target = Convert.ToString(event_["Target"]).Trim() == "Bug" ? "Issue" : Convert.ToString(event_["Target"]).Trim();
                             if (target == "MessageBoard") target = "Message";
                             string key = String.Format("Notification_Event{0}{1}", target, Convert.ToString(event_["Operation"]).Trim());
                             // Unknown target and operation pairs are reported and skipped rather
