@@ -341,9 +341,15 @@ FROM TT_TaskAssignee, TT_Users WHERE TT_TaskAssignee.UserID = TT_Users.UserID AN
                     int au, pmi;
                     foreach (DataRow aRow in aa.Rows)
                     {
-                        // The indexer throws if an assignee's user was not imported; only users
-                        // outside the project's members are skipped with a warning.
-                        au = UserImport.UserIDMatch[Convert.ToInt32(aRow["UserID"])];
+                        // Assignees whose user was not imported, or who are outside the project's
+                        // members, are skipped with a warning.
+                        if (!UserImport.UserIDMatch.TryGetValue(Convert.ToInt32(aRow["UserID"]), out au))
+                        {
+                            EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Warning,
+                                String.Format("The assignee '{0}' for task '{1}' was not imported as a user, skipping",
+                            aRow["DisplayName"], row["Title"]));
+                            continue;
+                        }
                         if (ProjectImport.ProjectMemberMatch[pi].TryGetValue(au, out pmi))
                         {
                             ii.Add(pmi);
@@ -474,6 +480,7 @@ WHERE TT_TaskDependencies.MasterTask=TT_Tasks.TaskID ORDER BY MasterTask, Depend
                 delegate(DataRow row)
                 {
                     TaskDependencyType tdt = TaskDependencyType.FinishToStart;
+                    bool knownType = true;
                     switch (Convert.ToInt32(row["Type"]))
                     {
                         case 0:
@@ -489,13 +496,13 @@ WHERE TT_TaskDependencies.MasterTask=TT_Tasks.TaskID ORDER BY MasterTask, Depend
                             EP4UpgradeForm.Instance.AddMessage(EP4UpgradeForm.MessageType.Warning,
                                 String.Format("Dependency type '{0}' for task '{1}' is not identified, assuming no dependency",
                                 row["Type"], row["Title"])); 
+                            knownType = false;
                             break;
 
                     }
-                    // Code 0 maps to FinishToStart. That value is also the default for unknown
-                    // codes, and this test skips every FinishToStart row, so only start-to-start
-                    // and finish-to-finish dependencies are inserted.
-                    if (tdt != TaskDependencyType.FinishToStart)
+                    // Code 0 maps to FinishToStart. Rows with unknown codes are reported above and
+                    // skipped here.
+                    if (knownType)
                     {
                         Dictionary<string, object> hi = new Dictionary<string, object>();
                         hi.Add("CurrentUserID", 1);
