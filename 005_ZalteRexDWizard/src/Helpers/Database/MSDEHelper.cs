@@ -238,7 +238,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 			Process p = Process.Start(pi);
 			p.WaitForExit();
 
-			if (p.ExitCode == 1602)	// user canceled install
+			if (p.ExitCode != 0)	// user canceled or failed install
 			{
 				Selection.IsMsdeInstalled = false;
 				_abt = true;			
