@@ -499,7 +499,11 @@ namespace ZalteRex.DWizard.Helpers.Database
 				options.Database = DBCreateName;
 				options.ConnectionString = bckconn;
 
-				ExecuteBatch(options, batchText);
+				BatchOperationResult schemaResult = ExecuteBatch(options, batchText);
+				if (schemaResult != BatchOperationResult.Success)
+				{
+					throw new Exception(string.Format("The database schema script failed: {0}", schemaResult));
+				}
 				if (allowDuplicateTaskNames)
 				{
 					// This runs only when the schema script created the UQ_TT_Tasks_Name
