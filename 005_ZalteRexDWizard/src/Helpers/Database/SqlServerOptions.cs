@@ -102,17 +102,21 @@ namespace ZalteRex.DWizard.Helpers.Database
 			}
 			set
 			{
-				_ConnectionString = value;
-				if (!String.IsNullOrEmpty(_ConnectionString))
+				if (!String.IsNullOrEmpty(value))
 				{
-					// ParseConnectionString returns null on bad input, which makes the lines below
-					// throw NullReferenceException.
-					SqlServerOptions opt = ParseConnectionString(_ConnectionString);
+					// ParseConnectionString returns null on bad input, which is rejected before
+					// anything is stored.
+					SqlServerOptions opt = ParseConnectionString(value);
+					if (opt == null)
+					{
+						throw new ArgumentException("The connection string could not be parsed.", "value");
+					}
 					Instance = opt.Instance;
 					Database = opt.Database;
 					UserName = opt.UserName;
 					Password = opt.Password;
 				}
+				_ConnectionString = value;
 			}
 		}
 
@@ -192,7 +196,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 		}
 
 		/// <summary>
-		/// Reads the level from the message text: the two characters before the last one. For a
+		/// Reads the level from the message text: the digits before the last character. For a
 		/// message ending in "90." this gives "90". Levels of 90 and above pass.
 		/// </summary>
 		internal ConnTestEnum ValidateDataBase()
@@ -201,9 +205,14 @@ namespace ZalteRex.DWizard.Helpers.Database
 			{
 				return ConnTestEnum.GenericFail;
 			}
-			// This assumes a two-digit level followed by one trailing character; a three-digit
-			// level such as 100 gives "10" and fails.
-			string result = DatabaseCompatibilityLevelString.Substring(DatabaseCompatibilityLevelString.Length - 3, 2);
+			// This assumes the level digits are followed by one trailing character.
+			int end = DatabaseCompatibilityLevelString.Length - 1;
+			int start = end;
+			while (start > 0 && Char.IsDigit(DatabaseCompatibilityLevelString[start - 1]))
+			{
+				start--;
+			}
+			string result = DatabaseCompatibilityLevelString.Substring(start, end - start);
 			int minor = 0;
 			if (Int32.TryParse(result, out minor))
 			{
