@@ -53,7 +53,7 @@ namespace ZalteRex.DWizard.Helpers
 
             string keyName = @"SOFTWARE\Microsoft\InetStp";
             regKey = hklm.OpenSubKey(keyName);
-            // Any MajorVersion other than 5, 6 or 7 leaves the result NotSpecified, so every later
+            // Any MajorVersion other than 5, 6, 7, 8 or 10 leaves the result NotSpecified, so every later
             // call reads the registry again; newer servers report IIS7 only through this switch.
             switch (regKey.GetValue("MajorVersion").ToString())
             {
@@ -64,6 +64,8 @@ namespace ZalteRex.DWizard.Helpers
                     _IISVersion = IIS.IIS6;
                     break;
                 case "7":
+                case "8":
+                case "10":
                     _IISVersion = IIS.IIS7;
                     break;
             }
@@ -424,8 +426,11 @@ namespace ZalteRex.DWizard.Helpers
                 {
                     string appPoolName = Convert.ToString(newVDirEntry.Properties["AppPoolId"].Value);
                     var appPool = FindAppPool(appPoolName);
-                    if ((string)appPool.Properties["managedRuntimeVersion"].Value != "v4.0")
+                    if (appPool != null && (string)appPool.Properties["managedRuntimeVersion"].Value != "v4.0")
+                    {
                         AppPoolEnableVer40(appPool);
+                        appPool.CommitChanges();
+                    }
                 }
 
                 if (createApp)
