@@ -47,12 +47,15 @@ namespace ZalteRex.DWizard.Helpers
 				if (err)
 					break;
 			}
+			Bitmap alphaCopy = null;
+			if (err)
+				alphaCopy = new Bitmap(dstBitmap);
 			bmp.UnlockBits(bmpData);
 
 			if (!err)
 				return new Bitmap(bmp);
 
-			return new Bitmap(dstBitmap);
+			return alphaCopy;
 		}
 		#endregion
 
