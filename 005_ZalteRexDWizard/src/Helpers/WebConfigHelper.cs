@@ -161,6 +161,7 @@ namespace ZalteRex.DWizard.Helpers
         }
       }
       catch (FileNotFoundException) { } //it's a new install. Simply, ignoring it.
+      catch (DirectoryNotFoundException) { } //new install, directory not created yet.
       catch (XmlException) { }
       finally
       {
