@@ -12,6 +12,7 @@ namespace ZalteRex.DWizard.Helpers
         private const string DefaultPort = "80";
         private const string DefaultHost = "localHost";
         private int _wsNum;
+        [NonSerialized]
         public DirectoryEntry DirectoryEntry;
         public string Name { get { return _wsName; } }
         public int Number { get { return _wsNum; } }
@@ -58,7 +59,7 @@ namespace ZalteRex.DWizard.Helpers
             if (extractFrom.Length > 8)
             {
                 string retVal = extractFrom.Substring(0, extractFrom.LastIndexOf(':'));
-                if (retVal.EndsWith(DefaultPort))
+                if (retVal.EndsWith(":" + DefaultPort))
                 {
                     // Drops the three characters of ":80", for example "site.local:80" becomes
                     // "site.local".
