@@ -213,7 +213,13 @@ namespace ZalteRex.DWizard
 			Process run = Process.Start(psi);
 			// WaitForInputIdle throws if the process has exited or has no message loop; the exit
 			// wait is capped at 60 seconds and a still-running script is left running.
-			run.WaitForInputIdle();
+			try
+			{
+				run.WaitForInputIdle();
+			}
+			catch (InvalidOperationException)
+			{
+			}
 			run.WaitForExit(60000);
 		}
 
