@@ -553,8 +553,9 @@ namespace ZalteRex.DWizard
 		private void msdehelper_DownloadFinished(object sender, EventArgs e)
 		{
 			msdeControl1.FinishMsdeDownload();
-			// Sets the page directly and leaves currentStep unchanged.
-			wizardCtrl.SelectedIndex = 2;
+			// Advances the step and shows the page the table maps to it.
+			this.currentStep++;
+			wizardCtrl.SelectedIndex = dbsteps[this.currentStep];
 		}
 
 		private void msdehelper_InstallStart(object sender, EventArgs e)
@@ -587,7 +588,7 @@ namespace ZalteRex.DWizard
 				msdehelper.InstallStart +=new EventHandler(msdehelper_InstallStart);
 				msdehelper.InstallFinished +=new EventHandler(msdehelper_InstallFinished);
 				msdehelper.DownloadAndInstall();
-				// Cancels the normal move. msdehelper_DownloadFinished jumps to page 2 instead.
+				// Cancels the normal move. msdehelper_DownloadFinished jumps to the next mapped page instead.
 				e.Cancel = true;
 				return;
 			}
@@ -651,8 +652,8 @@ namespace ZalteRex.DWizard
 						return;
 					}
 
-					// A demo password is checked only on page 3.
-					if (wizardCtrl.SelectedIndex == 3 && !GetDemoPassword().DoValidate())
+					// A demo password is checked only in demo mode.
+					if (Selection.Instance.DBMode == DBMode.Demo && !GetDemoPassword().DoValidate())
 					{
 						e.Cancel = true;
 						return;
