@@ -10,6 +10,7 @@ namespace ZalteRex.Web.BugByEmail
 		protected System.Timers.Timer pop3CheckTimer;
 		protected BugByEmailConfiguration moduleConfig = null;
     protected MailProcessor worker = null;
+    private static readonly object pollerLock = new object();
 
     internal class LogEntry
     {
@@ -88,7 +89,7 @@ namespace ZalteRex.Web.BugByEmail
 			try
 			{
 				pop3CheckTimer.Enabled = false;
-				lock(worker)
+				lock(pollerLock)
 				{
 					worker.ProcessMail();
 				}
