@@ -195,6 +195,8 @@ namespace ZalteRex.Web.DatePicker
 
 			// The range and compare checks always run. The required check below runs only when
 			// IsRequiredField is set, so an empty box passes unless the date is required.
+			Controls.Add(rval);
+			Controls.Add(cval);
 			rval.Validate();
 			cval.Validate();
 
@@ -208,6 +210,7 @@ namespace ZalteRex.Web.DatePicker
 				reqVal.ErrorMessage=RequiredValidatorMessage;
 				reqVal.Text="*";
 				reqVal.EnableViewState=true;
+				Controls.Add(reqVal);
 				reqVal.Validate();
 			}
 		}
@@ -220,7 +223,7 @@ namespace ZalteRex.Web.DatePicker
 			if (!Enabled) 
 				disable=" disabled=\"disabled\"; ";
 
-			output.Write("<div id=\""+this.ClientID+"Span\" style:\""+this.Style+"\""+disable+" >");
+			output.Write("<div id=\""+this.ClientID+"Span\" style=\""+this.Style.Value+"\""+disable+" >");
 			if(_showUpperBlankLine)
 				output.Write("<table border=\"0\" cellspacing=\"0\" cellpadding=\"0\"><tr>&nbsp;</tr>"+
 					"<tr><td valign='center' style='PADDING-LEFT: 0px'>");
@@ -311,7 +314,8 @@ namespace ZalteRex.Web.DatePicker
 				base.Enabled = value; 
 				// Passing the state on to the validators keeps a disabled picker from blocking
 				// page validation.
-				this.edit.Enabled = value; 
+				if (this.edit != null)
+					this.edit.Enabled = value; 
 				this.rval.Enabled = value;
 				this.cval.Enabled = value;
 				this.reqVal.Enabled = value;
@@ -397,6 +401,7 @@ namespace ZalteRex.Web.DatePicker
 			{
 				edit = new TextBox();
 				edit.ReadOnly=ReadOnly;
+				edit.Enabled=Enabled;
 				this.edit.Width = this.Width;
 				this.edit.Height = this.Height;
 				// The text box ID is derived from ClientID, and the validators' ControlToValidate
