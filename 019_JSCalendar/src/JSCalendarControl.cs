@@ -414,11 +414,11 @@ namespace JSCalendar
 			// The core calendar script must load before the language files and the setup script,
 			// which depend on it. The English file always loads first, and the user language file
 			// after it can override its strings.
-			RenderScriptReference(output, "calendar/calendar.js");
+			RenderScriptReference(output, this.CalendarFilesPath + "/calendar.js");
 			RenderScriptReference(output, this.ENLanguageFilePath);
 			if (this.UserLanguage != "en")
 				RenderScriptReference(output, this.UserLanguageFilePath);
-			RenderScriptReference(output, "calendar/calendar-setup.js");
+			RenderScriptReference(output, this.CalendarFilesPath + "/calendar-setup.js");
 
 			// Create an inline style for the calendar
 			output.AddAttribute(HtmlTextWriterAttribute.Type, "text/css");
@@ -455,7 +455,8 @@ namespace JSCalendar
 			output.AddAttribute(HtmlTextWriterAttribute.Style, "PADDING-LEFT: 0px");
 			output.RenderBeginTag(HtmlTextWriterTag.Td);
 			textBoxDate.RenderControl(output);
-			// The compare validator is added to the control tree but is not rendered here.
+			// The validators are rendered next to the text box.
+			compareValidator.RenderControl(output);
 			reqValidator.RenderControl(output);
 			rangeValidator.RenderControl(output);
 
