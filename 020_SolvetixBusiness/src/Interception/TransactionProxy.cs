@@ -81,6 +81,7 @@ namespace Solvetix.Business.Interception
 					Context.SetData(connSlot, cnn);
 				}
 
+				IDbTransaction outerTx = Configuration.Provider.Transaction;
 				if (mode == null)
 					tx = Configuration.Provider.CreateTransaction(cnn);
 				else
@@ -136,11 +137,15 @@ namespace Solvetix.Business.Interception
 					throw;
 				}
 
-				// Commit, dispose and close run only after the call succeeded.
-				Configuration.Provider.Transaction.Commit();
-				Configuration.Provider.Transaction.Dispose();
-				if (cnn.State == ConnectionState.Open)
-					cnn.Close();
+				// Commit, dispose and close run only after the call succeeded, and only when this
+				// call opened the transaction.
+				if (tx != outerTx)
+				{
+					Configuration.Provider.Transaction.Commit();
+					Configuration.Provider.Transaction.Dispose();
+					if (cnn.State == ConnectionState.Open)
+						cnn.Close();
+				}
 			}
 			else
 			{
