@@ -42,7 +42,7 @@ namespace Solvetix.Core.Data
 			foreach (DataRow row in table.Rows)
 			{
 				string rowIdentifier = "";
-				foreach (DataColumn col in table.Columns) rowIdentifier += row[col.ColumnName].ToString();
+				foreach (DataColumn col in table.Columns) { string colValue = row[col.ColumnName].ToString(); rowIdentifier += colValue.Length + ":" + colValue; }
 				//get list of rows for this identifier
 				if (hash.Contains(rowIdentifier)) ((System.Collections.ArrayList)hash[rowIdentifier]).Add(row);
 				else
