@@ -28,7 +28,7 @@ namespace Solvetix.Core
                 FieldMapping field;
                 object[] attributes;
                 // The cache check happens outside the lock, so two threads can both build a
-                // mapping; Hashtable.Add throws for the second one.
+                // mapping; the one stored last is kept.
                 lock (typeof(MapperHelper))
                 {
 
@@ -45,7 +45,7 @@ namespace Solvetix.Core
                             #endregion
                         }
                     }
-                    mappingHash.Add(o.GetType(), rslt);
+                    mappingHash[o.GetType()] = rslt;
                 }
             }
             return rslt;
@@ -102,8 +102,8 @@ namespace Solvetix.Core
             {
                 if (dr[c.FieldName, drv].GetType() != typeof(System.DBNull))
                 {
-                    // Enums arrive either as names, which are parsed as strings, or as boxed int
-                    // values. Any other numeric column type fails the int cast.
+                    // Enums arrive either as names, which are parsed as strings, or as boxed integral
+                    // values of any width. Non-integral column types are rejected.
                     if (c.PropertyInfo.PropertyType.IsSubclassOf(typeof(Enum)))
                     {
                         set = c.PropertyInfo.GetSetMethod();
@@ -112,7 +112,7 @@ namespace Solvetix.Core
                             if (dr[c.FieldName, drv].GetType() == typeof(string))
                                 set.Invoke(perstObj, BindingFlags.Default, null, new object[] { Enum.Parse(c.PropertyInfo.PropertyType, (string)dr[c.FieldName, drv]) }, null);
                             else
-                                set.Invoke(perstObj, new object[] { Enum.Parse(c.PropertyInfo.PropertyType, ((int)dr[c.FieldName, drv]).ToString(), false) });
+                                set.Invoke(perstObj, new object[] { Enum.ToObject(c.PropertyInfo.PropertyType, dr[c.FieldName, drv]) });
                         }
                         catch (Exception e) { throw e; }
                     }
