@@ -674,6 +674,8 @@ namespace Solvetix.Core.Mapping
 
             IDomainObject en = null;
             LockEvents = true;
+            try
+            {
 
             foreach (DataRow row in dataTable.Rows)
             {
@@ -707,9 +709,13 @@ namespace Solvetix.Core.Mapping
                 }
             }
             dataTable.AcceptChanges();
-            // An exception inside the loop leaves LockEvents true, so later change events are
-            // suppressed.
+            }
+            finally
+            {
+            // LockEvents is cleared even when an exception ends the loop early, so later change
+            // events are still raised.
             LockEvents = false;
+            }
             OnDataSourceContentsChanged();
         }
 
