@@ -81,7 +81,11 @@ namespace Solvetix.Core
 				object[] customAttributes = new object[0];
 				MemberInfo mbrInfo = null;
 				//get method information
-				if (methodInfo.IsSpecialName == false) mbrInfo = methodInfo;
+				if (methodInfo.IsSpecialName == false)
+				{
+					mbrInfo = methodInfo;
+					customAttributes = Attribute.GetCustomAttributes(mbrInfo);
+				}
 				else
 				{
 					if (methodInfo.Name.IndexOf("get_") != -1)
