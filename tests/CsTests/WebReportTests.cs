@@ -7,7 +7,7 @@ using Xunit;
 
 namespace CsTests
 {
-    // Time log and reports over HTTP (issue 10): one hour entry logged in the week view, then seen by the reports.
+    // Time log and reports over HTTP: one hour entry logged in the week view, then seen by the reports.
     [Collection("Web")]
     public class WebReportTests : IClassFixture<LicensedWebServer>
     {
