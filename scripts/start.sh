@@ -2,14 +2,14 @@
 # Starts the web application here: MariaDB and the SQL Server stand-in (services.sh), the build of the web root's
 # bin/, the database through the installer's silent database install when it does not exist yet, then
 # fastcgi-mono-server4 behind nginx on http://127.0.0.1:$WEBPORT/.
-# Settings (environment): WEBPORT (8080), FCGIPORT (9000), WEBROOT (008_ZalteRexWebGUI), DBNAME (ZalteRex, the
+# Settings (environment): WEBPORT (8080), FCGIPORT (9000), WEBROOT (ZalteRexWebGUI), DBNAME (ZalteRex, the
 # database of WEBROOT/web.config), NOBUILD=1 skips the web application's build. Run files and logs go to /tmp/zalterex-$WEBPORT.
 # No licence is made: without EasyLicense.config in the web root every page shows LicFail.aspx.
 set -euo pipefail
 cd "$(dirname "$0")/.."
 repo=$PWD
 webport=${WEBPORT:-8080}; fcgiport=${FCGIPORT:-9000}; db=${DBNAME:-ZalteRex}
-root=$(cd "${WEBROOT:-008_ZalteRexWebGUI}" && pwd)
+root=$(cd "${WEBROOT:-ZalteRexWebGUI}" && pwd)
 run=/tmp/zalterex-$webport
 open() { (exec 3<>"/dev/tcp/127.0.0.1/$1") 2>/dev/null; }
 mkdir -p "$run"
@@ -17,11 +17,11 @@ mkdir -p "$run"
 bash scripts/services.sh
 build() { dotnet build "$@" > "$run/build.log" 2>&1 || { grep -E " error " "$run/build.log" | sort -u; exit 1; }; }
 if [ "${NOBUILD:-}" != 1 ]; then
-  build 008_ZalteRexWebGUI/src/ZalteRexWebGUI.vbproj
+  build ZalteRexWebGUI/src/ZalteRexWebGUI.vbproj
 fi
 # The installer packs the web root it installs (ZalteRex.zip) beside its exe.
 if [ "${NOBUILD:-}" != 1 ] || [ ! -f /tmp/zalterex-installer/ZalteRex.zip ]; then
-  build 005_ZalteRexDWizard/src/ZalteRexDWizard.csproj -o /tmp/zalterex-installer
+  build ZalteRexDWizard/src/ZalteRexDWizard.csproj -o /tmp/zalterex-installer
 fi
 
 if [ -z "$(mysql -Nse "select 1 from information_schema.tables where table_schema = lower('$db') and table_name = 'tt_users'")" ]; then

@@ -1,5 +1,5 @@
 // Stand-in for the ActiveUp.Mail POP3 client, which no package registry serves: only the members that
-// 006's MailProcessor and BugByEmailModule call. It speaks POP3 (RFC 1939) over TCP to the server named in
+// ZalteRexWebBugByEmail's MailProcessor and BugByEmailModule call. It speaks POP3 (RFC 1939) over TCP to the server named in
 // the BugByEmail settings ("host" on port 110, or "host:port").
 namespace ActiveUp.Mail.Common
 {

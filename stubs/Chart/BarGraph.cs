@@ -1,4 +1,4 @@
-// Stand-in for the Chart.BarGraph library, which no package registry serves: only the members that 008's
+// Stand-in for the Chart.BarGraph library, which no package registry serves: only the members that ZalteRexWebGUI's
 // TimeEntryBarChart page calls. It draws a plain bar chart with System.Drawing (libgdiplus under Mono).
 namespace Chart
 {

@@ -1,5 +1,5 @@
 // Stand-in for FCKeditor.NET (FredCK.FCKeditorV2.FCKeditor), which no package registry serves.
-// Holds only what 001's DescriptionEditor.Editor uses: BasePath, ToolbarSet, Value and rendering of an
+// Holds only what DescriptionEditor.Editor uses: BasePath, ToolbarSet, Value and rendering of an
 // editable field whose value posts back. The rich-text script of the real editor is not reproduced.
 namespace FredCK.FCKeditorV2
 {

@@ -95,7 +95,7 @@ namespace CsTests
             int rc = App.InstallInSilentModeDatabaseOnly(new Dictionary<string, object> {
                 { "DBInstallType", "Clean" }, { "DBConnectionString", (string)AppDomain.CurrentDomain.GetData("conn") } });
             // The web application's query files, as its ZalteRexConfig section names them.
-            ZalteRex.Common.Configuration.CommandFolder = Path.Combine(Repo, "008_ZalteRexWebGUI", "queries");
+            ZalteRex.Common.Configuration.CommandFolder = Path.Combine(Repo, "ZalteRexWebGUI", "queries");
             var users = ZalteRex.BusinessLogic.Operations.UserService.Instance;
             AppDomain.CurrentDomain.SetData("result", rc + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("admin"))
                 + "|" + users.Authenticate("Administrator", ZalteRex.Web.Security.TTSecurity.Encrypt("x")));
@@ -144,7 +144,7 @@ namespace CsTests
         {
             string root = Path.Combine(Path.GetTempPath(), "ep_web_" + Guid.NewGuid().ToString("N"));
             string conn = string.Format(Conn, "ZalteRex");
-            MakeZip(Zip, File.ReadAllText(Path.Combine(Repo, "008_ZalteRexWebGUI", "web.config")).Replace(conn, "server=old"));
+            MakeZip(Zip, File.ReadAllText(Path.Combine(Repo, "ZalteRexWebGUI", "web.config")).Replace(conn, "server=old"));
             try
             {
                 int rc = App.InstallInSilentModeWebAppOnly(new Dictionary<string, object> {
@@ -177,7 +177,7 @@ namespace CsTests
             Directory.CreateDirectory(root);
             WriteLicence(root);
             // The package the installer's build makes from the web root.
-            File.Copy(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
+            File.Copy(Path.Combine(Repo, "ZalteRexDWizard", "src", "bin", "Debug", "net48", "ZalteRex.zip"), IsolatedZip, true);
             try
             {
                 Assert.Equal("0", Isolated(InstallAll, root, string.Format(Conn, db), type));

@@ -32,7 +32,7 @@ namespace CsTests
                 fresh = true;
             }
             this.port = port;
-            string src = Path.Combine(Repo, "008_ZalteRexWebGUI");
+            string src = Path.Combine(Repo, "ZalteRexWebGUI");
             foreach (string f in Directory.GetFiles(src, "*", SearchOption.AllDirectories))
             {
                 string rel = f.Substring(src.Length + 1);

@@ -125,7 +125,7 @@ namespace CsTests
             using (var z = ICSharpCode.SharpZipLib.Zip.ZipFile.Create(zip))
             {
                 z.BeginUpdate();
-                z.Add(new ICSharpCode.SharpZipLib.Zip.StaticDiskDataSource(Path.Combine(Repo, "008_ZalteRexWebGUI", "web.config")), "web.config");
+                z.Add(new ICSharpCode.SharpZipLib.Zip.StaticDiskDataSource(Path.Combine(Repo, "ZalteRexWebGUI", "web.config")), "web.config");
                 z.CommitUpdate();
             }
             // Setup keeps a licence already in the install folder: an initial trial, made at run time.

@@ -20,7 +20,7 @@ Public Class DataFixture
             WebRootFileHelper.Root = Path.Combine(Path.GetTempPath(), "zxroot" & Guid.NewGuid().ToString("N"))
             Directory.CreateDirectory(WebRootFileHelper.Root)
             For Each folder In {"queries", "templates"}
-                Dim src = Path.Combine(Repo, "008_ZalteRexWebGUI", folder)
+                Dim src = Path.Combine(Repo, "ZalteRexWebGUI", folder)
                 If Directory.Exists(src) Then
                     Directory.CreateDirectory(Path.Combine(WebRootFileHelper.Root, folder))
                     For Each f In Directory.GetFiles(src)
@@ -61,7 +61,7 @@ Public Class DataFixture
             run("DROP DATABASE IF EXISTS [" & name & "]")
             run("CREATE DATABASE [" & name & "]")
             Dim batch As New Text.StringBuilder()
-            For Each line In File.ReadAllLines(Path.Combine(Repo, "005_ZalteRexDWizard", "src", "CreateDB.sql"))
+            For Each line In File.ReadAllLines(Path.Combine(Repo, "ZalteRexDWizard", "src", "CreateDB.sql"))
                 If line.Trim().ToUpperInvariant() = "GO" Then
                     run(batch.ToString().Replace("$(DatabaseName)", name))
                     batch.Clear()
