@@ -1,297 +1,145 @@
-Imports ZalteRex.DataFacade
-Imports ZalteRex.BusinessLogic.Entities
-
 ''' <summary>
-''' Task list for one user that leaves out rows whose StatusName is "Completed" or whose
-''' TreatAsCompleted is 1.
+''' Base for report sources: subclasses declare parameters and fields, and GetData runs the
+''' query and adds the calculated columns.
 ''' </summary>
-Public Class RDS_MyTasks
-  Inherits RDS_ProjectTasks
+Public MustInherit Class ReportDataSource
+    Private _noDataMsg As String = "No data retrieved"
+    Protected _params As RDSParamCollection = New RDSParamCollection
+    Protected _fielddescs As RDSFieldDescCollection = New RDSFieldDescCollection
 
-  Protected Overrides Sub FillParameters()
-    MyBase.FillParameters()
-    ' Pairs with the "Completed" value set in FillFieldDescriptions, so the query matches rows
-    ' whose StatusName is not "Completed".
-    Me.AddParam("StatusName", RDSParameter.OperationType.NotEquals)
-  End Sub
-
-  Protected Overrides Sub FillFieldDescriptions()
-    MyBase.FillFieldDescriptions()
-
-    AddField("AssignedTo", -1)
-    AddField("TreatAsCompleted", -1)
-
-    FieldDescs("CategoryName").Width = -1
-    FieldDescs("TaskID").Width = -1
-    FieldDescs("CategoryName").Width = -1
-    FieldDescs("TaskType").Width = -1
-    FieldDescs("EstDuration").Width = -1
-    FieldDescs("EstCompletionDate").Width = -1
-    With FieldDescs("TimeOnTask")
-      .Width = -1
-      .GroupFormatted = False
-    End With
-    FieldDescs("TaskTitle").DisplayName = "Summary"
-    FieldDescs("StatusName").Width = 5
-    ' The value for the NotEquals parameter added in FillParameters.
-    Me("StatusName") = "Completed"
-
-    ' Make the task title clickable
-    FieldDescs("TaskTitle") = New HyperLinkColumnDescription("TaskTitle", "Task")
-    FieldDescs("TaskTitle").GroupFormatted = True
-    ' The hyperlink description replaces the one renamed to "Summary" above, so its properties
-    ' are set here.
-    With CType(FieldDescs("TaskTitle"), HyperLinkColumnDescription)
-      .Width = 20
-      ' The link is built from TaskID, e.g. TaskID 42 gives "TaskDetails.aspx?id=42".
-      .NavigateURLField = "TaskID"
-      .NavigateURLFormat = "TaskDetails.aspx?id={0}"
-      .TextField = "TaskTitle"
-      .GroupFormatted = True
-    End With
-  End Sub
-
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    With MyBase.GetDataInt()
-      ' TreatAsCompleted is kept as a field only so this filter can read it.
-      .DefaultView.RowFilter = "(TreatAsCompleted <> 1)"
-      Return .DefaultView.Table
-    End With
-  End Function
-End Class
-
-Public Class RDS_MyTasks_TasksDue
-  Inherits RDS_MyTasks
-
-  Protected Overrides Sub FillFieldDescriptions()
-    MyBase.FillFieldDescriptions()
-
-    AddField("DaysLeft", 0)
-    With FieldDescs("DaysLeft")
-      .GroupFormatted = True
-      .Width = 8
-    End With
-    FieldDescs("DaysLeft").DisplayName = "Due On"
-
-    FieldDescs("EstCompletionDate").Visible = False
-    FieldDescs("TaskType").Visible = False
-
-    NoDataMessage = "There are no tasks for this week"
-  End Sub
-
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    With MyBase.GetDataInt()
-
-      ' Added without a type, so the column holds strings.
-      .Columns.Add("DaysLeft")
-      Dim r As DataRow
-      Dim d As DateTime
-      For Each r In .Rows
-        ' A row with a null EstCompletionDate makes this cast throw.
-        d = CType(r("EstCompletionDate"), DateTime)
-        r("DaysLeft") = d.DayOfWeek
-      Next
-      Return .DefaultView.Table
-    End With
-  End Function
-End Class
-
-Public Class RDS_MyTasks_Delayed
-  Inherits RDS_MyTasks
-
-  Protected Overrides Sub FillFieldDescriptions()
-    MyBase.FillFieldDescriptions()
-
-    AddField("DaysLeft", 0)
-    With FieldDescs("DaysLeft")
-      .GroupFormatted = True
-      .Width = 8
-    End With
-    FieldDescs("DaysLeft").DisplayName = "Delayed For"
-
-    ' Parameter value sent with the query; the time part is midnight.
-    Me("DueDate") = Date.Today
-    AddParam("Status", RDSParameter.OperationType.NotEquals)
-
-    FieldDescs("EstCompletionDate").Visible = False
-    FieldDescs("TaskType").Visible = False
-
-    NoDataMessage = "No tasks are delayed"
-  End Sub
-
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    ' Set here rather than in FillFieldDescriptions so every fetch sends it; it must come before
-    ' the base call.
-    Me("Status") = Task.TaskStatusEnum.Late
-
-    With MyBase.GetDataInt()
-      .Columns.Add("DaysLeft")
-      Dim r As DataRow
-
-      Dim d As DateTime
-      Dim days As Integer
-      Dim ts As TimeSpan
-      For Each r In .Rows
-        d = CType(r("EstCompletionDate"), DateTime)
-        ' TimeSpan.Days truncates toward zero. A task due 3 days 5 hours ago shows "3 day(s)",
-        ' and one due later today shows "0 day(s)".
-        ts = Now.Subtract(d)
-        days = ts.Days
-        r("DaysLeft") = days.ToString & " day(s)"
-      Next
-      Return .DefaultView.Table
-    End With
-  End Function
-End Class
-
-Public Class RDS_MyTasks_Overbudget
-  Inherits RDS_MyTasks
-
-  Protected Overrides Sub FillFieldDescriptions()
-    MyBase.FillFieldDescriptions()
-
-    FieldDescs("EstDuration").Width = 10
-    FieldDescs("TimeOnTask").Width = 10
-    Me("DueDate") = Date.MaxValue
-    FieldDescs("TaskType").Visible = False
-    NoDataMessage = "No tasks have overgrown their budget"
-  End Sub
-
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    ' ProjectID may hold an array of projects. Only a single non-zero project gets width -1 on
-    ' the project title, since every row then shares it.
-    If Not Me("ProjectID").GetType.IsArray Then
-      ' ProjectID must not be Nothing, or GetType above throws.
-      If Me("ProjectID") <> 0 Then
-        FieldDescByName("ProjectTitle").Width = -1
-      End If
-    End If
-    With MyBase.GetDataInt()
-      ' EstDuration > 0 drops tasks with no estimate. Without it they would show as over budget
-      ' once any time is logged. TimeOnTask 12 against EstDuration 10 is kept.
-      .DefaultView.RowFilter = "TimeOnTask > EstDuration AND TreatAsCompleted <> 1 AND EstDuration > 0"
-      Return .DefaultView.Table
-    End With
-  End Function
-End Class
-
-Public Class RDS_MyTasks_OpenBugs
-  Inherits ReportDataSourceCommand
-
-  Protected Overrides Sub FillFieldDescriptions()
-    ' project, bug id, description, date, type, priority, status
-    AddField("ProjectTitle", 10).GroupFormatted = True
-    AddField("TaskID", 5).GroupFormatted = True
-    AddField("Summary", 35).GroupFormatted = True
-    With AddField("DateOpened", 12)
-      .FormatString = "{0:d}"
-      .GroupFormatted = True
-    End With
-
-    AddField("TypeName", 10).GroupFormatted = True
-    AddField("PriorityName", 13).GroupFormatted = True
-    AddField("StatusName", 5).GroupFormatted = True
-    AddField("AssignedToUser", 10)
-    ' Needed by the TreatAsCompleted filter in GetDataInt.
-    AddField("TreatAsCompleted", -1)
+    Protected MustOverride Sub FillParameters()
+    Protected MustOverride Sub FillFieldDescriptions()
+    Protected MustOverride Function GetDataInt() As System.Data.DataTable
 
 
-    ' TaskID stays a field though hidden, because the Summary link reads it.
-    FieldDescByName("TaskID").Visible = False
-    FieldDescByName("TypeName").Visible = False
-    FieldDescByName("PriorityName").Visible = False
+    Public Property NoDataMessage() As String
+        Get
+            Return _noDataMsg
+        End Get
+        Set(ByVal Value As String)
+            _noDataMsg = Value
+        End Set
+    End Property
 
+    ''' <summary>
+    ''' Default property, so Me("name") reads or writes a parameter value by its declared name.
+    ''' </summary>
+    Default Public Property ParamValue(ByVal paramName As String) As Object
+        Get
+            Return _params(paramName)
+        End Get
+        Set(ByVal Value As Object)
+            _params(paramName) = Value
+        End Set
+    End Property
 
+    Public ReadOnly Property FieldDescs() As RDSFieldDescCollection
+        Get
+            Return _fielddescs
+        End Get
+    End Property
 
-    ' Make the Summary column clickable
-    FieldDescs("Summary") = New HyperLinkColumnDescription("Summary", "Summary", RDSFieldDescription.AggregationTypeEnum.None, RDSFieldDescription.FieldTypeEnum.Data, Nothing, 35)
-    With CType(FieldDescs("Summary"), HyperLinkColumnDescription)
-      .NavigateURLField = "TaskID"
-      .NavigateURLFormat = "TaskDetails.aspx?id={0}"
-      .TextField = "Summary"
-      .GroupFormatted = True
-    End With
+    ''' <summary>
+    ''' Names of group-formatted fields in declaration order.
+    ''' </summary>
+    Public ReadOnly Property GroupedFieldDescNames() As String()
+        Get
+            Dim lst As New ArrayList
+            Dim fld As RDSFieldDescription
+            For Each fld In Me._fielddescs
+                If fld.GroupFormatted Then
+                    lst.Add(fld.FieldName)
+                End If
+            Next
+            Return lst.ToArray(GetType(String))
+        End Get
+    End Property
+    ''' <summary>
+    ''' Case-insensitive; the first match wins, and an unknown name throws ReportsException.
+    ''' </summary>
+    Public ReadOnly Property FieldDescByName(ByVal fieldName As String) As RDSFieldDescription
+        Get
+            Dim fld As RDSFieldDescription
+            For Each fld In _fielddescs
+                If fld.FieldName.ToLower() = fieldName.ToLower Then
+                    Return fld
+                End If
+            Next
+            Throw New ReportsException("A field '" & fieldName & "' not found in RDS")
+        End Get
+    End Property
 
-    NoDataMessage = "There are no open bugs"
-  End Sub
+    Protected Function AddField(ByVal fieldName As String, Optional ByVal width As Double = 0, Optional ByVal aggType As RDSFieldDescription.AggregationTypeEnum = RDSFieldDescription.AggregationTypeEnum.None, Optional ByVal defValue As String = "", Optional ByVal displayName As String = _
+    "") As RDSFieldDescription
+        Dim displayNameInt As String
+        If displayName = "" Then
+            ' Caption lookup order: explicit name, "<type>_<field>" resource,
+            ' "RDS_AllReports_<field>" resource, then "{field}". E.g. RDS_Summary's ProjectID
+            ' tries "RDS_Summary_ProjectID" first.
+            displayNameInt = Common.Configuration.ResourceProvider.GetResourceString(Me.GetType.Name & "_" & fieldName)
+        Else
+            displayNameInt = displayName
+        End If
+        If displayNameInt Is Nothing Then displayNameInt = Common.Configuration.ResourceProvider.GetResourceString("RDS_AllReports_" & fieldName)
+        If displayNameInt Is Nothing Then displayNameInt = "{" & fieldName & "}"
+        Dim fld As New RDSFieldDescription(fieldName, displayNameInt, aggType, RDSFieldDescription.FieldTypeEnum.Data, Nothing, width, defValue)
 
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    With MyBase.GetDataInt()
-      .DefaultView.RowFilter = "(TreatAsCompleted <> 1)"
-      Return .DefaultView.Table
-    End With
-  End Function
+        Me._fielddescs.Add(fld)
+        Return fld
+    End Function
 
-  ''' <summary>
-  ''' Matches the open requests source except for the last parameter, bugsIDS.
-  ''' </summary>
-  Protected Overrides Sub FillParameters()
-    _params.Add(New RDSParameter("RepType"))
-    _params.Add(New RDSParameter("ProjID"))
-    _params.Add(New RDSParameter("UserID"))
-    _params.Add(New RDSParameter("projects"))
-    _params.Add(New RDSParameter("bugsIDS"))
-  End Sub
+    Protected Function AddAggResultField(ByVal fieldName As String, ByVal aggregatedFieldName As String, Optional ByVal width As Double = 0, Optional ByVal aggType As RDSFieldDescription.AggregationTypeEnum = RDSFieldDescription.AggregationTypeEnum.None) As RDSFieldDescription
+        Dim fld As RDSFieldDescription = Me.AddField(fieldName, width, aggType)
+        fld.FieldType = RDSFieldDescription.FieldTypeEnum.Calculated
+        ' Throws if the aggregated field is not yet added, so declare it first.
+        Me.FieldDescByName(aggregatedFieldName).AggResultField = fld
 
-  Protected Overrides Function GetCommandName() As String
-    Return "sp_GetBugsForDashBoard"
-  End Function
-End Class
+        Return fld
 
-Public Class RDS_MyTasks_OpenRequests
-  Inherits ReportDataSourceCommand
+    End Function
+    Protected Function AddCalculatedField(ByVal fieldName As String, ByVal expression As String, Optional ByVal width As Double = 0, Optional ByVal aggType As RDSFieldDescription.AggregationTypeEnum = RDSFieldDescription.AggregationTypeEnum.None) As RDSFieldDescription
+        Dim fld As RDSFieldDescription = Me.AddField(fieldName, width, aggType)
+        fld.FieldType = RDSFieldDescription.FieldTypeEnum.Calculated
+        fld.Expression = expression
 
-  Protected Overrides Sub FillFieldDescriptions()
-    ' Needed by the TreatAsCompleted filter in GetDataInt.
-    AddField("TreatAsCompleted", -1)
-    AddField("ProjectTitle", 10).GroupFormatted = True
-    AddField("TaskID", 5).GroupFormatted = True
-    AddField("Summary", 35).GroupFormatted = True
-    With AddField("DateEntered", 12)
-      .FormatString = "{0:d}"
-      .GroupFormatted = True
-    End With
-    With AddField("StatusChangeDate", 15)
-      .FormatString = "{0:d}"
-      .GroupFormatted = True
-    End With
-    AddField("StatusName", 5).GroupFormatted = True
-    AddField("AssignedTo", 10)
-    ' TaskID stays a field though hidden, because the Summary link reads it.
-    FieldDescByName("TaskID").Visible = False
-    FieldDescByName("StatusChangeDate").Visible = False
+        Return fld
+    End Function
 
-    ' Make the Summary column clickable
-    FieldDescs("Summary") = New HyperLinkColumnDescription("Summary", "Summary", RDSFieldDescription.AggregationTypeEnum.None, RDSFieldDescription.FieldTypeEnum.Data, Nothing, 35)
-    With CType(FieldDescs("Summary"), HyperLinkColumnDescription)
-      .NavigateURLField = "TaskID"
-      .NavigateURLFormat = "TaskDetails.aspx?id={0}"
-      .TextField = "Summary"
-      .GroupFormatted = True
-    End With
+    Protected Sub AddParam(ByVal paramName As String)
+        _params.Add(New RDSParameter(paramName))
+    End Sub
+    Protected Sub AddParam(ByVal paramName As String, ByVal operationType As RDSParameter.OperationType)
+        _params.Add(New RDSParameter(paramName, operationType))
+    End Sub
+    Protected Sub AddParams(ByVal ParamArray paramNames() As String)
+        For Each paramName As String In paramNames
+            Me.AddParam(paramName)
+        Next
+    End Sub
 
-    NoDataMessage = "There are no open requests"
-  End Sub
-
-  Protected Overrides Function GetDataInt() As System.Data.DataTable
-    With MyBase.GetDataInt()
-      .DefaultView.RowFilter = "(TreatAsCompleted <> 1)"
-      Return .DefaultView.Table
-    End With
-  End Function
-
-  ''' <summary>
-  ''' Matches the open bugs source except for the last parameter, reqIDS.
-  ''' </summary>
-  Protected Overrides Sub FillParameters()
-    _params.Add(New RDSParameter("RepType"))
-    _params.Add(New RDSParameter("ProjID"))
-    _params.Add(New RDSParameter("UserID"))
-    _params.Add(New RDSParameter("projects"))
-    _params.Add(New RDSParameter("reqIDS"))
-  End Sub
-
-  Protected Overrides Function GetCommandName() As String
-    Return "sp_GetReqsForDashBoard"
-  End Function
+    ''' <summary>
+    ''' These run inside the base constructor, before derived-class field initializers, so
+    ''' overrides must not rely on derived fields.
+    ''' </summary>
+    Public Sub New()
+        Me.FillParameters()
+        Me.FillFieldDescriptions()
+    End Sub
+    Public Function GetData() As System.Data.DataView
+        Dim dt As System.Data.DataTable = Me.GetDataInt()
+        Dim fld As RDSFieldDescription
+        For Each fld In _fielddescs
+            If fld.FieldType = RDSFieldDescription.FieldTypeEnum.Calculated Then
+                ' A DataColumn added by name is a String column; a duplicate name throws
+                ' DuplicateNameException.
+                Dim dc As System.Data.DataColumn = dt.Columns.Add(fld.FieldName)
+                ' Aggregation result fields have no expression, so their column holds no
+                ' values here.
+                If fld.Expression <> String.Empty Then
+                    dc.Expression = fld.Expression
+                End If
+            End If
+        Next
+        Return dt.DefaultView
+    End Function
 End Class
