@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Diagnostics;
 using System.Net;
 using System.ServiceProcess;
-using System.Runtime.InteropServices;
 
 namespace ZalteRex.DWizard.Database
 {
@@ -114,7 +113,7 @@ namespace ZalteRex.DWizard.Database
 			this.OnDownloadFinished();
 			this._abt=wasDownloadAborted;
 			string setupFile = Path.Combine(App.StartupPath, "MSDE2000A.exe");
-			if (!this._abt && !isFileSigned(setupFile))
+			if (!this._abt && !Helpers.Database.MSDEHelper.IsFileSigned(setupFile))
 			{
 				if (File.Exists(setupFile)) File.Delete(setupFile);
 				this._abt=true;
@@ -279,56 +278,6 @@ namespace ZalteRex.DWizard.Database
 			catch
 			{
 			    return false;
-			}
-		}
-
-		[StructLayout(LayoutKind.Sequential, CharSet=CharSet.Unicode)]
-		private class WinTrustFileInfo
-		{
-			public int cbStruct = Marshal.SizeOf(typeof(WinTrustFileInfo));
-			public string pcwszFilePath;
-			public IntPtr hFile = IntPtr.Zero;
-			public IntPtr pgKnownSubject = IntPtr.Zero;
-		}
-
-		[StructLayout(LayoutKind.Sequential)]
-		private class WinTrustData
-		{
-			public int cbStruct = Marshal.SizeOf(typeof(WinTrustData));
-			public IntPtr pPolicyCallbackData = IntPtr.Zero;
-			public IntPtr pSIPClientData = IntPtr.Zero;
-			public int dwUIChoice = 2;
-			public int fdwRevocationChecks = 0;
-			public int dwUnionChoice = 1;
-			public IntPtr pFile = IntPtr.Zero;
-			public int dwStateAction = 0;
-			public IntPtr hWVTStateData = IntPtr.Zero;
-			public IntPtr pwszURLReference = IntPtr.Zero;
-			public int dwProvFlags = 0;
-			public int dwUIContext = 0;
-		}
-
-		[DllImport("wintrust.dll", CharSet=CharSet.Unicode)]
-		private static extern int WinVerifyTrust(IntPtr hwnd, [MarshalAs(UnmanagedType.LPStruct)] Guid pgActionID, [In] WinTrustData pWVTData);
-
-		private static bool isFileSigned(string path)
-		{
-			if (!File.Exists(path)) return false;
-			WinTrustFileInfo fi = new WinTrustFileInfo();
-			fi.pcwszFilePath = path;
-			IntPtr pFi = Marshal.AllocHGlobal(fi.cbStruct);
-			try
-			{
-				Marshal.StructureToPtr(fi, pFi, false);
-				WinTrustData wd = new WinTrustData();
-				wd.pFile = pFi;
-				Guid action = new Guid("00AAC56B-CD44-11d0-8CC2-00C04FD430EE");
-				return WinVerifyTrust(IntPtr.Zero, action, wd) == 0;
-			}
-			finally
-			{
-				Marshal.DestroyStructure(pFi, typeof(WinTrustFileInfo));
-				Marshal.FreeHGlobal(pFi);
 			}
 		}
 

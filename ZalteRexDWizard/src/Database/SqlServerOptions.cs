@@ -101,15 +101,8 @@ namespace ZalteRex.DWizard.Database
         public string BuildConnectionString()
         {
             if (TrustedConnection)
-                return string.Format("server={0};Trusted_Connection=true;database={1};uid=;pwd=", QuoteValue(Instance), QuoteValue(Database));
-            return string.Format("server={0};Trusted_Connection=false;database={1};uid={2};pwd={3}", QuoteValue(Instance), QuoteValue(Database), QuoteValue(UserName), QuoteValue(Password));
-        }
-
-        private static string QuoteValue(string value)
-        {
-            if (value == null || value.IndexOfAny(new[] { ';', '=', '\'', '"' }) < 0)
-                return value;
-            return "\"" + value.Replace("\"", "\"\"") + "\"";
+                return string.Format("server={0};Trusted_Connection=true;database={1};uid=;pwd=", Helpers.Database.SqlServerOptions.QuoteValue(Instance), Helpers.Database.SqlServerOptions.QuoteValue(Database));
+            return string.Format("server={0};Trusted_Connection=false;database={1};uid={2};pwd={3}", Helpers.Database.SqlServerOptions.QuoteValue(Instance), Helpers.Database.SqlServerOptions.QuoteValue(Database), Helpers.Database.SqlServerOptions.QuoteValue(UserName), Helpers.Database.SqlServerOptions.QuoteValue(Password));
         }
 
         private const string SOLVETIX_PROVIDER_STRING = "<Storage mode=\"SQL\" connectionString=\"{0}\" />";

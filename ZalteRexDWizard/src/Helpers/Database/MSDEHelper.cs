@@ -153,7 +153,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 		{
 			OnDownloadFinished();
 			_abt = wasDownloadAborted;
-			if (!_abt && !isFileSigned(EnvironmentHelper.MSDESetupPath))
+			if (!_abt && !IsFileSigned(EnvironmentHelper.MSDESetupPath))
 			{
 				if (File.Exists(EnvironmentHelper.MSDESetupPath)) File.Delete(EnvironmentHelper.MSDESetupPath);
 				_abt = true;
@@ -351,7 +351,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 		[DllImport("wintrust.dll", CharSet=CharSet.Unicode)]
 		private static extern int WinVerifyTrust(IntPtr hwnd, [MarshalAs(UnmanagedType.LPStruct)] Guid pgActionID, [In] WinTrustData pWVTData);
 
-		private static bool isFileSigned(string path)
+		internal static bool IsFileSigned(string path)
 		{
 			if (!File.Exists(path)) return false;
 			WinTrustFileInfo fi = new WinTrustFileInfo();
