@@ -176,9 +176,9 @@ Public Class ProjectService
             Next
 
             ' this object receives newly created category which will be default bug category
-            Dim buggerCat As Category = New Category()
+            Dim buggerCat As Category = Nothing
             ' this object receives newly created category which will be default req category
-            Dim reqCat As Category = New Category()
+            Dim reqCat As Category = Nothing
 
             ' when this sub is called by the wizard, all the default one should be created.
             If categs Is Nothing Then
@@ -215,11 +215,11 @@ Public Class ProjectService
                 End If
             Next
             If buggerCat Is Nothing Then
-                buggerCat = CType(categs(0), Category)
+                buggerCat = If(categs.Count > 0, CType(categs(0), Category), New Category())
             End If
 
             If reqCat Is Nothing Then
-                reqCat = CType(categs(0), Category)
+                reqCat = If(categs.Count > 0, CType(categs(0), Category), New Category())
             End If
             ' These IDs are read only after the category save loop.
             project.BugCategoryID = buggerCat.CategoryID
@@ -567,7 +567,7 @@ Public Class ProjectService
         For i = 0 To drParents.Length - 1
             Dim tskNew As New Task
             Dim catOld = CType(CategoryService.Mapper.Find(drParents(i)("CategoryID")), Category)
-            Dim catNew As Category
+            Dim catNew As Category = Nothing
             For Each categTemp As Category In CType(projCategsOld, ArrayList)
                 If catOld.Name = categTemp.Name Then
                     catNew = categTemp
@@ -637,7 +637,7 @@ Public Class ProjectService
         Dim drTaskTemp() As DataRow = dtNew.Select("ParentID = " & parTask("TaskID"))
         For i As Integer = 0 To drTaskTemp.Length - 1
             Dim catOld As Category = CType(CategoryService.Mapper.Find(drTaskTemp(i)("CategoryID")), Category)
-            Dim catNew As Category
+            Dim catNew As Category = Nothing
             For Each cat As Category In CType(catcoll, ArrayList)
                 If catOld.Name = cat.Name Then
                     catNew = cat
@@ -679,7 +679,7 @@ Public Class ProjectService
                 IIf(drTaskTemp(i)("EstDuration").GetType.Equals(GetType(System.DBNull)), "", drTaskTemp(i)("EstDuration")), _
                 CInt(projNew.ProjectID), CInt(ht(parTask("TaskID"))), drTaskTemp(i)("Status"), catNew.CategoryID, New Integer(-1) {}, attachColNew, drTaskTemp(i)("Billable"), CInt(drTaskTemp(i)("BillType")), CDec(drTaskTemp(i)("Amount")), _
                 IIf(drTaskTemp(i)("StartDate").GetType.Equals(GetType(System.DBNull)), "", drTaskTemp(i)("StartDate")), _
-                 drTaskTemp(i)("PercentCompleted"), drTaskTemp(i)("Priority"), True, CType(Nothing, ZalteRex.Templates.NotificationException), CInt(1))
+                 drTaskTemp(i)("PercentCompleted"), drTaskTemp(i)("Priority"), True, CType(Nothing, ZalteRex.Templates.NotificationException), drTaskTemp(i)("TaskType"))
             Catch ex As NotificationException
                 IsNotificationError = True
                 caughtEx = ex
@@ -693,8 +693,8 @@ Public Class ProjectService
     ''' Shared state spans a single DuplicateProject run, including its recursive SaveChildRows
     ''' calls.
     ''' </summary>
-    Private Shared IsNotificationError As Boolean
-    Private Shared caughtEx As Exception
+    <System.ThreadStatic()> Private Shared IsNotificationError As Boolean
+    <System.ThreadStatic()> Private Shared caughtEx As Exception
     ''' <summary>
     ''' Raised before each project save, so values set by handlers are written by that save.
     ''' </summary>
