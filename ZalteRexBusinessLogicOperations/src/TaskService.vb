@@ -13,8 +13,8 @@ Imports Solvetix.QueryBuilder
 
 Public Class TaskService
     Private Shared RM As IResourceProvider = Common.Configuration.ResourceProvider
-    Private Shared IsNotificationError As Boolean
-    Private Shared caughtEx As Exception
+    <System.ThreadStatic()> Private Shared IsNotificationError As Boolean
+    <System.ThreadStatic()> Private Shared caughtEx As Exception
 
     Public Class TaskGridFilterParams
         Public dateFrom As DateTime
@@ -123,7 +123,7 @@ Public Class TaskService
             End If
 
             '' if changed assigned users
-            If taskBeforeEdit.Assignees.Count <> taskAfterEdit.Assignees.Count And taskAfterEdit.Assignees.Count <> 0 Then
+            If Not SameAssignees(taskBeforeEdit, taskAfterEdit) And taskAfterEdit.Assignees.Count <> 0 Then
                 WorkflowService.AddWorkflowEntry(taskAfterEdit, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & assignedTo & "'", loggedUser.UserID)
             End If
             '' ...unassigned
@@ -161,6 +161,18 @@ Public Class TaskService
         Next
         Link.Instance.OnChanged(loggedUser, oldTask, Nothing)
     End Sub
+
+    Private Shared Function SameAssignees(ByVal a As Task, ByVal b As Task) As Boolean
+        If a.Assignees.Count <> b.Assignees.Count Then Return False
+        For Each u As User In a.Assignees
+            Dim found As Boolean = False
+            For Each v As User In b.Assignees
+                If v.UserID = u.UserID Then found = True
+            Next
+            If Not found Then Return False
+        Next
+        Return True
+    End Function
 
 #End Region
 
@@ -516,6 +528,7 @@ Public Class TaskService
                 newCat.EstDuration = catSearched.EstDuration
                 newCat.ProjectID = projID
                 CategoryService.Mapper.Save(newCat)
+                catColl.Add(newCat)
                 searchCat = newCat
             End If
             If assigningRight Then
@@ -529,6 +542,7 @@ Public Class TaskService
                 If Not caughtEx Is Nothing Then
                     IsNotificationError = True
                 End If
+                newTaskIDs.Add(objTask.TaskID)
             End If
             tHT.Add(dtSelect(r)("TaskID"), objTask.TaskID)
 
@@ -604,6 +618,7 @@ Public Class TaskService
                 objTask = AddNewTask(curUser, CStr(dtSelectNew(r)("Description")), CStr(dtSelectNew(r)("Title")), CStr(IIf(dtSelectNew(r)("EstCompletionDate").GetType.Equals(GetType(DBNull)), "", dtSelectNew(r)("EstCompletionDate"))), CStr(IIf(dtSelectNew(r)("EstDuration").GetType.Equals(GetType(DBNull)), "", dtSelectNew(r)("EstDuration"))), projID, CInt(ht(parTask("TaskID"))), CInt(dtSelectNew(r)("Status")), searchCat.CategoryID, New Integer() {curUser.UserID}, colAtt, CBool(dtSelectNew(r)("Billable")), CType(CInt(dtSelectNew(r)("BillType")), Task.BillingTypeEnum), CDec(dtSelectNew(r)("Amount")), CStr(IIf(dtSelectNew(r)("StartDate").GetType.Equals(GetType(DBNull)), "", dtSelectNew(r)("StartDate"))), CInt(dtSelectNew(r)("PercentCompleted")), CInt(dtSelectNew(r)("Priority")), False, caughtEx)
                 taskIDs.Add(objTask.TaskID)
             End If
+            If Not caughtEx Is Nothing Then IsNotificationError = True
             ht.Add(dtSelectNew(r)("TaskID"), objTask.TaskID)
 
             SaveChildRows(dtNew, ht, dtSelectNew(r), catcoll, projID, curUser, canAssign, taskIDs)
