@@ -70,7 +70,7 @@ Public Class UserService
     ByVal bEnabled As Boolean, ByVal hourlyRate As Decimal)
     If aiID <> 0 And astrUserName.Trim <> "" And _
         aiRole <> 0 And astrEmail.Trim <> "" And _
-        astrDisplayName.Trim <> "" And astrPwd.Trim <> "" Then
+        astrDisplayName.Trim <> "" Then
       Dim locUser As User = DirectCast(Mapper.Find(aiID), User)
       If locUser.UserName <> astrUserName Then
         Dim locAlreadyExists As User
@@ -223,7 +223,7 @@ Public Class UserService
   End Function
 
   Private Shared Function convertArrayListToIntArray(ByVal arrList As ArrayList) As Integer()
-    Dim intArr(arrList.Count) As Integer
+    Dim intArr(arrList.Count - 1) As Integer
     arrList.CopyTo(intArr, 0)
     Return intArr
   End Function
