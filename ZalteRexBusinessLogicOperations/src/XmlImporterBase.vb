@@ -61,9 +61,11 @@ Public MustInherit Class XmlImporterBase
 
         For Each resourceName As String In currentAssembly.GetManifestResourceNames()
             If InStr(resourceName.ToLower, "autoassigntemplate.xml") <> 0 Then
-                Dim myStream As IO.Stream = currentAssembly.GetManifestResourceStream(resourceName)
-                Dim sReader As New IO.StreamReader(myStream)
-                context = sReader.ReadLine()
+                Using myStream As IO.Stream = currentAssembly.GetManifestResourceStream(resourceName)
+                    Using sReader As New IO.StreamReader(myStream)
+                        context = sReader.ReadLine()
+                    End Using
+                End Using
             End If
         Next
 
@@ -283,7 +285,7 @@ Public Class ImportTask
 
     Public Sub AddUser(ByRef NewUser As ImportUser)
         Me._Users.Item(NewUser.Uid) = NewUser
-        If Me._SubUsers.Item(NewUser.Uid) <> Nothing Then
+        If Me._SubUsers.Item(NewUser.Uid) IsNot Nothing Then
             Me._SubUsers.Remove(NewUser.Uid)
         End If
     End Sub
