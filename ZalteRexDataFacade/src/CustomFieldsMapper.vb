@@ -30,7 +30,7 @@ Public MustInherit Class CustomFieldsMapper
         For Each fieldDesc In Solvetix.Core.Metadata.MDService.GetFieldsList(ent.MDEntityID)
             ' Every metadata field must be a column in the row, since DataRow.Item throws
             ' ArgumentException for an unknown column name.
-            ent.CustomFieldByName(fieldDesc.FieldName) = dr.Item(fieldDesc.FieldName)
+            ent.CustomFieldByName(fieldDesc.FieldName) = dr.Item(fieldDesc.FieldName, recordVersionToUse)
         Next
     End Sub
 End Class
