@@ -286,7 +286,7 @@ Namespace MySQLStorage
 			End If
 
 			If isParentSelect Then
-				If showSubtasks Then cmdText += "GROUP BY ts.ProjectID " Else cmdText += "GROUP BY ts.ParentID "
+				If showSubtasks Then cmdText += " GROUP BY ts.ProjectID " Else cmdText += " GROUP BY ts.ParentID "
 			End If
 
 			If Not isParentSelect Then
@@ -326,7 +326,7 @@ Namespace MySQLStorage
 				"INNER JOIN DD_Statuses AS stat ON stat.Number=T.Status AND stat.StatusType='Task' AND stat.ProjectID=T.ProjectID "
 			' The WHERE clause is added only when parameters are given, and then exactly project
 			' ID and parent ID must be supplied.
-			If Params.Length > 0 Then cmdText += "WHERE ProjectID=? AND ParentID=?"
+			If Params.Length > 0 Then cmdText += "WHERE T.ProjectID=? AND T.ParentID=?"
 			SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(cmdText, Params)))
 		End Sub
 	End Class
