@@ -94,7 +94,7 @@ Public Class sp_GetMaxPRNumber
         Dim sql As String = "SELECT MAX(Number) AS PRNumber FROM DD_Priorities"
         Dim returnValue As Integer
         Dim retVal As Object = Provider.ExecuteScalar(Provider.GetGenericCommand(sql, Params))
-        returnValue = CInt(retVal)
+        If Not retVal Is DBNull.Value Then returnValue = CInt(retVal)
         SetOutput(returnValue)
     End Sub
 End Class
@@ -110,7 +110,7 @@ Public Class sp_GetMaxBTNumber
         Dim sql As String = "SELECT MAX(Number) AS BTNumber FROM DD_BugTypes"
         Dim returnValue As Integer
         Dim retVal As Object = Provider.ExecuteScalar(Provider.GetGenericCommand(sql, Params))
-        returnValue = CInt(retVal)
+        If Not retVal Is DBNull.Value Then returnValue = CInt(retVal)
         SetOutput(returnValue)
     End Sub
 End Class
@@ -203,6 +203,7 @@ Public Class sp_DelDefPriority
             SetOutput(False)
             Return
         End If
+        SetOutput(True)
 
     End Sub
 End Class
@@ -446,7 +447,7 @@ End Class
 Public Class sp_GetCustomerUsers
     Inherits SQLDataCommand
     Public Sub New()
-        MyBase.New("sp_GetCustDetails")
+        MyBase.New("sp_GetCustomerUsers")
     End Sub
 
     Private Sub GetDetails() Handles MyBase.OnExecute
