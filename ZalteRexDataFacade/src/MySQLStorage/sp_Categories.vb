@@ -25,14 +25,15 @@ Public Class sp_AddProjectCategories
     ''' </summary>
     Private Sub AddCategories() Handles MyBase.OnExecute
         Dim categories As CategoryDescriptorEntry() = CType(CType(Params, Object())(0), CategoryDescriptorEntry())
-        Dim Query As String = "INSERT INTO TT_Categories(ProjectID, Name, Abbreviation, EstDuration) VALUES(?, ?, ?, ?)"
+        Dim Query As String = "INSERT INTO TT_Categories(ProjectID, Name, Abbreviation, EstDuration) VALUES(?, ?, ?, ?); SELECT @@IDENTITY"
         Dim category As CategoryDescriptorEntry
         Dim pars As Object()
-        For Each category In categories
+        For i As Integer = 0 To categories.Length - 1
+            category = categories(i)
             ' Values follow the column order ProjectID, Name, Abbreviation, EstDuration.
             pars = New Object() {category.ProjectID, category.Name, category.Abbr, category.EstDuration}
-            ' The insert is run as a scalar, and its result is read as the category ID.
-            category.CategoryID = CInt(Provider.ExecuteScalar(Provider.GetGenericCommand(Query, pars)))
+            ' The insert is run as a scalar, and the identity it selects is read as the category ID.
+            categories(i).CategoryID = CInt(Provider.ExecuteScalar(Provider.GetGenericCommand(Query, pars)))
         Next
     End Sub
 
