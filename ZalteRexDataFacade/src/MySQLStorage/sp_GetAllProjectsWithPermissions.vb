@@ -34,7 +34,7 @@ Public Class sp_GetAllProjectsWithPermissions
                              "SELECT TT_Projects.ProjectID FROM TT_Projects " & _
                              "INNER JOIN TT_ProjectMembers ON TT_ProjectMembers.ProjectID = TT_Projects.ProjectID WHERE TT_ProjectMembers.UserID = ?" & _
                              ") AND TT_Users.UserID = ?" & _
-                             " ORDER BY TT_Projects.ProjectID ASC "
+                             " ORDER BY ProjectID ASC "
         Else
             sqlQuery = _
                              "SELECT TT_Projects.ProjectID, TT_ProjectMembers.Security, TT_Projects.Status as ProjectStatus,st.TreatAsCompleted FROM TT_Projects " & _
@@ -48,7 +48,7 @@ Public Class sp_GetAllProjectsWithPermissions
                              "SELECT TT_Projects.ProjectID FROM TT_Projects " & _
                              "INNER JOIN TT_ProjectMembers ON TT_ProjectMembers.ProjectID = TT_Projects.ProjectID WHERE TT_ProjectMembers.UserID = ?" & _
                              ") AND TT_Users.UserID = ? AND st.TreatAsCompleted = 0 " & _
-                             "ORDER BY TT_Projects.ProjectID ASC "
+                             "ORDER BY ProjectID ASC "
         End If
 
         ' All three placeholders get Params(0): the member filter, the NOT IN subquery and the
