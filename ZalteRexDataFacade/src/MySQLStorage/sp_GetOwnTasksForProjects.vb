@@ -27,10 +27,10 @@ Public Class sp_GetOwnTasksForProjects : Inherits SQLDataCommand
 			"FROM TT_Tasks INNER Join TT_Projects ON TT_Tasks.ProjectID=TT_Projects.ProjectID INNER Join TT_Workflow ON TT_Workflow.ObjectID=TT_Tasks.TaskID INNER Join DD_Statuses ON (DD_Statuses.Number=TT_Tasks.Status AND DD_Statuses.StatusType='Task') " +
 			"WHERE TT_Tasks.TaskType = 1 AND TT_Workflow.UserID = ? AND TT_Workflow.Action = 1 AND TT_Workflow.ObjectType = 3 " +
 			" AND TT_Tasks.ProjectID IN ? "
-			' The condition is appended to the end of the whole text, after the second SELECT's
-			' WHERE.
+			' The condition is added to the first SELECT's WHERE, before the UNION, and to the
+			' end of the whole text, after the second SELECT's WHERE.
 			If(Params(3) <> True) then
-				query = query + " AND DD_Statuses.TreatAsCompleted <> 1"
+				query = query.Replace(" UNION ", " AND DD_Statuses.TreatAsCompleted <> 1 UNION ") + " AND DD_Statuses.TreatAsCompleted <> 1"
 			End If
 			' Values are listed per placeholder in text order (user, projects, user, projects).
 			' Params(2) and (3) are not placeholders, so the whole array cannot be passed.
@@ -44,7 +44,7 @@ Public Class sp_GetOwnTasksForProjects : Inherits SQLDataCommand
 			"WHERE TT_Tasks.TaskType = 1 AND TT_Workflow.UserID = ? AND TT_Workflow.Action = 1 AND TT_Workflow.ObjectType = 3 " +
 			" AND TT_Tasks.ProjectID IN ? AND TT_Tasks.ProjectID = ? "
 			If(Params(3) <> True) then
-				query = query + " AND DD_Statuses.TreatAsCompleted <> 1"
+				query = query.Replace(" UNION ", " AND DD_Statuses.TreatAsCompleted <> 1 UNION ") + " AND DD_Statuses.TreatAsCompleted <> 1"
 			End If
 			' Same order with the single ProjectID added: user, projects, project, repeated for
 			' each SELECT.
