@@ -37,7 +37,7 @@ Public Class sp_GetProjectsWithPermissions
 
         ' The inner join to DD_Statuses drops projects whose Status has no 'Project' row. Rows are
         ' ordered by project name.
-        SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, Params)))
+        SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, New Object() {Params(0)})))
 
     End Sub
 End Class
