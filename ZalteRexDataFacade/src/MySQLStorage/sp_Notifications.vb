@@ -79,7 +79,7 @@ Public Class sp_GetNotificationsByAction
     End Sub
 
     Private Sub GetNotificationsForProjectByAction() Handles MyBase.OnExecute
-        Dim Query As String = "SELECT DISTINCT n.NotificationID AS NotificationID, n.ProjectID AS ProjectID, n.PM AS ProjectMembers, n.AU AS AssignedUsers, n.Title AS Title, n.Enabled as Enabled FROM NF_Notifications n INNER JOIN NF_NotificationDetails nd ON n.NotificationID = nd.NotificationID INNER JOIN NF_Actions a ON nd.ActionID = a.ActionID WHERE (n.ProjectID = ?) AND (a.Operation = '?') AND (a.Target = '?')"
+        Dim Query As String = "SELECT DISTINCT n.NotificationID AS NotificationID, n.ProjectID AS ProjectID, n.PM AS ProjectMembers, n.AU AS AssignedUsers, n.Title AS Title, n.Enabled as Enabled FROM NF_Notifications n INNER JOIN NF_NotificationDetails nd ON n.NotificationID = nd.NotificationID INNER JOIN NF_Actions a ON nd.ActionID = a.ActionID WHERE (n.ProjectID = ?) AND (a.Operation = ?) AND (a.Target = ?)"
         SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(Query, CType(Params, Object()))))
     End Sub
 
