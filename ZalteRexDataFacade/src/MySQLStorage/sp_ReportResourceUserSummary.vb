@@ -34,7 +34,7 @@ Public Class sp_ReportResourceUserSummary : Inherits SQLDataCommand
 				" INNER Join TT_Users AS us ON us.UserID=lg.UserID" + _
 				" INNER Join TT_Tasks AS ts ON ts.TaskID=lg.TaskID" + _
 				" LEFT OUTER JOIN TT_CustomerDetails cd ON cd.CustomerID = pj.CustomerID" + _
-				" WHERE lg.UserID=? AND lg.EntryDate >= ? AND lg.EntryDate <= ? AND mb.UserID=@iQUserID AND lg.ProjectID IN ?" + _
+				" WHERE lg.UserID=? AND lg.EntryDate >= ? AND lg.EntryDate <= ? AND mb.UserID=lg.UserID AND lg.ProjectID IN ?" + _
 				" GROUP BY lg.ProjectID, lg.TaskID, ts.Title, pj.Name, cd.CompanyName" + _
 				" ORDER BY lg.ProjectID, lg.TaskID"
 		End If
