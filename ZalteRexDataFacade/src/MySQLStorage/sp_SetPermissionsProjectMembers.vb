@@ -94,11 +94,11 @@ Namespace MySQLStorage
 			Dim cmdText As String
 			Select Case _type
 				Case CheckTypeEnum.Task
-					cmdText = "SELECT COUNT(TaskID) AS cnt FROM vwTaskAssignee " & " WHERE (AssignedToId = ? AND ProjectID = ?) OR CreatedBy = ? OR CompletedBy = ?"
-					' Arguments follow the placeholders: user, project, user, user. The project
-					' limit applies only to the assignment, so tasks the user created or completed
-					' count in every project.
-					SetOutput(Provider.ExecuteScalar(Provider.GetGenericCommand(cmdText, Params(1), Params(2), Params(1), Params(1))))
+					cmdText = "SELECT COUNT(TaskID) AS cnt FROM vwTaskAssignee " & " WHERE (AssignedToId = ? OR CreatedBy = ? OR CompletedBy = ?) AND ProjectID = ?"
+					' Arguments follow the placeholders: user, user, user, project. The project
+					' limit applies to the assignment and to tasks the user created or completed,
+					' so only tasks in this project count.
+					SetOutput(Provider.ExecuteScalar(Provider.GetGenericCommand(cmdText, Params(1), Params(1), Params(1), Params(2))))
 				Case CheckTypeEnum.TimeEntry
 					cmdText = "SELECT COUNT(EntryLogID) AS cnt FROM TT_EntryLog WHERE UserID = ? And ProjectID = ?"
 					SetOutput(Provider.ExecuteScalar(Provider.GetGenericCommand(cmdText, Params(1), Params(2))))
