@@ -314,6 +314,11 @@ Namespace Operations
                 Case "folder"
                     'In this case store the contents in a folder
                     UpdateToFile(objAtt, trgFile)
+                    With objAtt
+                        Update = storage.ExecuteCommand("sp_UpdateAttachEntry", _
+                             .FileName, .ParentID, .Type, .Size, .ParType, _
+                             .AttachID)
+                    End With
             End Select
         End Function
         ''' <summary>
@@ -329,7 +334,7 @@ Namespace Operations
                 fInfo = New System.IO.FileInfo(targetFileName)
                 diCurrentDir = New System.IO.DirectoryInfo(trgFile)
                 fInfo.Delete()
-                If (diCurrentDir.GetFiles() Is Nothing) Then
+                If (diCurrentDir.GetFileSystemInfos().Length = 0) Then
                     diCurrentDir.Delete(True)
                 End If
             End If
