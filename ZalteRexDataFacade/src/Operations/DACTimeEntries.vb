@@ -161,6 +161,7 @@ Namespace Operations
                 newRow("Billable") = False
                 newRow("TaskTitle") = ""
                 newRow("EntryDate") = Convert.ToDateTime(Now)
+                ds1.Tables(0).Rows.Add(newRow)
 
                 Return ds1.Tables(0)
             Else
