@@ -86,12 +86,12 @@ Namespace Operations
 		''' </summary>
 		Public Function SaveUserOptions(ByVal toolTips As Boolean, ByVal showComplPjs As Boolean, ByVal showCompleteTasks As Boolean, ByVal showWflHistory As Boolean, ByVal userID As Integer) As Boolean
 			Try
-				' The cached entry is dropped before the write, so the next GetOptionsForUser call
+				' The cached entry is dropped after the write, so the next GetOptionsForUser call
 				' reloads from storage. The key must match the one built there, e.g. "uo42" for
 				' user 42.
-				Common.Configuration.CacheProvider.InvalidateItem("uo" & userID.ToString)
 				storage.ExecuteCommand("sp_UpdateUserOptions", _
 					toolTips, showComplPjs, showCompleteTasks, showWflHistory, userID)
+				Common.Configuration.CacheProvider.InvalidateItem("uo" & userID.ToString)
 				Return True
 			Catch ex As Exception
 				Return False
@@ -99,18 +99,17 @@ Namespace Operations
 		End Function
 
 		''' <summary>
-		''' Reads only the first row of the options. If there is no row, or a column cannot be cast
-		''' to String (such as DBNull), all five outputs are reset to "", including any already
-		''' assigned.
+		''' Reads only the first row of the options. If there is no row, all five outputs are reset
+		''' to "", including any already assigned. A DBNull column reads as "".
 		''' </summary>
 		Public Shared Sub PopulateSMTPSettings(ByRef name As String, ByRef address As String, ByRef smtp As String, ByRef accountName As String, ByRef accountPwd As String)
 			Try
 				Dim ds As DataSet = storage.ExecuteCommand("sp_GetOptions")
-				name = CType(ds.Tables(0).Rows(0)("FromName"), String)
-				address = CType(ds.Tables(0).Rows(0)("FromAddress"), String)
-				smtp = CType(ds.Tables(0).Rows(0)("EmailServer"), String)
-				accountName = CType(ds.Tables(0).Rows(0)("EmailAccount"), String)
-				accountPwd = CType(ds.Tables(0).Rows(0)("EmailPassword"), String)
+				name = Convert.ToString(ds.Tables(0).Rows(0)("FromName"))
+				address = Convert.ToString(ds.Tables(0).Rows(0)("FromAddress"))
+				smtp = Convert.ToString(ds.Tables(0).Rows(0)("EmailServer"))
+				accountName = Convert.ToString(ds.Tables(0).Rows(0)("EmailAccount"))
+				accountPwd = Convert.ToString(ds.Tables(0).Rows(0)("EmailPassword"))
 			Catch ex As Exception
 				name = ""
 				address = ""
