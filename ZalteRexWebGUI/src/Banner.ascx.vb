@@ -64,7 +64,7 @@ Public Class Banner
 #Region "Event Handlers"
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' Stopped on both normal exits, the postback exit and the end of the method.
+        ' Stopped on every exit: the postback exit, the catch below and the end of the method.
         Profiler.StartItem("Banner.ascx")
 
         ' Set before the postback check, so the version shows on every request.
@@ -78,10 +78,11 @@ Public Class Banner
 
         Dim user As User
         Try
-            ' A principal that is not a CustomPrincipal makes the cast throw, and the method
-            ' exits without filling the name, the upgrade link or the menu.
+            ' A principal that is not a CustomPrincipal (AccessDenied.aspx for an anonymous or
+            ' unknown user) makes the cast throw; the banner then shows only the version.
             user = CType(HttpContext.Current.User, ZalteRex.Web.Security.CustomPrincipal).User
         Catch
+            Profiler.StopItem("Banner.ascx")
             Exit Sub
         End Try
 
