@@ -45,6 +45,7 @@ Public Class BillRepPrint
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The flag is set only while this load runs and is cleared at the end.
         Session("isPrint") = True
+        Try
 
         Dim prjID As Integer
         Dim p As Project 'current
@@ -116,7 +117,9 @@ Public Class BillRepPrint
             ZalteRex.Common.Tools.ClientOpenDataGridsInExcel(Response, "BillingReport", _title, _grids)
         End If
 
+        Finally
         Session("isPrint") = False
+        End Try
     End Sub
 
     ''' <summary>
