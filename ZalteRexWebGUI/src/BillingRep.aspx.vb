@@ -169,6 +169,7 @@ Public Class BillingRep
     Private Sub BindProjects(ByRef pjc As ProjectCollection)
         Dim p As Project
         listProject.Items.Clear()
+        listProject.Items.Add(New ListItem("All Projects", "0"))
         _allowedProjects = New ProjectCollection
 
         For Each p In pjc
