@@ -176,7 +176,7 @@ Partial Class BugReps
                 rds.ParamValue("UserID") = CurrentUser.UserID
                 rds.ParamValue("ProjID") = 0
                 rds.ParamValue("projects") = CType(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.BugReport)), Object())
-                hlPrintReport.NavigateUrl = "BugRepsPrint.aspx?DFrom=" & fromDate.Date & "&DTo=" & toDate.Date & "&ProjName=" & projectList.SelectedItem.Value & "&Type=2&UserID=" & CurrentUser.UserID & "&ProjID=0&RepType=2"
+                hlPrintReport.NavigateUrl = "BugRepsPrint.aspx?DFrom=" & fromDate.Date & "&DTo=" & toDate.Date & "&ProjName=" & projectList.SelectedItem.Value & "&Type=2&UserID=" & CurrentUser.UserID & "&ProjID=0&RepType=1"
                 rt.Bind(True)
 
             Else
