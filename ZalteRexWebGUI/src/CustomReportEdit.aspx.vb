@@ -303,6 +303,7 @@ Public Class CustomReportEdit
     End Function
 
     Private Function DoSaveFields() As Boolean
+        Dim saved As Boolean = True
         Dim item As DataGridItem
         Dim field As ReportGenerator.Entities.TemplateField
         For Each item In gridFields.Items
@@ -310,7 +311,11 @@ Public Class CustomReportEdit
 
             field.FontName = CType(item.FindControl("listFontName"), DropDownList).SelectedValue
             field.FontSize = CInt(CType(item.FindControl("listFontSize"), DropDownList).SelectedValue)
-            field.Width = System.Convert.ToInt32(CType(item.FindControl("textBoxWidth"), TextBox).Text)
+            Try
+                field.Width = System.Convert.ToInt32(CType(item.FindControl("textBoxWidth"), TextBox).Text)
+            Catch ex As System.FormatException
+                ' Keep the previous width when the entered value is not a number
+            End Try
             field.FontBold = CType(item.FindControl("checkBoxFontBold"), CheckBox).Checked
             field.FontItalic = CType(item.FindControl("checkBoxFontItalic"), CheckBox).Checked
             field.FontUnderline = CType(item.FindControl("checkBoxFontUnderline"), CheckBox).Checked
@@ -320,13 +325,15 @@ Public Class CustomReportEdit
             field.TemplateID = CurrentTemplate.TemplateID
 
             If CType(item.FindControl("checkBoxFieldIncluded"), CheckBox).Checked Then
-                TemplateService.FieldsMapper.Save(field)
+                If (TemplateService.FieldsMapper.Save(field) = Solvetix.Core.Mapping.MapperBase.SaveResultEnum.Failure) Then
+                    saved = False
+                End If
             Else
                 If (field.TemplateFieldID <> 0) Then
                     TemplateService.FieldsMapper.Delete(field)
                 End If
             End If
         Next
-        Return True
+        Return saved
     End Function
 End Class
