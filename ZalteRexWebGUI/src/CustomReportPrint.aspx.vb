@@ -14,7 +14,7 @@ Partial Public Class CustomReportPrint
    Dim _template as Template
 
    Private Sub Page_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Init
-      ' The session must already hold the template, since Page_Load reads its name.
+      ' The session normally holds the template; Page_Load shows the no-data panel when it does not.
       _template = Session("CustomReportTemplate")
       'CODEGEN: This method call is required by the Web Form Designer
       'Do not modify it using the code editor.
@@ -35,6 +35,11 @@ Partial Public Class CustomReportPrint
 
    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
       If Not IsPostBack Then
+         If _template Is Nothing Then
+            tblNoData.Visible = True
+            litReport.Visible = False
+            Return
+         End If
          lblReportName.Text = _template.Name
          DoRun()
       End If
