@@ -57,6 +57,7 @@ Public Class CustomReportRun
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Request.Item("export") = "html" Then
             _template = CType(Session("CustomReportTemplate"), Template)
+            If _template Is Nothing Then Exit Sub
 
             Dim xmlDoc As System.Xml.XmlDocument
             Dim dv As DataView = CType(CustomReportService.GetReportData(_template, CurrentUser), DataView)
@@ -149,7 +150,7 @@ Public Class CustomReportRun
                                 cond.ConditionType = FilterConditionTypeEnum.Exact
                                 cond.Value = Boolean.Parse(rb.SelectedValue)
                             Catch
-                                cond.Value = ""
+                                cond.Value = Nothing
                             End Try
 
 
