@@ -37,8 +37,8 @@ Partial Class CustomerRep
         ' IsGoingBack is true.
         If (Not (Me.IsPostBack)) And (Not Me.IsGoingBack) Then
             Me.PagePersistentObject("filtered") = Nothing
-            Me.PagePersistentObject("FromBox.Text") = Nothing
-            Me.PagePersistentObject("ToBox.Text") = Nothing
+            Me.PagePersistentObject("fromDate.Text") = Nothing
+            Me.PagePersistentObject("toDate.Text") = Nothing
             Me.PagePersistentObject("listProject.Value") = Nothing
         End If
 
@@ -64,6 +64,14 @@ Partial Class CustomerRep
                 Exit Sub
             End If
         Next
+        ' When both dates are filled and from is later than to, they are swapped before binding.
+        If fromDate.Date <> "" And toDate.Date <> "" Then
+            If DateTime.Compare(DateTime.Parse(fromDate.Date), DateTime.Parse(toDate.Date)) > 0 Then
+                Dim swapDate As String = toDate.Date
+                toDate.Date = fromDate.Date
+                fromDate.Date = swapDate
+            End If
+        End If
         If radioButtonReportTypeProjectSummary.Checked Then
             BindSummaryReport()
         Else
