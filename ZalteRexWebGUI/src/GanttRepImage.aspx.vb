@@ -223,6 +223,8 @@ Public Class GanttRepImage
 
             m.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
             ms.WriteTo(Response.OutputStream)
+            m.Dispose()
+            ms.Dispose()
         Else
             NoDataRetrieved()
         End If
@@ -242,6 +244,8 @@ Public Class GanttRepImage
         Dim m_Graphics As Graphics = System.Drawing.Graphics.FromImage(bm)
 
         textHeight = m_Graphics.MeasureString(ex.ToString, textFont).Height()
+        m_Graphics.Dispose()
+        bm.Dispose()
 
         bmp = New System.Drawing.Bitmap(900, textHeight + 50)
 
@@ -249,15 +253,27 @@ Public Class GanttRepImage
 
         DrawArea = New RectangleF(0, 1, 900, textHeight + 10)
         tmpGraphics = System.Drawing.Graphics.FromImage(bmp)
-        tmpGraphics.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Black, 3), 0, 0, 900, 0)
-        tmpGraphics.FillRectangle(New SolidBrush(Color.White), 0, 3, 900, textHeight + 50)
+        Using blackPen As New System.Drawing.Pen(System.Drawing.Color.Black, 3)
+            tmpGraphics.DrawLine(blackPen, 0, 0, 900, 0)
+        End Using
+        Using whiteBrush As New SolidBrush(Color.White)
+            tmpGraphics.FillRectangle(whiteBrush, 0, 3, 900, textHeight + 50)
+        End Using
 
-        tmpGraphics.DrawString(ex.ToString, textFont, New SolidBrush(Color.Black), DrawArea)
+        Using blackBrush As New SolidBrush(Color.Black)
+            tmpGraphics.DrawString(ex.ToString, textFont, blackBrush, DrawArea)
+        End Using
         tmpGraphics.DrawString("Save the error page and contact Contoso Labs via support@vendor.example." & _
                                System.Environment.NewLine & "Attach the saved page and, please, provide all " & _
                                "relevant information on how to reproduce this error.", temp, redBrush, DrawArea.Left, DrawArea.Bottom + 3)
         bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
         ms.WriteTo(Response.OutputStream)
+        tmpGraphics.Dispose()
+        bmp.Dispose()
+        ms.Dispose()
+        textFont.Dispose()
+        temp.Dispose()
+        redBrush.Dispose()
     End Sub
 
     Private Sub NoDataRetrieved()
@@ -266,18 +282,32 @@ Public Class GanttRepImage
         Dim ms As New IO.MemoryStream
 
         gfx = System.Drawing.Graphics.FromImage(bmp)
-        gfx.FillRectangle(New SolidBrush(Color.White), New Rectangle(0, 0, 900, 55))
-        gfx.DrawLine(New System.Drawing.Pen(System.Drawing.Color.Black, 3), 5, 0, 890, 0)
+        Using whiteBrush As New SolidBrush(Color.White)
+            gfx.FillRectangle(whiteBrush, New Rectangle(0, 0, 900, 55))
+        End Using
+        Using blackPen As New System.Drawing.Pen(System.Drawing.Color.Black, 3)
+            gfx.DrawLine(blackPen, 5, 0, 890, 0)
+        End Using
 
-        gfx.FillRectangle(New SolidBrush(System.Drawing.Color.White), 5, 5, 890, 25)
-        gfx.FillRectangle(New SolidBrush(System.Drawing.Color.FromArgb(255, 238, 243, 246)), 5, 30, 890, 25)
+        Using whiteBrush2 As New SolidBrush(System.Drawing.Color.White)
+            gfx.FillRectangle(whiteBrush2, 5, 5, 890, 25)
+        End Using
+        Using bandBrush As New SolidBrush(System.Drawing.Color.FromArgb(255, 238, 243, 246))
+            gfx.FillRectangle(bandBrush, 5, 30, 890, 25)
+        End Using
 
         Dim baseFont As Font = New Font("Verdana", "9")
 
-        gfx.DrawString("No data retrieved", New Font(baseFont, FontStyle.Regular), New SolidBrush(System.Drawing.Color.Black), 15, 35)
+        Using regularFont As New Font(baseFont, FontStyle.Regular), blackBrush As New SolidBrush(System.Drawing.Color.Black)
+            gfx.DrawString("No data retrieved", regularFont, blackBrush, 15, 35)
+        End Using
 
         bmp.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
         ms.WriteTo(Response.OutputStream)
+        gfx.Dispose()
+        baseFont.Dispose()
+        bmp.Dispose()
+        ms.Dispose()
     End Sub
 
 End Class
