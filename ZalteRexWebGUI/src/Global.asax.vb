@@ -96,6 +96,8 @@ Public Class [Global]
             Else
                 If Request.Cookies(ZalteRex.Web.Security.Global.UserRoles).Value = "" Then
                     recreate = True
+                ElseIf FormsAuthentication.Decrypt(Request.Cookies(ZalteRex.Web.Security.Global.UserRoles).Value).Name <> Context.User.Identity.Name Then
+                    recreate = True
                 End If
             End If
 
@@ -146,7 +148,7 @@ Public Class [Global]
                 con.Open()
                 s.ExecuteNonQuery()
             Catch ex As Exception
-                Throw New Exception("Demo stored procedure is not implemented in this database")
+                Throw New Exception("Demo stored procedure ep_RestoreDefData failed", ex)
             Finally
                 con.Close()
             End Try
