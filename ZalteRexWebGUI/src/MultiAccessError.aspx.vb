@@ -24,6 +24,6 @@ Public Class MultiAccessError
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim exc As Exception = Session("_exc")
-        Me.lblError.Text &= "<br>" & exc.ToString.Replace(vbCrLf, "<br>").Replace(" ", "&nbsp;")
+        If Not exc Is Nothing Then Me.lblError.Text &= "<br>" & Server.HtmlEncode(exc.ToString).Replace(vbCrLf, "<br>").Replace(" ", "&nbsp;")
     End Sub
 End Class
