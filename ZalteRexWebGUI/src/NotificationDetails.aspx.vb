@@ -277,7 +277,7 @@ Public Class NotificationDetails
             End If
             Return True
         Catch ex As Exception
-            Return False
+            Throw
         End Try
     End Function
     Protected Sub SetRespondentsType()
@@ -352,7 +352,7 @@ Public Class NotificationDetails
                         End If
                     Else
                         If Not CurrentNotification.Respondents.FindByID(UserID) Is Nothing Then
-                            CurrentNotification.Respondents.Remove(ListAllUsers.FindByID(UserID))
+                            CurrentNotification.Respondents.Remove(CType(CurrentNotification.Respondents.FindByID(UserID), User))
                         End If
                     End If
                 End If
