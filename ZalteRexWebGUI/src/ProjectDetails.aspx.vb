@@ -1170,12 +1170,12 @@ Public Class ProjectDetails
         Dim cl As CategoryCollection = CType(Session("catArray"), CategoryCollection)
         Dim name As String = TTSecurity.CleanStringRegex(CType(e.Item.FindControl("EditName"), TextBox).Text)
         Dim abbrev As String = TTSecurity.CleanStringRegex(CType(e.Item.FindControl("EditAbbreviation"), TextBox).Text)
-        Dim estDuration As Decimal = System.Convert.ToInt32(CType(e.Item.FindControl("EditDuration"), TextBox).Text)
+        Dim estDuration As Decimal
         Dim catID As Integer = CInt(CType(cl(e.Item.ItemIndex), Category).ID)
 
-        If Not Tools.IsNumericOnly(CType(e.Item.FindControl("EditDuration"), TextBox).Text) Then
+        If Not Decimal.TryParse(CType(e.Item.FindControl("EditDuration"), TextBox).Text, estDuration) Then
             CategoryErrorMessage.Text = RM.GetResourceString("err27")
-            CategoryErrorMessage.Visible = False
+            CategoryErrorMessage.Visible = True
             Return
         End If
 
