@@ -82,20 +82,20 @@ Public Class ProjectList
         If doDuplicate.Value = "true" And projName.Value <> "" And projName.Value <> "null" Then
             doDuplicate.Value = ""
             Dim name As String
-            If projName.Value.Length > 50 Then
-                name = projName.Value.Substring(0, 49)
+            If projName.Value.Trim().Length > 49 Then
+                name = projName.Value.Trim().Substring(0, 49)
 
             Else
-                name = projName.Value
+                name = projName.Value.Trim()
 
             End If
             If Not ProjectService.IsProjNameNotExist(name, -1) Then
                 lblErr.Text = Me.RM.GetResourceString("err19")
                 projName.Value = ""
             Else
-                Dim pname As String = projName.Value.Trim()
-                If projName.Value.Length > 49 Then
-                    pname = projName.Value.Substring(0, 49)
+                Dim pname As String = name
+                If pname.Length > 49 Then
+                    pname = pname.Substring(0, 49)
 
                 End If
                 ProjectService.DuplicateProject(Me.CurrentUser, CInt(hProjID.Value), pname)
