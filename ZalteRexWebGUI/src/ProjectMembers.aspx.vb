@@ -274,6 +274,7 @@ Public Class ProjectMembers
             Me.dgProjectUsers.DataKeyField = "UserName"
             Me.dgProjectUsers.DataBind()
         Catch exp As Exception
+            Throw
         End Try
 
     End Sub
