@@ -90,6 +90,10 @@ Public Class ProjectsPrint
 
         ProjID = Request("ProjName")
 
+        If Not ProjID = 0 AndAlso Array.IndexOf(PermissionService.GetIDsArray(CType(Session("ProjectReportsAllowedProjects"), EntityCollection)), ProjID) < 0 Then
+            Response.Redirect("AccessDenied.aspx")
+        End If
+
         If Not ProjID = 0 Then
             curproj = ProjectService.Mapper.Find(ProjID)
         Else
