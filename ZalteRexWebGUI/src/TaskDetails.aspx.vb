@@ -704,10 +704,10 @@ Rep:            x = 0
                 For Each authorizedTaskId In myListAuthorizedTask
                     arrTaskUserCanAccess.Add(authorizedTaskId)
                 Next
-                ' If any step in this block throws, the Catch leaves the parent list as
-                ' populated, unfiltered.
+                ' If any step in this block throws, the error is passed on to the caller.
                 RemoveTaskUserNotAccess(arrTaskUserCanAccess, Me.parentTask.Items)
             Catch
+                Throw
             End Try
             ' Runs after the access filter. It strips the task itself and all of its
             ' descendants, so none of them can be chosen as its parent.
@@ -717,11 +717,9 @@ Rep:            x = 0
 
     Private Sub RemoveTaskUserNotAccess(ByVal arrTaskIds As ArrayList, ByVal listCollection As ListItemCollection)
         Dim i As Integer
-        For i = 0 To listCollection.Count - 1
+        For i = listCollection.Count - 1 To 0 Step -1
             If arrTaskIds.IndexOf(Integer.Parse(listCollection(i).Value)) < 0 Then
                 listCollection.RemoveAt(i)
-                ' Steps back after RemoveAt so the item that slid into slot i is tested next.
-                i = i - 1
             End If
         Next
     End Sub
@@ -1157,7 +1155,7 @@ Rep:            x = 0
                     .BillingType = Task.BillingTypeEnum.HourlyRate
                 End If
                 .Amount = Convert.ToDecimal(Me.Amount.Text)
-            Else
+            ElseIf PageMode = ObjectCardPageMode.Add Then
                 'Overall denial for starters
                 .Billable = True
                 .BillingType = Task.BillingTypeEnum.HourlyRate
