@@ -259,12 +259,11 @@ Public Class TaskImportCsv
             name = ToSafeWebString(item.name)
             If name.Length > 100 Then
                 Description = "Original task title: &lt;" + ToSafeWebString(item.name) + "&gt;" + Description
-                name = ToSafeWebString(name.Substring(0, 100))
                 ' Lengths are measured on the escaped text. An entity that starts after
                 ' position 94 could be cut in half, so the title is cut at its "&" instead: an
                 ' "&" at 97 leaves 97 characters, never more than 100.
                 If name.Length > 100 Then
-                    Dim andIndex As Integer = name.LastIndexOf("&")
+                    Dim andIndex As Integer = name.LastIndexOf("&", 99)
                     If andIndex > 94 Then
                         name = name.Substring(0, andIndex)
                     Else
