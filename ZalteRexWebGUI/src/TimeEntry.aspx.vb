@@ -90,8 +90,9 @@ Public Class TimeEntry
                 For Each t As Task In tList
                     Dim taskID As Integer = t.TaskID
                     Dim title As String = t.Title
-                    title = title.Replace("~", "{\\tilde\\}").Replace("|", "{\\pipe\\}")
-                    title = title.Replace("""", "\""")
+                    title = title.Replace("\", "\\").Replace("~", "{\\tilde\\}").Replace("|", "{\\pipe\\}")
+                    title = title.Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
+                    title = title.Replace(ChrW(&H2028), "\u2028").Replace(ChrW(&H2029), "\u2029")
                     title = title.Replace("'", "\'")
                     tasksText += taskID & "|" & title & "~"
                 Next
@@ -277,9 +278,11 @@ Public Class TimeEntry
         Dim d_start As Date = Me.StartDate
         Dim d_end As Date = Me.EndDate
         If d_end.CompareTo(d_start) < 0 Then
-            Dim t_date As Date = d_end
+            Dim t_date As Date = d_start
             d_start = d_end
             d_end = t_date
+            StartDate = d_start
+            EndDate = d_end
         End If
     End Sub
 
@@ -392,7 +395,7 @@ Public Class TimeEntry
 
     Private Sub showNoTasksLine()
         TaskList.Items.Clear()
-        TaskList.Items.Add("{NOTASKS")
+        TaskList.Items.Add("{NOTASKS}")
     End Sub
 
     Private Sub bindTaskList()
@@ -550,7 +553,10 @@ Public Class TimeEntry
             Dim entryDate As Date = CType(dr("EntryDate"), Date)
             Dim cur As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CurrentCulture
             Dim cal As System.Globalization.Calendar = cur.Calendar
-            Return cal.GetWeekOfYear(entryDate, cur.DateTimeFormat.CalendarWeekRule, cur.DateTimeFormat.FirstDayOfWeek).ToString()
+            Dim week As Integer = cal.GetWeekOfYear(entryDate, cur.DateTimeFormat.CalendarWeekRule, cur.DateTimeFormat.FirstDayOfWeek)
+            Dim year As Integer = entryDate.Year
+            If entryDate.Month = 1 AndAlso week > 50 Then year -= 1
+            Return (year Mod 100).ToString("00") & "/" & week.ToString("00")
         End Function
     End Class
 
