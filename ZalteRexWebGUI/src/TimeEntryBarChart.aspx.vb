@@ -70,7 +70,11 @@ Public Class TimeEntryBarChart
             chartImage = graph.Draw()
             ' PNG encoding needs a seekable stream, which Response.OutputStream is not, so the
             ' image is buffered in memory first.
-            chartImage.Save(memoryStream, ImageFormat.Png)
+            Try
+                chartImage.Save(memoryStream, ImageFormat.Png)
+            Finally
+                chartImage.Dispose()
+            End Try
             memoryStream.WriteTo(Response.OutputStream)
         End If
         ' Ends the response so no page markup follows the image bytes; when a list is missing, the
