@@ -174,12 +174,15 @@ Public MustInherit Class UploadControl
 		'check for attachment support 
 		If Configuration.UploadMode = "folder" Then
 			' This exit skips the session restore below, so _files keeps whatever value it
-			' had.
+			' had, or gets an empty list when unset.
 			If Not AttachmentFilesAllowed Then
 				ErrLbl.Visible = True
 				ErrLbl.Text = RM.GetResourceString("err31")
 				fileAttach.Disabled = True
 				UploadBtn.Visible = False
+				If _files Is Nothing Then
+					_files = New ArrayList
+				End If
 				Exit Sub
 			End If
 		End If
@@ -194,6 +197,10 @@ Public MustInherit Class UploadControl
 			Session(ParentPageType.ToString & "_uploaded") = _files
 		Else
 			_files = CType(Session(ParentPageType.ToString & "_uploaded"), ArrayList)
+			If _files Is Nothing Then
+				_files = New ArrayList
+				Session(ParentPageType.ToString & "_uploaded") = _files
+			End If
 		End If
 
 	End Sub
