@@ -36,14 +36,19 @@ Public Class UploadedFile
     End Sub
 
     Public Sub ReadFileFromInputStream(ByRef fs As IO.Stream)
-        ReDim _cont(CInt(fs.Length))
-        fs.Read(_cont, 0, CInt(fs.Length))
+        ReDim _cont(CInt(fs.Length) - 1)
+        Dim total As Integer = 0
+        Do While total < _cont.Length
+            Dim n As Integer = fs.Read(_cont, total, _cont.Length - total)
+            If n <= 0 Then Exit Do
+            total += n
+        Loop
     End Sub
 
     Public Sub ReadFileFromDisk(ByVal path As String)
         'use when you want the contents of a file
         Dim fs As New System.IO.FileStream(path & "\" & System.IO.Path.GetFileName(Me.FileName), System.IO.FileMode.Open)
-        ReDim _cont(CInt(fs.Length))
+        ReDim _cont(CInt(fs.Length) - 1)
         fs.Read(_cont, 0, CInt(fs.Length))
         fs.Close()
     End Sub
@@ -54,7 +59,7 @@ Public Class UploadedFile
 
         temporaryFname &= "." & System.Web.HttpContext.Current.Session.SessionID
         Dim fs As New System.IO.FileStream(temporaryFname, System.IO.FileMode.Open)
-        ReDim _cont(CInt(fs.Length))
+        ReDim _cont(CInt(fs.Length) - 1)
         fs.Read(_cont, 0, CInt(fs.Length))
         fs.Close()
     End Sub
@@ -67,6 +72,7 @@ Public Class UploadedFile
         End If
 
         Dim destFile As String = destPath & "\" & System.IO.Path.GetFileName(Me.FileName)
+        Me.DestFileName = destFile
         Dim fstream As New System.IO.FileStream(destFile, System.IO.FileMode.Create)
         Dim bw As New System.IO.BinaryWriter(fstream)
         Try
