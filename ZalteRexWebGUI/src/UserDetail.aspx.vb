@@ -271,6 +271,8 @@ Public Class UserDetail
                     ' mes17 replaces the label text, and the mes14 list is then appended after it.
                     If UserService.HasUser(4, EditedUser.UserID) Then
                         Me.lblCantDelete.Text = RM.GetResourceString("mes17")
+                    Else
+                        Me.lblCantDelete.Text = String.Empty
                     End If
 
                     If entName <> "" Then
@@ -360,10 +362,15 @@ Public Class UserDetail
                 ' stops the save even when no other validator fails.
                 If Password.Text <> ConfirmPassword.Text Then
                     comvPasswords.IsValid = False
-                    Exit Sub
                 End If
 
-                If Not Me.IsValid Then Exit Sub
+                If Not Me.IsValid Then
+                    Dim failedRoleList As DataTable = RoleService.RequestList
+                    failedRoleList.TableName = "TT_Roles"
+                    FilterRoles(failedRoleList)
+                    CreateRoleRatesArray(failedRoleList.DefaultView)
+                    Exit Sub
+                End If
 
                 SaveObject()
 
@@ -454,7 +461,7 @@ Public Class UserDetail
 
             MyBase.SaveObject()
 
-            If PageMode = ObjectCardPageMode.Edit And Roles.SelectedValue.Trim.ToUpper = "Customer - Limited Access".ToUpper Then
+            If PageMode = ObjectCardPageMode.Edit And Roles.SelectedItem.Text.Trim.ToUpper = "Customer - Limited Access".ToUpper Then
                 UserService.UpdatePermissions(EditedUser.PermissionXML, EditedUser.RoleID, EditedUser.UserID, "Customer - Limited Access")
             End If
             ' Default options for a new account need Entity.ID, which is available only after
