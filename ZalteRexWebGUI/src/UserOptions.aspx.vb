@@ -152,8 +152,8 @@ Public Class UserOptions
     End Function
 
     ''' <summary>
-    ''' Returns False only when the caller lacks role "1" or the name or address is empty. It
-    ''' returns True even when storing fails, and the outcome is shown only in the status label.
+    ''' Returns False when the caller lacks role "1", the name or address is empty, or storing
+    ''' fails. The outcome of storing is also shown in the status label.
     ''' </summary>
     Private Function DoSaveSMTP() As Boolean
         ' The role is checked again here rather than relying on the SMTP table being hidden.
@@ -177,6 +177,7 @@ Public Class UserOptions
                 Me.labelNotifSettingsChangedMsg.Visible = True
                 Me.labelNotifSettingsChangedMsg.Text = Me.RM.GetResourceString("failureSMTPChange")
                 Me.labelNotifSettingsChangedMsg.ForeColor = Drawing.Color.Red
+                Return False
             End If
         Else
 
@@ -190,6 +191,7 @@ Public Class UserOptions
                 Me.labelNotifSettingsChangedMsg.Visible = True
                 Me.labelNotifSettingsChangedMsg.Text = Me.RM.GetResourceString("failureSMTPChange")
                 Me.labelNotifSettingsChangedMsg.ForeColor = Drawing.Color.Red
+                Return False
             End If
         End If
 
@@ -250,7 +252,7 @@ Public Class UserOptions
     End Sub
 
     Private Sub ButtonSaveAndClose_EMail_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonSaveAndClose_EMail.Click
-        ' Leaves the page whenever DoSaveSMTP returns True, including after a failed store.
+        ' Leaves the page only when DoSaveSMTP returns True, that is, after a successful store.
         If DoSaveSMTP() Then
             Me.GoBack()
         End If
