@@ -117,6 +117,7 @@ Partial Public Class CustomFieldsSetup
 
     Private Sub dgFields_ItemCommand(ByVal source As Object, ByVal e As System.Web.UI.WebControls.DataGridCommandEventArgs) Handles dgFields.ItemCommand
         Dim dg As DataGrid = CType(source, DataGrid)
+        Me.SetDefaultSorting()
         Select Case e.CommandName
 
             Case "Edit"
@@ -128,10 +129,10 @@ Partial Public Class CustomFieldsSetup
             Case "Delete"
                 ' Grid rows map to FieldsTable.DefaultView, which PreRender sorts, so the field is
                 ' looked up in the view rather than in Rows.
-                If e.Item.ItemIndex < FieldsTable.Rows.Count Then
+                If e.Item.DataSetIndex < FieldsTable.Rows.Count Then
                     Try
                         cvOperationError.IsValid = True
-                        CustomFieldsService.Delete(CInt(FieldsTable.DefaultView.Item(e.Item.ItemIndex).Item("FieldID")))
+                        CustomFieldsService.Delete(CInt(FieldsTable.DefaultView.Item(e.Item.DataSetIndex).Item("FieldID")))
                         'to be sure that the list will be updated
                         _fldsTable = Nothing
                     Catch ex As Solvetix.Core.Metadata.MDServiceException
@@ -148,19 +149,17 @@ Partial Public Class CustomFieldsSetup
                     Return
                 End If
                 Dim row As DataRow
-                Dim rowIndex As Integer
                 For Each row In FieldsTable.Rows
                     ' The edited row itself is skipped, so saving an unchanged name does not count
                     ' as a duplicate.
-                    If row.Item("DisplayName").ToString.ToUpper = fieldName.ToUpper And e.Item.DataSetIndex <> rowIndex Then
+                    If row.Item("DisplayName").ToString.ToUpper = fieldName.ToUpper And Not row Is FieldsTable.DefaultView.Item(e.Item.DataSetIndex).Row Then
                         CType(e.Item.FindControl("cvEdDuplicateFieldName"), CustomValidator).IsValid = False
                         Return
                     End If
-                    rowIndex += 1
                 Next
 
                 Try
-                    CustomFieldsService.Update(CInt(FieldsTable.DefaultView.Item(e.Item.ItemIndex).Item("FieldID")), fieldName)
+                    CustomFieldsService.Update(CInt(FieldsTable.DefaultView.Item(e.Item.DataSetIndex).Item("FieldID")), fieldName)
                 Catch ex As Solvetix.Core.Metadata.MDServiceException
                     cvOperationError.IsValid = False
                 End Try
