@@ -29,6 +29,10 @@ Public Class helper_copyTasks
 
     Private Sub lbtnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbtnContinue.Click
         Dim oCopyTasksHelper As CopyTasksHelper = CType(Session("TaskIDStoCopy"), CopyTasksHelper)
+        If oCopyTasksHelper Is Nothing Then
+            Response.Redirect("TaskNav2.aspx")
+            Exit Sub
+        End If
         oCopyTasksHelper.NeedToRedirect = False
         If oCopyTasksHelper.TaskIDS.Count > 0 Then
             oCopyTasksHelper.TaskIDS.RemoveAt(0)
