@@ -333,7 +333,9 @@ Public Class GanttChart
                 If ChartData.GetValue(index, j) = True Then
                     ' x = data left + (index + startX) * unitLen, one day wide. y = row top + 10 -
                     ' (20 - 20) / 2, so row top + 10.
-                    _graph.FillRectangle(New SolidBrush(BarColor), _dataArea.Left + (index + startX) * unitLen, _headerArea.Height + j * rowHeight + _barpad - (_barheight - cellWidth) / 2, unitLen, _barheight)
+                    Using barBrush As New SolidBrush(BarColor)
+                        _graph.FillRectangle(barBrush, _dataArea.Left + (index + startX) * unitLen, _headerArea.Height + j * rowHeight + _barpad - (_barheight - cellWidth) / 2, unitLen, _barheight)
+                    End Using
                 End If
             Next
         Next
@@ -374,6 +376,8 @@ Public Class GanttChart
             Else
                 LowerScaleLabelFormat = "dd MMMM"
             End If
+            lowerScaleLabel = dateIter.ToString(LowerScaleLabelFormat)
+            lowerScaleLabelLen = _graph.MeasureString(lowerScaleLabel, LowerScaleFont).Width
 
             ' A label wider than one week (unitLen * 7) falls back to "dd.MM", then to "dd".
             If lowerScaleLabelLen > unitLen * 7 Then
