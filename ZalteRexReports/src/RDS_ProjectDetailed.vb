@@ -25,12 +25,14 @@ Public Class RDS_ProjectDetailed
         Return "sp_ReportProjectDetailed"
     End Function
     ''' <summary>
-    ''' Non-array ProjectID sets ProjectTitle width -1, and the width stays so for later calls
-    ''' on this instance.
+    ''' Non-array ProjectID sets ProjectTitle width -1; an array ProjectID restores the
+    ''' width of 10.
     ''' </summary>
     Protected Overrides Function GetDataInt() As System.Data.DataTable
         If Not Me("ProjectID").GetType.IsArray Then
             Me.FieldDescByName("ProjectTitle").Width = -1
+        Else
+            Me.FieldDescByName("ProjectTitle").Width = 10
         End If
         Return MyBase.GetDataInt()
     End Function
