@@ -83,8 +83,8 @@ Public Class RDS_ProjectTasks
 
         Solvetix.Core.Profiler.StartItem("RDS_ProjectTasks." & Me.GetType.Name)
 
-        Dim ids(projectsListAll.Count) As Integer
-        Dim idsOnlyOwn(projectsListOwn.Count) As Integer
+        Dim ids(projectsListAll.Count - 1) As Integer
+        Dim idsOnlyOwn(projectsListOwn.Count - 1) As Integer
         projectsListAll.CopyTo(ids, 0)
         projectsListOwn.CopyTo(idsOnlyOwn, 0)
 
