@@ -150,13 +150,13 @@ Public Class RDSFieldDescription
 
 	Public Property Visible() As Boolean
 		Get
-			Return Width < 0
+			Return Width >= 0
 		End Get
 		Set(ByVal Value As Boolean)
 			If Value = False Then
 				_width = -1
 			Else
-				_width = CInt(Value)
+				If _width < 0 Then _width = 0
 			End If
 		End Set
 	End Property
@@ -211,7 +211,12 @@ Public Class RDSFieldDescCollection
 	End Sub
 
 	Public Overloads Sub Remove(ByVal fieldName As String)
-		MyBase.Remove(fieldName)
+		For Each desc As RDSFieldDescription In Me
+			If desc.FieldName = fieldName Then
+				MyBase.Remove(desc)
+				Exit Sub
+			End If
+		Next
 	End Sub
 
 	Default Public Overloads Property Item(ByVal descName As String) As RDSFieldDescription
@@ -296,7 +301,12 @@ Public Class RDSParamCollection
 	End Sub
 
 	Overloads Sub Remove(ByVal paramName As String)
-		MyBase.Remove(paramName)
+		For Each param As RDSParameter In Me
+			If param.ParamName.ToLower = paramName.ToLower Then
+				MyBase.Remove(param)
+				Exit Sub
+			End If
+		Next
 	End Sub
 
 	''' <summary>
