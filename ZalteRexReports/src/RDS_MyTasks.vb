@@ -37,7 +37,7 @@ Public Class RDS_MyTasks
     Me("StatusName") = "Completed"
 
     ' Make the task title clickable
-    FieldDescs("TaskTitle") = New HyperLinkColumnDescription("TaskTitle", "Task")
+    FieldDescs("TaskTitle") = New HyperLinkColumnDescription("TaskTitle", "Summary")
     FieldDescs("TaskTitle").GroupFormatted = True
     ' The hyperlink description replaces the one renamed to "Summary" above, so its properties
     ' are set here.
