@@ -235,6 +235,7 @@ Public Class ReportTemplate
             End If
         End If
         ' Forwards each grid item to the public GridItemDataBound event.
+        RemoveHandler _grid.ItemDataBound, AddressOf Me.DataGridItemEventHandler
         AddHandler _grid.ItemDataBound, AddressOf Me.DataGridItemEventHandler
         _grid.DataBind()
         Me.DataBound()
@@ -316,7 +317,7 @@ Public Class ReportTemplate
             For Each row As DataRowView In dview
                 Dim canBeCalculated As Boolean = True
                 For Each fd As RDSFieldDescription In _rds.FieldDescs
-                    If fd.AggResultField Is Nothing = False And fd.DefaultAggregationType <> RDSFieldDescription.AggregationTypeEnum.None Then
+                    If fd.AggResultField Is Nothing = False And outerGroup(fd.FieldName) <> RDSFieldDescription.AggregationTypeEnum.None Then
                         If IsDBNull(row.Item(fd.AggResultField.FieldName)) Then
                             canBeCalculated = False
                             Exit For
@@ -326,7 +327,12 @@ Public Class ReportTemplate
                 If Not canBeCalculated Then
                     Dim filter As String = ""
                     For Each fd As RDSFieldDescription In outerGroup.GroupFields
-                        Dim nf As String = "(" + fd.FieldName + " = " + GetStringValue(row.Item(fd.FieldName)) + ")"
+                        Dim nf As String
+                        If IsDBNull(row.Item(fd.FieldName)) Then
+                            nf = "(" + fd.FieldName + " IS NULL)"
+                        Else
+                            nf = "(" + fd.FieldName + " = " + GetStringValue(row.Item(fd.FieldName)) + ")"
+                        End If
                         If filter = "" Then
                             filter = nf
                         Else
