@@ -9,14 +9,17 @@ Public Class Link
     End Sub
 
     Private Shared _instance As Link
+    Private Shared ReadOnly _instanceLock As New Object()
     Public Shared ReadOnly Property Instance() As Link
         Get
             ' The instance is built on first access, and every later call returns that same
             ' object.
-            If (_instance Is Nothing) Then
-                _instance = New Link()
-            End If
-            Return _instance
+            SyncLock _instanceLock
+                If (_instance Is Nothing) Then
+                    _instance = New Link()
+                End If
+                Return _instance
+            End SyncLock
         End Get
     End Property
 #End Region
