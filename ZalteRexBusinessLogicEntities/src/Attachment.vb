@@ -148,7 +148,12 @@ Public Class Attachment
 	Public Shared Function ReadFile(ByRef fs As Stream, ByRef aobjAtt As Attachment) As Boolean
 		Try
 			aobjAtt._fContents = New Byte(CInt(fs.Length) - 1) {}
-			fs.Read(aobjAtt._fContents, 0, CInt(fs.Length))
+			Dim total As Integer = 0
+			Do While total < aobjAtt._fContents.Length
+				Dim n As Integer = fs.Read(aobjAtt._fContents, total, aobjAtt._fContents.Length - total)
+				If n <= 0 Then Return False
+				total += n
+			Loop
 			Return True
 		Catch
 			Return False
