@@ -46,7 +46,7 @@ Public Class PaymentCollection
             xPayment = CType(x, Payment)
             yPayment = CType(y, Payment)
 
-            Return xPayment.Description.CompareTo(yPayment.Description)
+            Return String.Compare(xPayment.Description, yPayment.Description)
 
         End Function
     End Class
