@@ -133,7 +133,7 @@ Public Class Project
 
     ''' <summary>
     ''' Returns the userID attribute of the first child named SettingName under the document's
-    ''' first node. For example, &lt;cfg&gt;&lt;bugs userID="5"/&gt;&lt;requests
+    ''' root element. For example, &lt;cfg&gt;&lt;bugs userID="5"/&gt;&lt;requests
     ''' userID="7"/&gt;&lt;/cfg&gt; with "requests" gives "7". If no child matches, Nothing is
     ''' returned. A matching node without a userID attribute throws NullReferenceException.
     ''' </summary>
@@ -144,9 +144,9 @@ Public Class Project
         xdoc.XmlResolver = Nothing
         xdoc.LoadXml(Me._autoAssignConfig)
         Dim nd As XmlNode
-        ' FirstChild is the first node of any kind. An XML declaration or a comment before the
-        ' root element would be taken as the root here.
-        Dim root As XmlNode = xdoc.FirstChild
+        ' DocumentElement is the root element, so an XML declaration or a comment before it
+        ' is skipped.
+        Dim root As XmlNode = xdoc.DocumentElement
         nd = root.FirstChild
         ' The loop runs once per child and steps with NextSibling. Text and comment nodes are
         ' counted too, but their names never match.
