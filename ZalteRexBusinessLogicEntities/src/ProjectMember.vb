@@ -60,6 +60,7 @@ Public Class ProjectMember
             ' _userID must be set before Me.User is read, because User looks up by UserID. Each
             ' Me.User below is a separate mapper lookup.
             _userID = Value
+            _user = Nothing
             MyBase.UserID = Value
             MyBase.DisplayName = Me.User.DisplayName
             MyBase.Email = Me.User.Email
@@ -113,7 +114,7 @@ Public Class ProjectMember
     End Property
 
     ''' <summary>
-    ''' Loaded once from _userID on first read. Later changes to UserID do not reload it.
+    ''' Loaded from _userID on first read, and loaded again on the next read after UserID changes.
     ''' </summary>
     Dim _user As User
     Public ReadOnly Property UserObj() As User
