@@ -108,6 +108,7 @@ Public Class Role
 #Region " Role Sample Level Information (private area) "
 
     Private Shared _ViewerRole As String
+    Private Shared ReadOnly _viewerRoleLock As New Object
 
     ''' <summary>
     ''' Built on first read and kept in a Shared field for the rest of the process. The preset lets
@@ -116,6 +117,7 @@ Public Class Role
     ''' </summary>
     Public Shared ReadOnly Property ViewerRole() As String
         Get
+            SyncLock _viewerRoleLock
             If (_ViewerRole Is Nothing) Then
                 ' Get information for viewer role with limited access
                 _ViewerRole = "<security>"
@@ -160,6 +162,7 @@ Public Class Role
 
                 _ViewerRole &= "</security>"
             End If
+            End SyncLock
             Return _ViewerRole
         End Get
     End Property
