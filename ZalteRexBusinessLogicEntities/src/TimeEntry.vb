@@ -121,7 +121,7 @@ Public Class TimeEntry : Inherits Entity
 
     Public ReadOnly Property ShortDescription() As String
         Get
-            Return IIf(Description.Length > 60, Microsoft.VisualBasic.Left(Description, 60) & " ...", Description)
+            Return IIf(Len(Description) > 60, Microsoft.VisualBasic.Left(Description, 60) & " ...", Description)
         End Get
     End Property
 
