@@ -222,8 +222,10 @@ Public Class UserCollection
     End Function
 
     Public Function GetDisplayNameListHTML() As String
-        ' On an empty collection the list is Nothing, so Replace throws here.
-        Return Me.GetDisplayNameList.Replace(vbCrLf, "<br>")
+        ' On an empty collection the list is Nothing, so an empty string is returned.
+        Dim list As String = Me.GetDisplayNameList
+        If list Is Nothing Then Return String.Empty
+        Return list.Replace(vbCrLf, "<br>")
     End Function
 
     ''' <summary>
