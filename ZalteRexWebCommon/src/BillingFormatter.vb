@@ -126,11 +126,11 @@ Public Class BillingFormatter
         Try
             Dim i, j As Integer
             i = 1
-            Do While i < ditm.Cells.Count And (CType(ditm.Parent.Parent, DataGrid)).Columns(i).Visible And ditm.Cells(i).Text.Trim <> "" And ditm.Cells(i).Text <> "&nbsp;"
+            Do While i < ditm.Cells.Count AndAlso (CType(ditm.Parent.Parent, DataGrid)).Columns(i).Visible AndAlso ditm.Cells(i).Text.Trim <> "" AndAlso ditm.Cells(i).Text <> "&nbsp;"
                 i += 1
             Loop
             j = i
-            Do While j < ditm.Cells.Count And (ditm.Cells(j).Text.Trim = "" Or ditm.Cells(j).Text = "&nbsp;") Or Not (CType(ditm.Parent.Parent, DataGrid)).Columns(i).Visible
+            Do While j < ditm.Cells.Count AndAlso (ditm.Cells(j).Text.Trim = "" OrElse ditm.Cells(j).Text = "&nbsp;" OrElse Not (CType(ditm.Parent.Parent, DataGrid)).Columns(j).Visible)
                 j += 1
             Loop
             If RightAllign Then CType(ditm.Cells(i - 1), System.Web.UI.WebControls.TableCell).HorizontalAlign = HorizontalAlign.Right
@@ -140,6 +140,7 @@ Public Class BillingFormatter
             Dim k As Integer
             For k = i To j - 1
                 CType(ditm.Cells(k), System.Web.UI.Control).Visible = False
+                If Not (CType(ditm.Parent.Parent, DataGrid)).Columns(k).Visible Then ditm.Cells(i - 1).ColumnSpan -= 1
             Next
         Catch
         End Try
