@@ -12,6 +12,7 @@ Public Class GanttChart
     Private point_start As New PointF(0, 0)
     Private weekWidth As Integer = 119
     Private sFormat As New StringFormat
+    Private _footerFont As New Font("Verdana", 8, FontStyle.Bold)
 
 #Region "Properties"
     Private _bgColor As Color = Color.White
@@ -199,8 +200,7 @@ Public Class GanttChart
     ''' Draw or height read.
     ''' </summary>
     Private Sub SetRowsHeight()
-        Dim bmp As New Bitmap(1, 1)
-        Dim graph As Graphics = Graphics.FromImage(bmp)
+        Using bmp As New Bitmap(1, 1), graph As Graphics = Graphics.FromImage(bmp)
         If _rowNamesHeight Is Nothing OrElse _rowNamesHeight.Length < 1 Then
             ReDim _rowNamesHeight(Me.RowNames.Count - 1)
         End If
@@ -214,7 +214,7 @@ Public Class GanttChart
             ' empty name throws here.
             Dim x As String = CChar(CStr(RowNames(i))(0))
             If x = "E" Then
-                _rowNamesHeight(i) = CInt(Math.Max(graph.MeasureString(CStr(RowNames(i)), RowNamesFont, CInt(_dataArea.Width - 5)).Height, RowHeight))
+                _rowNamesHeight(i) = CInt(Math.Max(graph.MeasureString(CStr(RowNames(i)), RowNamesFont, CInt(Me.Width - 5)).Height, RowHeight))
                 evolutionaryGroupStartsAt = i
             Else
                 _rowNamesHeight(i) = CInt(Math.Max(graph.MeasureString(CStr(RowNames(i)), RowNamesFont, RowNamesWidth - 5).Height + CellPadding, RowHeight))
@@ -234,6 +234,7 @@ Public Class GanttChart
             ' advances y by the same amount, so the two must stay in step.
             Me._rowsHeight += _rowNamesHeight(i) + _additionalDataHeight(i) + CellPadding
         Next
+        End Using
     End Sub
     Private _rowsHeight As Integer = -1
 
@@ -334,7 +335,9 @@ Public Class GanttChart
         Try
             _graph = Graphics.FromImage(_bmp)
             _graph.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
-            _graph.FillRectangle(New SolidBrush(Color.White), New RectangleF(point_start, New SizeF(_width, _height)))
+            Using whiteBrush As New SolidBrush(Color.White)
+                _graph.FillRectangle(whiteBrush, New RectangleF(point_start, New SizeF(_width, _height)))
+            End Using
             ' The white bands are painted before DrawData, which then draws its gridlines over
             ' them.
             DrawSpecificArea(_whiteArea_Upper)
@@ -357,13 +360,19 @@ Public Class GanttChart
     Private Sub DrawFooter(ByVal area As RectangleF)
         BgColor = Color.FromArgb(255, 225, 237, 251)
 
-        _graph.FillRectangle(New SolidBrush(BgColor), area)
+        Using bgBrush As New SolidBrush(BgColor)
+            _graph.FillRectangle(bgBrush, area)
+        End Using
 
-        TextFont = New Font("Verdana", 8, FontStyle.Bold)
-        _graph.DrawString("Range:", TextFont, New SolidBrush(TextColor), area.Location.X + 5, area.Location.Y + 5)
+        TextFont = _footerFont
+        Using rangeBrush As New SolidBrush(TextColor)
+            _graph.DrawString("Range:", TextFont, rangeBrush, area.Location.X + 5, area.Location.Y + 5)
+        End Using
 
         TextColor = Color.FromArgb(255, 7, 91, 152)
-        _graph.DrawString(String.Format("{0} - {1}", FromDate.ToString("MMMM dd"), ToDate.ToString("MMMM dd")), TextFont, New SolidBrush(TextColor), (area.Location.X + 60), area.Location.Y + CellSpacing)
+        Using rangeTextBrush As New SolidBrush(TextColor)
+            _graph.DrawString(String.Format("{0} - {1}", FromDate.ToString("MMMM dd"), ToDate.ToString("MMMM dd")), TextFont, rangeTextBrush, (area.Location.X + 60), area.Location.Y + CellSpacing)
+        End Using
 
         Dim x As Object = area.Location.X + RowNamesWidth
         TextColor = Color.Black
@@ -395,9 +404,12 @@ Public Class GanttChart
                 _graph.DrawString(String.Format("{0}", dt.ToString("MM.dd")), TextFont, brush, CSng(x), area.Location.Y + CellSpacing, sFormat)
             End If
         Next
+        brush.Dispose()
     End Sub
     Private Sub DrawData()
-        _graph.FillRectangle(New SolidBrush(Color.FromArgb(255, 242, 242, 242)), _dataArea)
+        Using dataBrush As New SolidBrush(Color.FromArgb(255, 242, 242, 242))
+            _graph.FillRectangle(dataBrush, _dataArea)
+        End Using
         DrawHeader(_headerArea)
 
         DrawRows()
@@ -409,7 +421,9 @@ Public Class GanttChart
     ''' column.
     ''' </summary>
     Private Sub DrawSpecificArea(ByVal area As RectangleF)
-        _graph.FillRectangle(New SolidBrush(Color.White), area)
+        Using whiteBrush As New SolidBrush(Color.White)
+            _graph.FillRectangle(whiteBrush, area)
+        End Using
         Dim textFontEasy As New Font(New FontFamily("Arial"), 6, FontStyle.Bold)
         TextColor = Color.Black
         Dim brushText As New SolidBrush(TextColor)
@@ -425,6 +439,8 @@ Public Class GanttChart
             _graph.DrawString(GetWeekDayName(dt), textFontEasy, brushText, CSng(x), area.Location.Y + (area.Height - textFontEasy.GetHeight()) / 2)
             x += weekWidth / 7
         Next
+        brushText.Dispose()
+        textFontEasy.Dispose()
     End Sub
     Private Sub DrawRows()
         TextColor = Color.Black
@@ -478,6 +494,10 @@ Public Class GanttChart
             y += _rowNamesHeight(i) + _additionalDataHeight(i) + CellPadding
             _graph.DrawLine(SeparatorPen, point_start.X, y - CellPadding, Me.Width, y - CellPadding)
         Next
+        textBrush.Dispose()
+        chartCellBrush_Dark.Dispose()
+        evUnGoupBrush.Dispose()
+        chartCellBrush_Light.Dispose()
     End Sub
     ''' <summary>
     ''' Draws the vertical gridlines and then the header band's text through DrawFooter. Heavy
@@ -512,6 +532,7 @@ Public Class GanttChart
             Loop
             i += 7
         Loop
+        thinSeparatorPen.Dispose()
         DrawFooter(area)
     End Sub
     Private Function GetWeekDayName(ByVal d As Date) As String
