@@ -138,7 +138,7 @@ Public Class GridGroupFormatter
                         Dim itm As DataGridItem = _previtem
                         With datacell.Text
                             ' Empty values never merge, so blank cells stay separate.
-                            If getCompareText(datacell) = getCompareText(CType(itm, TableRow).Cells(j)) And Not getCompareText(datacell) = "" Then
+                            If getCompareText(datacell) = getCompareText(CType(itm, TableRow).Cells(j)) And Not getCompareText(datacell) = "" And Not getCompareText(datacell) = "&nbsp;" Then
                                 ' set cell rowspan += 1
                                 For i = item.ItemIndex To 0 Step -1
                                     If i - 1 < 0 Then Exit For
