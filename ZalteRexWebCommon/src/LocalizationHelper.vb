@@ -14,12 +14,13 @@ Public NotInheritable Class LocalizationHelper
     Friend Shared ReadOnly Property LocalizationFile() As XmlDocument
         Get
             If _localFile Is Nothing Then
-                Dim reader As XmlTextReader
+                Dim doc As New XmlDocument
                 ' The manifest resource name must match the embedded file's name in the resource
                 ' assembly exactly.
-                reader = New XmlTextReader(Configuration.ResourceAssembly.GetManifestResourceStream("ZalteRex.Web.Resources.LocalizedStrings.xml"))
-                _localFile = New XmlDocument
-                _localFile.Load(reader)
+                Using reader As XmlTextReader = New XmlTextReader(Configuration.ResourceAssembly.GetManifestResourceStream("ZalteRex.Web.Resources.LocalizedStrings.xml"))
+                    doc.Load(reader)
+                End Using
+                _localFile = doc
             End If
             Return _localFile
         End Get
@@ -30,10 +31,11 @@ Public NotInheritable Class LocalizationHelper
     Friend Shared ReadOnly Property CustomersInfo() As XmlDocument
         Get
             If _customersInfo Is Nothing Then
-                Dim reader As XmlTextReader
-                reader = New XmlTextReader(Configuration.ResourceAssembly.GetManifestResourceStream("ZalteRex.Web.Resources.CustomerInfo.xml"))
-                _customersInfo = New XmlDocument
-                _customersInfo.Load(reader)
+                Dim doc As New XmlDocument
+                Using reader As XmlTextReader = New XmlTextReader(Configuration.ResourceAssembly.GetManifestResourceStream("ZalteRex.Web.Resources.CustomerInfo.xml"))
+                    doc.Load(reader)
+                End Using
+                _customersInfo = doc
             End If
             Return _customersInfo
         End Get
@@ -86,6 +88,7 @@ Public NotInheritable Class LocalizationHelper
     ''' </summary>
     Public Shared Function getLocalizedString(ByVal localizedStrings As XmlNodeList, ByVal id As String) As String
         Dim result As String
+        If localizedStrings Is Nothing Then Return Nothing
         For Each n As XmlNode In localizedStrings
             If n.NodeType <> XmlNodeType.Comment AndAlso n.Attributes("id").Value.ToLower = id.Substring(1, id.Length - 2).ToLower Then
                 If Not n.Attributes("text") Is Nothing Then
