@@ -34,12 +34,12 @@ Public Class LocalizedControl
     End Sub
 
     ''' <summary>
-    ''' Every match is looked up here, including "{}". A tag with no entry gets Nothing back, and
+    ''' Every match is looked up here; "{}" is not matched. A tag with no entry gets Nothing back, and
     ''' Replace then removes the tag.
     ''' </summary>
     Protected Function processElements(ByVal srcText As String) As String
         Dim regexPattern As New Regex("\{\w*\}")
-        Dim reMatches As MatchCollection = Regex.Matches(srcText, "\{\w*\}")
+        Dim reMatches As MatchCollection = Regex.Matches(srcText, "\{\w+\}")
         Dim resultString As String = srcText
         For Each m As Match In reMatches
             resultString = resultString.Replace(m.Value, getLocalizedString(m.Value))
