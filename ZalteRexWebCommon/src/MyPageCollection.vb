@@ -101,7 +101,8 @@ Public Class MyPageCollection
     End Property
 
     Public Overrides Sub Remove(ByVal obj As Object)
-        RemoveAt(IndexOf(obj))
+        Dim i As Integer = IndexOf(obj)
+        If i >= 0 Then RemoveAt(i)
     End Sub
 
     ''' <summary>
