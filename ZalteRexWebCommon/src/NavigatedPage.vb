@@ -148,13 +148,13 @@ Public Class NavigatedPage
     End Property
 
     Protected Sub cleanupPagePersistentObjects()
-        Dim lenum As IEnumerator = Session.GetEnumerator
-        Dim lentry As DictionaryEntry
+        Dim lenum As IEnumerator = New ArrayList(Session.Keys).GetEnumerator
+        Dim lentry As Object
         While lenum.MoveNext
-            lentry = CType(lenum.Current, DictionaryEntry)
-            If lentry.Key.GetType.Equals(GetType(String)) Then
-                If CType(lentry.Key, String).IndexOf(Request.Url.ToString) > -1 Then
-                    lentry.Value = Nothing
+            lentry = lenum.Current
+            If TypeOf lentry Is String Then
+                If CType(lentry, String).IndexOf(Request.Url.ToString) > -1 Then
+                    Session(CType(lentry, String)) = Nothing
                 End If
             End If
         End While
@@ -587,7 +587,7 @@ Public Class NavigatedPage
                 Else
                     itedPage.ID = objectID
                     itedPage.PageIndex = pit.GetIndexByID(itedPage.ID)
-                    itedPage.PageType = IteratedPage.PageTypeEnum.Task
+                    itedPage.PageType = iteratorType
                     pit.Current = itedPage
 
                     For Each hlPrev As HyperLink In hlPrevs
