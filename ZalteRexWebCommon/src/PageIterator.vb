@@ -166,6 +166,7 @@ Public Class PageIterator
                 ' A fresh object is created only after adding, so rows that add nothing reuse the
                 ' pending one.
                 objPage = New IteratedPage
+                objPage.PageType = _type
                 iPageCount = iPageCount + 1
             End If
 
@@ -197,7 +198,7 @@ Public Class PageIterator
     End Property
 
     Public Shadows Function Add(ByVal value As IteratedPage) As Integer
-        MyBase.Add(value)
+        Return MyBase.Add(value)
     End Function
 
 End Class
