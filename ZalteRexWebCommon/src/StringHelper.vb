@@ -70,17 +70,18 @@ Public Class DDLScriptCallbackHandler
         For Each defParam As ScriptParam In _parameters
             ' A String value is spliced in as a JavaScript expression, not as text: one parameter
             ' id with value ddl.value yields "?callback=1&id="+ddl.value. An Integer is written
-            ' literally and closes the string. Other types are skipped, and a Nothing value
+            ' literally inside the string. Other types are skipped, and a Nothing value
             ' throws.
             If defParam.Value.GetType.Equals(GetType(String)) Then
-                paramString += "&" & defParam.Name & "=""+" & defParam.Value & "+"
+                paramString += "&" & defParam.Name & "=""+" & defParam.Value & "+"""
             ElseIf defParam.Value.GetType.Equals(GetType(Integer)) Then
-                paramString += "&" & defParam.Name & "=" & defParam.Value & """"
+                paramString += "&" & defParam.Name & "=" & defParam.Value
             End If
         Next
 
-        ' Drops the trailing concatenation operator so the expression ends on the value.
-        If paramString.EndsWith("+") Then paramString = paramString.Remove(paramString.Length - 1, 1)
+        paramString += """"
+        ' Drops a trailing concatenation of an empty string so the expression ends on the value.
+        If paramString.EndsWith("+""""") Then paramString = paramString.Remove(paramString.Length - 3, 3)
 
         ' The request is synchronous and its reply goes to eval, so the callback branch must write
         ' JavaScript.
