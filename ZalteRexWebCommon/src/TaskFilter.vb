@@ -90,6 +90,19 @@ Public Class TaskFilter
                                 AddCondition("CustomerID = " & GetStringValue(fVal(i)))
                             End If
 
+                        Case FilterField.Category
+                            AddCondition("CategoryID = " & GetStringValue(fVal(i)))
+
+                        Case FilterField.CreationDate
+                            dt = CDate(fVal(i))
+                            AddCondition("CreationDate >= " & GetStringValue(dt.ToString))
+                            AddCondition("CreationDate <= " & GetStringValue(dt.AddHours(23).AddMinutes(59).AddSeconds(59).ToString))
+
+                        Case FilterField.CompletionDate
+                            dt = CDate(fVal(i))
+                            AddCondition("CompletionDate >= " & GetStringValue(dt.ToString))
+                            AddCondition("CompletionDate <= " & GetStringValue(dt.AddHours(23).AddMinutes(59).AddSeconds(59).ToString))
+
                     End Select
 
                 End If
