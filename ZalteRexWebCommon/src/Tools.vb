@@ -72,7 +72,7 @@ Public Class Tools
                             sSpaces = sSpaces & "--"
                             ' The child call passes objTask, so the root entry is not repeated
                             ' below the top level.
-                            PopulateTaskList(aobjProj, objList, True, sSpaces, objTask)
+                            PopulateTaskList(aobjProj, objList, True, sSpaces, objTask, True, bShowCompleted)
                             sSpaces = sSpc
                         End If
                     End If
@@ -85,7 +85,7 @@ Public Class Tools
                         objList.Add(New ListItem(sSpaces & objTask.Title, objTask.TaskID))
                         If Not objTask.Tasks Is Nothing Then
                             sSpaces = sSpaces & "--"
-                            PopulateTaskList(aobjProj, objList, True, sSpaces, objTask)
+                            PopulateTaskList(aobjProj, objList, True, sSpaces, objTask, True, bShowCompleted)
                             sSpaces = sSpc
                         End If
                     End If
@@ -220,8 +220,8 @@ Public Class Tools
         'otherwise you could end up with a 500 server error figure
         'even though the script effectively becomes ignored
         'And in any case, if the match succeeds, you should throw a fresh 404 from the server
-        pattern = Replace(pattern, "<", "(<|%60|&lt;)")
-        pattern = Replace(pattern, ">", "(>|%62|&gt;)")
+        pattern = Replace(pattern, "<", "(<|%3C|&lt;)")
+        pattern = Replace(pattern, ">", "(>|%3E|&gt;)")
 
         objRegex = New Regex(pattern, RegexOptions.IgnoreCase)
         objMatch = objRegex.Match(QueryString) 'the meat of the function. If the pattern makes a match, the function returns true (indicating a hack attempt)
@@ -374,6 +374,7 @@ Public Class Tools
                 Dim autoassignStream As System.IO.Stream = AssexAssemblyLocation.GetManifestResourceStream(name)
                 Dim sr As New System.IO.StreamReader(autoassignStream)
                 sXml = sr.ReadLine
+                sr.Close()
             End If
         Next
         Return sXml
