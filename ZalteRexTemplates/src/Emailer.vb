@@ -30,7 +30,7 @@ Public Class Emailer
             Dim bFound As Boolean = False
             If (_users IsNot Nothing) Then
                 For Each u2 As User In _users
-                    If recipient.UserID = u2.UserID Then
+                    If u2 IsNot Nothing AndAlso recipient.UserID = u2.UserID Then
                         bFound = True
                         Exit For
                     End If
@@ -52,7 +52,7 @@ Public Class Emailer
         If (ua > 0) Then
             Dim as1 As New ThreadStart(AddressOf DoSend)
             _th = New Thread(as1)
-            _th.Name = "email to " & UBound(_users) - 1 & "users"
+            _th.Name = "email to " & UBound(_users) + 1 & "users"
             _th.IsBackground = False
             DoSend()
         End If
