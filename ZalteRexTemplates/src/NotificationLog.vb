@@ -19,9 +19,9 @@ Public Class NotificationLog
             End If
             ' AppendText creates the file when it is missing, so the first message of a day
             ' starts that day's file.
-            Dim s As StreamWriter = File.AppendText(logFile)
-            s.WriteLine(Entry(msg, time, success, additionalInfo))
-            s.Close()
+            Using s As StreamWriter = File.AppendText(logFile)
+                s.WriteLine(Entry(msg, time, success, additionalInfo))
+            End Using
         Catch ex As Exception
 
         End Try
