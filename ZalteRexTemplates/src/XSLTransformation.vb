@@ -150,8 +150,8 @@ Partial Public Class XSLTransformation
                 Dim xpathDoc As New XPath.XPathDocument(xmlr)
                 nav = xpathDoc.CreateNavigator
             Else
-                nav = XSLGenerate.CreateNavigator()
-                transform.Load(nav, New System.Xml.XmlUrlResolver, Me.GetType.Assembly.Evidence)
+                transform.Load(XSLGenerate.CreateNavigator(), New System.Xml.XmlUrlResolver, Me.GetType.Assembly.Evidence)
+                nav = xmlDoc.CreateNavigator()
             End If
             transform.Transform(nav, Nothing, sw, Nothing)
 
