@@ -19,6 +19,7 @@ Public Class XmlHelper
         Dim resultString As String = String.Empty
         Dim htmlReader As New Sgml.SgmlReader
         htmlReader.DocType = "HTML"
+        htmlReader.ErrorLog = New StringWriter
         ' The <span> wrapper gives the fragment a single root, so the output is one element
         ' even when the input has several top-level tags.
         Dim sr As StringReader = New StringReader(String.Format("<span>{0}</span>", strInputHtml))
