@@ -329,7 +329,7 @@ Public Class TaskService
         End If
 
         ' if changed assigned users 
-        If clonedTask.Assignees.Count <> objTask.Assignees.Count And objTask.Assignees.Count <> 0 Then
+        If Not SameAssignees(clonedTask, objTask) And objTask.Assignees.Count <> 0 Then
             WorkflowService.AddWorkflowEntry(objTask, WorkflowEntry.ActionEnum.Update, 0, RM.GetResourceString("wfl_TaskAssigned") & "'" & strAssignedTo & "'", loggedUser.UserID)
         End If
         ' ...unassigned
@@ -606,7 +606,7 @@ Public Class TaskService
                 newCat.ProjectID = projID
 
                 CategoryService.Mapper.Save(newCat)
-
+                catcoll.Add(newCat)
                 searchCat = newCat
             End If
 
