@@ -604,6 +604,7 @@ Public Class ProjectService
                 catNew.EstDuration = catOld.EstDuration
                 catNew.ProjectID = projNew.ProjectID
                 CategoryService.Mapper.Save(catNew)
+                projCategsOld.Add(catNew)
             End If
             Try
                 tskNew = TaskService.AddNewTask(curUser, IIf(drParents(i)("Description").GetType.Equals(GetType(System.DBNull)), "", drParents(i)("Description")), _
@@ -670,6 +671,7 @@ Public Class ProjectService
                 catNew.EstDuration = catOld.EstDuration
                 catNew.ProjectID = projNew.ProjectID
                 CategoryService.Mapper.Save(catNew)
+                catcoll.Add(catNew)
             End If
             Dim tskNew As New Task
             Try
