@@ -46,7 +46,7 @@ Public Class ExpenseCollection
             xExpense = CType(x, Expense)
             yExpense = CType(y, Expense)
 
-            Return xExpense.Description.CompareTo(yExpense.Description)
+            Return String.Compare(xExpense.Description, yExpense.Description)
 
         End Function
     End Class

@@ -169,7 +169,7 @@ Public Class Project
         xdoc.XmlResolver = Nothing
         xdoc.LoadXml(Me._autoAssignConfig)
         Dim nd As XmlNode
-        Dim root As XmlNode = xdoc.FirstChild
+        Dim root As XmlNode = xdoc.DocumentElement
         nd = root.FirstChild
         For i = 1 To root.ChildNodes.Count
             If nd.Name = "bugs" Then

@@ -158,12 +158,11 @@ Public Class Task
 
     ''' <summary>
     ''' Cuts the text to 50 characters and appends " ...". An 80-character description gives 54
-    ''' characters, and one of 50 or fewer is returned unchanged. Description must not be Nothing
-    ''' here.
+    ''' characters, and one of 50 or fewer is returned unchanged. Nothing is returned as is.
     ''' </summary>
     Public ReadOnly Property ShortDescription() As String
         Get
-            Return IIf(Description.Length > 50, Left(Description, 50) & " ...", Description)
+            Return IIf(Len(Description) > 50, Left(Description, 50) & " ...", Description)
         End Get
     End Property
 
