@@ -47,7 +47,9 @@ Namespace Operations
         End Function
 
         Public Function GetMaxNumber(ByVal astrType As String) As Integer
-            Return CType(storage.ExecuteCommand("sp_GetMaxStatusNumber", astrType), Integer)
+            Dim maxNumber As Object = storage.ExecuteCommand("sp_GetMaxStatusNumber", astrType)
+            If maxNumber Is DBNull.Value Then Return 0
+            Return CType(maxNumber, Integer)
         End Function
 
 
