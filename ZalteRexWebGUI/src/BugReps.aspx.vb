@@ -66,7 +66,14 @@ Partial Class BugReps
                 Return
             End If
         Next
-
+        ' When both dates are filled and from is later than to, they are swapped before binding.
+        If fromDate.Date <> "" And toDate.Date <> "" Then
+            If DateTime.Parse(fromDate.Date) > DateTime.Parse(toDate.Date) Then
+                Dim tmpStr As String = toDate.Date
+                toDate.Date = fromDate.Date
+                fromDate.Date = tmpStr
+            End If
+        End If
 
         If radioButtonReportTypeTime.Checked Then
             BindSummaryReport()

@@ -52,9 +52,9 @@ Public Class ReqsRep
         If Not IsPostBack And Not IsGoingBack Then
 
             PagePersistentObject("filtered") = Nothing
-            PagePersistentObject("FromBox.Text") = Nothing
-            PagePersistentObject("ToBox.Text") = Nothing
-            PagePersistentObject("listProject.Value") = Nothing
+            PagePersistentObject("fromDate.Text") = Nothing
+            PagePersistentObject("toDate.Text") = Nothing
+            PagePersistentObject("projectList.Value") = Nothing
 
         End If
 
@@ -82,6 +82,14 @@ Public Class ReqsRep
                 Exit Sub
             End If
         Next
+        ' When both dates are filled and from is later than to, they are swapped before binding.
+        If fromDate.Date <> "" And toDate.Date <> "" Then
+            If Date.Parse(fromDate.Date) > Date.Parse(toDate.Date) Then
+                Dim dbufer As String = toDate.Date
+                toDate.Date = fromDate.Date
+                fromDate.Date = dbufer
+            End If
+        End If
 
         If radioButtonReportTypeTime.Checked() Then
             BindSummaryReport()
