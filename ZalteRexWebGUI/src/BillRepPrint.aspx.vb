@@ -104,9 +104,11 @@ Public Class BillRepPrint
         'bind the report for the selected filters
         If prjID = 0 Then
             Dim pr As Project
-            For Each pr In Session("BillingReportsAllowedProjects")
-                BindReports(pr)
-            Next
+            If Not Session("BillingReportsAllowedProjects") Is Nothing Then
+                For Each pr In Session("BillingReportsAllowedProjects")
+                    BindReports(pr)
+                Next
+            End If
         Else
             BindReports(p)
         End If

@@ -29,17 +29,21 @@ Public Class NotificationError
 	Protected WithEvents copyTasksMsg As System.Web.UI.HtmlControls.HtmlTable
 
 	Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-		' Expects an exception stored under "_exc"; without one, ex.ToString() throws.
+		' Without an exception stored under "_exc", only the heading shows.
 		Dim ex As Exception = CType(Session("_exc"), Exception)
 		' Encode before inserting the <br> and &nbsp; markup; encoding afterwards would show
 		' those tags as text.
-		lblError.Text = lblError.Text + "<br>" + Server.HtmlEncode(ex.ToString()).Replace(ControlChars.CrLf, "<br>").Replace(" ", "&nbsp;")
+		If ex IsNot Nothing Then lblError.Text = lblError.Text + "<br>" + Server.HtmlEncode(ex.ToString()).Replace(ControlChars.CrLf, "<br>").Replace(" ", "&nbsp;")
 		copyTasksMsg.Visible = Not (Session("TaskIDStoCopy") Is Nothing)
 
 	End Sub
 
 	Private Sub lbtnContinue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lbtnContinue.Click
 		Dim task As CopyTasksHelper = CType(Session("TaskIDStoCopy"), CopyTasksHelper)
+		If task Is Nothing Then
+			Response.Redirect("TaskNav2.aspx")
+			Exit Sub
+		End If
 		task.NeedToRedirect = False
 		If task.TaskIDS.Count > 0 Then
 			' Index 0 is the task that failed; removing it makes the next task the new head.

@@ -48,7 +48,7 @@ Public Class ObjectNotFound
             moreInfo.Visible = True
             With exc
                 EntityLbl.Text = .ObjectType.FullName
-                IDlbl.Text = .ObjectID
+                IDlbl.Text = Server.HtmlEncode(CStr(.ObjectID))
                 mapperLbl.Text = .Mapper.GetType.FullName
                 ' Line breaks become <br> so each stack frame shows on its own line in the label's
                 ' HTML.
