@@ -20,6 +20,7 @@ Public Class ReqRepsPrint
         Dim ProjName As String = Request("ProjName")
         Dim projects As Object() = PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(CurrentUser, ReportTypeEnum.RequestReport))
         Dim rt As ReportTemplate
+        If ProjName <> "0" AndAlso Array.IndexOf(projects, CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")
 
         If Request("Type") = "1" Then
             Dim rdsTime As New RDS_ReqTimeSpent
