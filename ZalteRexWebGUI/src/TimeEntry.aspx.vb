@@ -543,7 +543,7 @@ Public Class TimeEntry
     Public Class DailyComposer
         Inherits DataComposerBase
         Protected Overrides Function getKey(ByVal dr As DataRowView) As String
-            Return Convert.ToDateTime(dr("EntryDate")).ToString("MM/dd")
+            Return Convert.ToDateTime(dr("EntryDate")).ToString("yy/MM/dd")
         End Function
     End Class
 
@@ -563,7 +563,7 @@ Public Class TimeEntry
     Public Class MonthlyComposer
         Inherits DataComposerBase
         Protected Overrides Function getKey(ByVal dr As DataRowView) As String
-            Return Convert.ToDateTime(dr("EntryDate")).ToString("MM/yy")
+            Return Convert.ToDateTime(dr("EntryDate")).ToString("yy/MM")
         End Function
     End Class
 
