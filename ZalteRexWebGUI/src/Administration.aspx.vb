@@ -397,8 +397,8 @@ Public Class Administration
 
             Case "Delete"
                 ' Skips the delete when the item index is past the rows now in the view.
-                If e.Item.ItemIndex < Me.Priorities.DefaultView.Count Then
-                    Dim p As Priority = DirectCast(PriorityService.Mapper.CreateObject(Me.Priorities.DefaultView(e.Item.ItemIndex).Row), Priority)
+                If e.Item.DataSetIndex < Me.Priorities.DefaultView.Count Then
+                    Dim p As Priority = DirectCast(PriorityService.Mapper.CreateObject(Me.Priorities.DefaultView(e.Item.DataSetIndex).Row), Priority)
                     ' A priority still in use is left in place without a message. Its delete
                     ' button is also disabled when the grid binds.
                     If PriorityService.Mapper.CanRemovePriority(p.PriorityID) Then
@@ -429,7 +429,7 @@ Public Class Administration
                     i += 1
                 Next
 
-                PriorityService.Mapper.Update(value, CType(Priorities.DefaultView(e.Item.ItemIndex)("ID"), Integer))
+                PriorityService.Mapper.Update(value, CType(Priorities.DefaultView(e.Item.DataSetIndex)("ID"), Integer))
                 ' Leaving edit mode before rebinding shows the row read-only again.
                 gr.EditItemIndex = -1
                 Me.Priorities = Nothing
@@ -449,11 +449,11 @@ Public Class Administration
                 BindBugTypes()
 
             Case "Delete"
-                If e.Item.ItemIndex < Me.BugTypes.DefaultView.Count Then
+                If e.Item.DataSetIndex < Me.BugTypes.DefaultView.Count Then
                     ' Bug types are checked for use by name alone; the delete also receives the
                     ' ID.
-                    If CBool(dbstorage.ExecuteCommand("sp_CanRemoveDDBugType", BugTypes.DefaultView(e.Item.ItemIndex).Row("Name"))) Then
-                        dbstorage.ExecuteCommand("sp_DelDefBugType", BugTypes.DefaultView(e.Item.ItemIndex).Row("ID"), BugTypes.DefaultView(e.Item.ItemIndex).Row("Name"))
+                    If CBool(dbstorage.ExecuteCommand("sp_CanRemoveDDBugType", BugTypes.DefaultView(e.Item.DataSetIndex).Row("Name"))) Then
+                        dbstorage.ExecuteCommand("sp_DelDefBugType", BugTypes.DefaultView(e.Item.DataSetIndex).Row("ID"), BugTypes.DefaultView(e.Item.DataSetIndex).Row("Name"))
                     End If
                 End If
                 Me.BugTypes = Nothing
@@ -476,8 +476,8 @@ Public Class Administration
                 ' The third argument is the name as loaded before this edit, sent next to the new
                 ' name.
                 Dbstorage.ExecuteCommand("sp_UpdateDefBugTypes", _
-                    bugTypeName, Bugtypes.DefaultView(e.Item.ItemIndex).Row("ID"), _
-                    Bugtypes.DefaultView(e.Item.ItemIndex).Row("Name"))
+                    bugTypeName, Bugtypes.DefaultView(e.Item.DataSetIndex).Row("ID"), _
+                    Bugtypes.DefaultView(e.Item.DataSetIndex).Row("Name"))
                 grid.EditItemIndex = -1
                 Me.BugTypes = Nothing
                 BindBugTypes()
@@ -497,9 +497,9 @@ Public Class Administration
                 BindCategories()
 
             Case "Delete"
-                If e.Item.ItemIndex < Me.Categories.DefaultView.Count Then
-                    If CBool(dbstorage.ExecuteCommand("sp_CanRemoveDDCategory", Categories.DefaultView(e.Item.ItemIndex).Row("Name"), Categories.DefaultView(e.Item.ItemIndex).Row("Abbreviation"))) Then
-                        dbstorage.ExecuteCommand("sp_DelDefCategory", Categories.DefaultView(e.Item.ItemIndex).Row("ID"), Categories.DefaultView(e.Item.ItemIndex).Row("Name"), Categories.DefaultView(e.Item.ItemIndex).Row("Abbreviation"))
+                If e.Item.DataSetIndex < Me.Categories.DefaultView.Count Then
+                    If CBool(dbstorage.ExecuteCommand("sp_CanRemoveDDCategory", Categories.DefaultView(e.Item.DataSetIndex).Row("Name"), Categories.DefaultView(e.Item.DataSetIndex).Row("Abbreviation"))) Then
+                        dbstorage.ExecuteCommand("sp_DelDefCategory", Categories.DefaultView(e.Item.DataSetIndex).Row("ID"), Categories.DefaultView(e.Item.DataSetIndex).Row("Name"), Categories.DefaultView(e.Item.DataSetIndex).Row("Abbreviation"))
                     End If
                 End If
                 Me.Categories = Nothing
@@ -551,7 +551,7 @@ Public Class Administration
                     End If
                     i += 1
                 Next
-                Dbstorage.ExecuteCommand("sp_UpdateDefCategories", name, abbrev, dur, Categories.DefaultView(e.Item.ItemIndex).Row("ID"), Categories.DefaultView(e.Item.ItemIndex).Row("Name"), Categories.DefaultView(e.Item.ItemIndex).Row("Abbreviation"))
+                Dbstorage.ExecuteCommand("sp_UpdateDefCategories", name, abbrev, dur, Categories.DefaultView(e.Item.DataSetIndex).Row("ID"), Categories.DefaultView(e.Item.DataSetIndex).Row("Name"), Categories.DefaultView(e.Item.DataSetIndex).Row("Abbreviation"))
                 grid.EditItemIndex = -1
                 Me.Categories = Nothing
                 BindCategories()
@@ -576,7 +576,7 @@ Public Class Administration
 
             Case "Delete"
 
-                If e.Item.ItemIndex < Me.Statuses.DefaultView.Count Then
+                If e.Item.DataSetIndex < Me.Statuses.DefaultView.Count Then
                     Dim statusToDelete As Status = DirectCast(StatusService.Mapper.CreateObject(Me.Statuses.DefaultView(e.Item.DataSetIndex).Row), Status)
                     ' A status is checked for use by name and type together.
                     If StatusService.Mapper.CanRemoveStatus(statusToDelete.Name, statusToDelete.StatusTypeDescriptor) Then
@@ -589,10 +589,10 @@ Public Class Administration
             Case "Update"
                 ' ID and Number come from the row as loaded. The number is sent back unchanged, so
                 ' editing never renumbers a status.
-                statusID = CInt(Me.Statuses.DefaultView(e.Item.ItemIndex).Row("ID"))
+                statusID = CInt(Me.Statuses.DefaultView(e.Item.DataSetIndex).Row("ID"))
                 statusName = CleanStringRegex(CType(e.Item.FindControl("tbStatusName"), TextBox).Text)
                 treatCompleted = CType(CleanStringRegex(CType(e.Item.FindControl("ddlTreatAs"), DropDownList).SelectedValue), Boolean)
-                statusNumber = CType(Me.Statuses.DefaultView(e.Item.ItemIndex).Row("Number"), Integer)
+                statusNumber = CType(Me.Statuses.DefaultView(e.Item.DataSetIndex).Row("Number"), Integer)
                 If statusName.Trim = "" Then
                     CType(e.Item.FindControl("rfvEdStatusName"), RequiredFieldValidator).IsValid = False
                     Exit Sub
@@ -602,7 +602,7 @@ Public Class Administration
                 For Each row In Me.Statuses.DefaultView.ToTable().Rows
                     ' Duplicates count only within the row's existing type; the type itself is not
                     ' edited here.
-                    If row("StatusName") = statusName And row("StatusType") = Me.Statuses.DefaultView(e.Item.ItemIndex).Row("StatusType") And e.Item.DataSetIndex <> i Then
+                    If row("StatusName") = statusName And row("StatusType") = Me.Statuses.DefaultView(e.Item.DataSetIndex).Row("StatusType") And e.Item.DataSetIndex <> i Then
                         CType(e.Item.FindControl("cvEdDuplicateStatusName"), CustomValidator).IsValid = False
                         Exit Sub
                     End If
