@@ -137,7 +137,7 @@ Public Class Tools
                         objList.Add(New ListItem(sSpaces & objTask.Title, objTask.TaskID))
                         If Not objTask.Tasks Is Nothing Then
                             sSpaces = sSpaces & "--"
-                            PopulateTaskList(aobjTasks, objList, True, sSpaces, objTask)
+                            PopulateTaskList(aobjTasks, objList, True, sSpaces, objTask, True, bShowCompleted)
                             sSpaces = sSpc
                         End If
                     End If
@@ -150,7 +150,7 @@ Public Class Tools
                         objList.Add(New ListItem(sSpaces & objTask.Title, objTask.TaskID))
                         If Not objTask.Tasks Is Nothing Then
                             sSpaces = sSpaces & "--"
-                            PopulateTaskList(aobjTasks, objList, True, sSpaces, objTask)
+                            PopulateTaskList(aobjTasks, objList, True, sSpaces, objTask, True, bShowCompleted)
                             sSpaces = sSpc
                         End If
                     End If
