@@ -27,12 +27,14 @@ Public Class RDS_ProjectSummary
         Return "sp_ReportProjectProjSummary"
     End Function
     ''' <summary>
-    ''' Any non-array ProjectID sets the ProjectTitle width to -1; it is never set back, so
-    ''' later calls on this instance keep it.
+    ''' Any non-array ProjectID sets the ProjectTitle width to -1; an array ProjectID restores
+    ''' the width of 10.
     ''' </summary>
     Protected Overrides Function GetDataInt() As System.Data.DataTable
         If Not Me("ProjectID").GetType.IsArray Then
             Me.FieldDescByName("ProjectTitle").Width = -1
+        Else
+            Me.FieldDescByName("ProjectTitle").Width = 10
         End If
         Return MyBase.GetDataInt()
     End Function

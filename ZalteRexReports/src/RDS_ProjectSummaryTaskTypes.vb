@@ -27,11 +27,13 @@ Public Class RDS_ProjectSummaryTaskTypes
     End Function
     ''' <summary>
     ''' A scalar ProjectID means one project, so ProjectTitle gets width -1; any non-array
-    ''' value, including 0, triggers this, and the change persists on this instance.
+    ''' value, including 0, triggers this, and an array ProjectID restores the width of 10.
     ''' </summary>
     Protected Overrides Function GetDataInt() As System.Data.DataTable
         If Not Me("ProjectID").GetType.IsArray Then
             Me.FieldDescByName("ProjectTitle").Width = -1
+        Else
+            Me.FieldDescByName("ProjectTitle").Width = 10
         End If
         Return MyBase.GetDataInt()
     End Function
