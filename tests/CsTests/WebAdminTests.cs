@@ -98,6 +98,12 @@ namespace CsTests
             string projects = customer.Get(server.Url + "ProjectList.aspx");
             Assert.Contains("Mine" + run, projects);
             Assert.DoesNotContain("Other" + run, projects);
+
+            // Signing in as another user in the same browser takes that user's rights, not the earlier user's.
+            string login = admin.Get(server.Url + "Authentication.aspx");
+            admin.Submit(admin.Location.AbsoluteUri, login, "userName", "u" + run, "password", "pw", "External", "Sign in");
+            admin.Get(server.Url + "UserList.aspx");
+            Assert.Equal("/AccessDenied.aspx", admin.Location.AbsolutePath);
         }
 
         [Fact]

@@ -65,9 +65,18 @@ namespace CsTests
             page = Click(b.Get(server.Url + "ProjectDetails.aspx"), "SaveBtn1", "ProjectName", "0P" + run);
             Assert.Equal("", b.Location.Query);
             Assert.Matches("<span id=\"ErrorMessage\" class=\"err\">[^<]+</span>", page);
+            // A stored category is edited and saved with the duration the grid shows (such as "0.00").
+            page = b.Get(server.Url + "ProjectDetails.aspx?id=" + pid);
+            page = Post(page, "__EVENTTARGET", CategoryLink(page, "Edit"));
+            page = Post(page, "__EVENTTARGET", CategoryLink(page, "Save"));
+            Assert.EndsWith("/ProjectDetails.aspx", b.Location.AbsolutePath);
+            Assert.Contains(">Edit</a>", page);
             Click(b.Get(server.Url + "ProjectDetails.aspx?id=" + pid), "DeleteBtn1");
             Assert.DoesNotContain(">0P" + run + "</a>", b.Get(server.Url + "ProjectList.aspx"));
         }
+
+        static string CategoryLink(string page, string text) =>
+            Regex.Match(page, "__doPostBack\\((?:&#39;|')(CategoriesGrid\\$[^&']+)(?:&#39;|'),[^)]*\\)\">" + text + "<").Groups[1].Value;
 
         [Fact]
         public void NoCustomerFilterListsAProjectAndABugWithoutCustomer()

@@ -31,11 +31,11 @@ Public Class ServiceTests
     End Function
 
     ' As the project page makes it: its creator the only member, as project manager (role 2).
-    Private Function NewProject(Optional bugAssignee As Integer = 0, Optional members As ProjectMemberCollection = Nothing) As Project
+    Private Function NewProject(Optional bugAssignee As Integer = 0, Optional members As ProjectMemberCollection = Nothing, Optional bugCategory As String = "Troubleshooting") As Project
         Dim creator As New ProjectMember() With {.UserID = Admin.UserID, .RoleID = 2}
         creator.PermissionXML = creator.Role.PermissionXML
         Return ProjectService.AddNewProject(Unique("Prj"), "d", "", "", Project.BillingTypeEnum.ResourceHourly, 0, 1, AutoAssignXml, Nothing,
-            If(members, New ProjectMemberCollection() From {creator}), Nothing, bugAssignee, 0, Nothing, Nothing, Admin, 0, 2, "Troubleshooting", "Development")
+            If(members, New ProjectMemberCollection() From {creator}), Nothing, bugAssignee, 0, Nothing, Nothing, Admin, 0, 2, bugCategory, "Development")
     End Function
 
     Private Function NewTask(prj As Project, title As String, Optional parentID As Integer = 0, Optional attaches As AttachmentCollection = Nothing) As Task
@@ -65,6 +65,8 @@ Public Class ServiceTests
         Assert.False(ProjectService.IsProjNameNotExist(newName))
         ProjectService.RemoveProject(prj.ProjectID, Admin)
         Assert.True(ProjectService.IsProjNameNotExist(newName))
+        ' A bug category name that matches none of the categories falls back to the first one.
+        Assert.NotEqual(0, CType(ProjectService.Mapper.Find(NewProject(bugCategory:="No such").ProjectID), Project).BugCategoryID)
     End Sub
 
     <Fact>
@@ -301,6 +303,8 @@ Public Class ServiceTests
         TimeEntryService.AddTimeEntry(1, prj.ProjectID, t.TaskID, "x", Date.Today, 1D, 0)
         Assert.False(TaskService.CanDelete(t))
         Assert.False(UserService.CanRemove(1))
+        ' The task the user made in the first project doesn't keep the user in another one.
+        Assert.False(UserService.CannotRemoveProjectMember(New ProjectMember() With {.UserID = 1, .ProjectID = NewProject().ProjectID}))
     End Sub
 #End Region
 End Class
