@@ -10,11 +10,10 @@ Public Class sp_ReportBugFixSheet
 
     Private Sub GetReport() Handles MyBase.OnExecute
         Dim sqlQuery As String
-        ' Params(1) is the end date and Params(2) the start date, the reverse of the other report
-        ' commands.
+        ' Params(1) is the start date and Params(2) the end date, as in the other report commands.
         Dim projectid As Integer = CInt(Params(0))
-        Dim EndDate As DateTime = CDate(Params(1))
-        Dim StartDate As DateTime = CDate(Params(2))
+        Dim StartDate As DateTime = CDate(Params(1))
+        Dim EndDate As DateTime = CDate(Params(2))
 
         Dim UserID As Integer = CInt(Params(3))
         Dim ProjectIDs As Object = Params(4)
@@ -41,7 +40,7 @@ Public Class sp_ReportBugFixSheet
                             "pj.Name, us.DisplayName, pj.ProjectID, ts.TaskID, ts.Title " & _
                             "ORDER BY pj.ProjectID"
 
-            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, StartDate, EndDate, ProjectIDs)))
+            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, EndDate, StartDate, ProjectIDs)))
 
         Else
 
@@ -63,7 +62,7 @@ Public Class sp_ReportBugFixSheet
                             "pj.Name, us.DisplayName, pj.ProjectID, ts.TaskID, ts.Title " & _
                             "ORDER BY pj.ProjectID"
 
-            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, StartDate, EndDate, projectid)))
+            SetOutput(Provider.ExecuteDataset(Provider.GetGenericCommand(sqlQuery, EndDate, StartDate, projectid)))
 
         End If
 
