@@ -66,14 +66,8 @@ Partial Class BugReps
                 Return
             End If
         Next
-        ' When both dates are filled and from is later than to, they are swapped before binding.
-        If fromDate.Date <> "" And toDate.Date <> "" Then
-            If DateTime.Parse(fromDate.Date) > DateTime.Parse(toDate.Date) Then
-                Dim tmpStr As String = toDate.Date
-                toDate.Date = fromDate.Date
-                fromDate.Date = tmpStr
-            End If
-        End If
+        ' Reversed dates are swapped before binding.
+        SwapReversedDates()
 
         If radioButtonReportTypeTime.Checked Then
             BindSummaryReport()
@@ -205,8 +199,7 @@ Partial Class BugReps
 
     End Sub
 
-    Protected Sub ButtonRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
-
+    Private Sub SwapReversedDates()
         Dim tmpStr As String
         If fromDate.Date <> "" And toDate.Date <> "" Then
             ' Reversed dates are swapped so that from is never later than to.
@@ -216,6 +209,11 @@ Partial Class BugReps
                 fromDate.Date = tmpStr
             End If
         End If
+    End Sub
+
+    Protected Sub ButtonRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
+
+        SwapReversedDates()
 
         If radioButtonReportTypeAllBugs.Checked Then
             ' A new filter can have fewer pages, so paging restarts at the first page.

@@ -64,14 +64,8 @@ Partial Class CustomerRep
                 Exit Sub
             End If
         Next
-        ' When both dates are filled and from is later than to, they are swapped before binding.
-        If fromDate.Date <> "" And toDate.Date <> "" Then
-            If DateTime.Compare(DateTime.Parse(fromDate.Date), DateTime.Parse(toDate.Date)) > 0 Then
-                Dim swapDate As String = toDate.Date
-                toDate.Date = fromDate.Date
-                fromDate.Date = swapDate
-            End If
-        End If
+        ' Reversed dates are swapped before binding.
+        SwapReversedDates()
         If radioButtonReportTypeProjectSummary.Checked Then
             BindSummaryReport()
         Else
@@ -211,7 +205,7 @@ Partial Class CustomerRep
     End Sub
 
 
-    Protected Sub ButtonRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
+    Private Sub SwapReversedDates()
         ' When both dates are filled and from is later than to, they are swapped.
         ' DateTime.Parse throws on text it cannot read.
         If fromDate.Date <> "" And toDate.Date <> "" Then
@@ -223,6 +217,10 @@ Partial Class CustomerRep
                 fromDate.Date = tempDate
             End If
         End If
+    End Sub
+
+    Protected Sub ButtonRefresh_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
+        SwapReversedDates()
 
         If fromDate.Date.Trim <> "" Then
             Me.PagePersistentObject("fromDate.Text") = DateTime.Parse(fromDate.Date)

@@ -82,14 +82,8 @@ Public Class ReqsRep
                 Exit Sub
             End If
         Next
-        ' When both dates are filled and from is later than to, they are swapped before binding.
-        If fromDate.Date <> "" And toDate.Date <> "" Then
-            If Date.Parse(fromDate.Date) > Date.Parse(toDate.Date) Then
-                Dim dbufer As String = toDate.Date
-                toDate.Date = fromDate.Date
-                fromDate.Date = dbufer
-            End If
-        End If
+        ' Reversed dates are swapped before binding.
+        SwapReversedDates()
 
         If radioButtonReportTypeTime.Checked() Then
             BindSummaryReport()
@@ -202,7 +196,7 @@ Public Class ReqsRep
         labelReportTypeTitle.Text = getLocalizedString("{TITLE_REQUESTONTIME}")
     End Sub
 
-    Protected Sub ButtonRefresh_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
+    Private Sub SwapReversedDates()
         If fromDate.Date <> "" And toDate.Date <> "" Then
             ' When both dates are filled in, they are swapped if needed so that the range runs
             ' from earlier to later.
@@ -212,6 +206,10 @@ Public Class ReqsRep
                 fromDate.Date = dbufer
             End If
         End If
+    End Sub
+
+    Protected Sub ButtonRefresh_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles buttonRefresh.Click
+        SwapReversedDates()
         If radioButtonReportTypeAllReqs.Checked Then
 
             ' A new filter can yield fewer pages, so paging restarts at the first page.
