@@ -365,10 +365,7 @@ Public Class UserDetail
                 End If
 
                 If Not Me.IsValid Then
-                    Dim failedRoleList As DataTable = RoleService.RequestList
-                    failedRoleList.TableName = "TT_Roles"
-                    FilterRoles(failedRoleList)
-                    CreateRoleRatesArray(failedRoleList.DefaultView)
+                    RegisterRoleRates()
                     Exit Sub
                 End If
 
@@ -395,19 +392,21 @@ Public Class UserDetail
                 ' below recount rather than reuse the figures from before the save.
                 UserCount = -1
                 ViewerCount = -1
-                Dim roleList As DataTable = RoleService.RequestList
-                roleList.TableName = "TT_Roles"
-                FilterRoles(roleList)
-                CreateRoleRatesArray(roleList.DefaultView)
+                RegisterRoleRates()
             ' Registered array declarations are written only for the current request. Any postback
             ' that stays on the page has to register roleRates again, because Bind is not called
             ' on postback.
             Case ObjectCardMenu.ButtonType.Apply
-                Dim roleList As DataTable = RoleService.RequestList
-                roleList.TableName = "TT_Roles"
-                FilterRoles(roleList)
-                CreateRoleRatesArray(roleList.DefaultView)
+                RegisterRoleRates()
         End Select
+    End Sub
+
+    ' Registers the roleRates array of the roles the form offers, for a postback that stays on the page.
+    Private Sub RegisterRoleRates()
+        Dim roleList As DataTable = RoleService.RequestList
+        roleList.TableName = "TT_Roles"
+        FilterRoles(roleList)
+        CreateRoleRatesArray(roleList.DefaultView)
     End Sub
 
     Protected Overrides Sub SaveObject()
