@@ -146,6 +146,7 @@ Partial Public Class EditSecurity
             Dim secUserID As Int32
             Select Case CurrentSecurityMode
                 Case PageMode.Role
+                    If Not PermissionService.CanList(Me.CurrentUser, ObjectTypeEnum.User) Then Me.Response.Redirect("AccessDenied.aspx")
                     secUserID = Request("UserID")
                     r = RoleService.Mapper.Find(secUserID)
                     editedSecurity = r.PermissionSet
@@ -185,7 +186,7 @@ Partial Public Class EditSecurity
                     prID = Request("projID")
                     editedProject = ProjectService.Mapper.Find(prID)
                     Dim bAmIProjManager As Boolean = editedProject.Managers.Contains(Me.CurrentUser)
-                    Dim bIAmUserManager As Boolean = (PermissionService.DemandListRight(Me.CurrentUser, ObjectTypeEnum.Project) = SecurityDemandListResultEnum.All)
+                    Dim bIAmUserManager As Boolean = (PermissionService.DemandListRight(Me.CurrentUser, ObjectTypeEnum.User) = SecurityDemandListResultEnum.All)
                     Dim bIAmProjAdmin As Boolean = PermissionService.DemandObjectRight(Me.CurrentUser, ObjectTypeEnum.Project, editedProject) = SecurityDemandObjectResultEnum.Edit
 
                     If bAmIProjManager Or bIAmUserManager Or (bIAmProjAdmin And PermissionService.ProjectCanAssignRight(Me.CurrentUser, editedProject)) Then
