@@ -38,7 +38,7 @@ Public Class BugRepsPrint
         [Type] = Request("Type")
         DFrom = Request("DFrom")
         DTo = Request("DTo")
-        UserID = CType(Request("UserID"), Integer)
+        UserID = ZalteRex.Web.Security.TTSecurity.GetUserID
         ProjName = Request("ProjName")
         curuser = UserService.Mapper.Find(UserID)
         If ProjName <> "0" AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(UserService.Mapper.Find(ZalteRex.Web.Security.TTSecurity.GetUserID), ReportTypeEnum.BugReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")

@@ -61,7 +61,7 @@ Public Class CustRepPrint
         DFrom = Request.Item("DFrom")
         DTo = Request.Item("DTo")
         ProjName = Request.Item("ProjName")
-        UserID = Request.Item("UserID")
+        UserID = TTSecurity.GetUserID
 
         curuser = UserService.Mapper.Find(UserID)
         If CType(ProjName, Double) <> 0 AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(UserService.Mapper.Find(TTSecurity.GetUserID), ReportTypeEnum.CustomerReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")

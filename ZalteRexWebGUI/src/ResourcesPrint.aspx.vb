@@ -39,7 +39,7 @@ Partial Public Class ResourcesPrint
         UserID = CInt(Request("UserID"))
         curuser = UserService.Mapper.Find(Me.UserID)
 
-        CurrentUser = UserService.Mapper.Find(Request("QUserID"))
+        CurrentUser = UserService.Mapper.Find(ZalteRex.Web.Security.TTSecurity.GetUserID)
 
         If Not IsPostBack Then
         End If
