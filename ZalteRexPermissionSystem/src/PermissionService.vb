@@ -257,9 +257,9 @@ Public Class PermissionService
         If DemandProjectRight(freshUser, project) = SecurityDemandObjectResultEnum.Edit Then
             Return SecurityDemandObjectResultEnum.Edit
         End If
-        ' Either view permission is enough for read-only access to another user's entry.
-        ' Ownership of the entry is not checked at this point.
-        If aobjUsr.PermissionSet.GetPermission(User.PermViewAllTimeEntries) Or aobjUsr.PermissionSet.GetPermission(User.PermViewOwnTimeEntries) Then
+        ' Another user's entry is read only with the view-all permission; view-own covers only
+        ' the user's own entries, which returned above.
+        If aobjUsr.PermissionSet.GetPermission(User.PermViewAllTimeEntries) Then
             Return SecurityDemandObjectResultEnum.Read
         End If
         Return SecurityDemandObjectResultEnum.Denied
