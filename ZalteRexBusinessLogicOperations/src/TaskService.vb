@@ -700,10 +700,6 @@ Public Class TaskService
             assigneeIDs, Nothing, True, Task.BillingTypeEnum.None, Decimal.Zero, "", 0, _
             Task.TaskPriorityEnum.Medium, False, createException, taskType)
 
-        If Not newTask Is Nothing And createException Is Nothing Then
-            Link.Instance.OnChanged(users, Nothing, newTask)
-        End If
-
         Return True
     End Function
 
