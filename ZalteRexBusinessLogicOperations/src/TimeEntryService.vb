@@ -111,11 +111,10 @@ Public Class TimeEntryService
 		If Mapper.Save(te) = DataFacade.Operations.DACTimeEntries.SaveResultEnum.Insert Then
 
                Dim tsk As Task = CType(TaskService.Mapper.Find(aiTaskID), Task)
-               ' The clone is taken after PercentCompleted is set, so old already carries the new
-               ' percent. At 100 the two differ by Status, so moving the clone changes what
-               ' OnChanged receives.
-               tsk.PercentCompleted = percent
+               ' The clone is taken before PercentCompleted is set, so old keeps the task's
+               ' progress before this entry and OnChanged sees the change.
                Dim old As Task = CType(tsk.Clone, Task)
+               tsk.PercentCompleted = percent
                If (percent = 100) Then
                    tsk.Status = TaskService.GetDefaultCompletedStatus(tsk.TaskType)
                End If
