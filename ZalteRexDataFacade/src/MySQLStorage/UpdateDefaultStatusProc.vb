@@ -312,8 +312,8 @@ Public Class sp_AddDefStatuses
         Dim sql As String
 
         sql = "INSERT INTO DD_Statuses (StatusName, Number, StatusType, TreatAsCompleted) " & _
-            "VALUES( ?, ?, ?, ?)"
-        SetOutput(Provider.ExecuteNonQuery(Provider.GetGenericCommand(sql, Params)))
+            "VALUES( ?, ?, ?, ?); SELECT @@IDENTITY"
+        SetOutput(CInt(Provider.ExecuteScalar(Provider.GetGenericCommand(sql, Params))))
         ' Drops cached Status objects so that the new status is seen on the next read.
         MapperRegistry.FlushObjects(GetType(Status))
     End Sub
@@ -332,8 +332,8 @@ Public Class sp_AddDefPriority
         Dim sql As String
 
         sql = "INSERT INTO DD_Priorities (Number, Name) " & _
-            "VALUES( ?, ?)"
-        SetOutput(Provider.ExecuteNonQuery(Provider.GetGenericCommand(sql, Params)))
+            "VALUES( ?, ?); SELECT @@IDENTITY"
+        SetOutput(CInt(Provider.ExecuteScalar(Provider.GetGenericCommand(sql, Params))))
     End Sub
 End Class
 
