@@ -308,7 +308,7 @@ Namespace Operations
                     With objAtt
                         ' Only the entry's fields are passed; the file contents are not sent here.
                         Update = storage.ExecuteCommand("sp_UpdateAttachEntry", _
-                             .FileName, .ParentID, .Type, .Size, .ParentType, _
+                             .FileName, .ParentID, .Type, .Size, .ParType, _
                              .AttachID)
                     End With
                 Case "folder"
