@@ -111,8 +111,8 @@ Partial Public Class RoleDetails
     Private Sub buttons_ButtonClicked(ByVal sender As Object, ByVal e As ObjectCardMenu.ButtonClickedEventArgs) Handles topButtons.ButtonClicked, bottomButtons.ButtonClicked
         Select Case e.Button
             Case ObjectCardMenu.ButtonType.SaveAndClose, ObjectCardMenu.ButtonType.Apply
-                validateRoleName.Validate()
-                If Not validateRoleName.IsValid Then
+                Me.Validate()
+                If Not Me.IsValid Then
                     Exit Sub
                 End If
                 SaveObject()
@@ -121,8 +121,8 @@ Partial Public Class RoleDetails
                 ' Drops this card's URL from the page history before GoBack runs below.
                 RemovePageFromHistory(Me.Page.Request.Url.AbsolutePath, "?id=" & CurrentRole.RoleID)
         End Select
-        ' Apply keeps the user on the page. SaveAndClose, Delete and Cancel go back. A failed name
-        ' check exits earlier, so the page stays open with the validator message.
+        ' Apply keeps the user on the page. SaveAndClose, Delete and Cancel go back. A failed
+        ' validator exits earlier, so the page stays open with the validator message.
         Select Case e.Button
             Case ObjectCardMenu.ButtonType.SaveAndClose, ObjectCardMenu.ButtonType.Delete, ObjectCardMenu.ButtonType.Cancel
                 GoBack()
