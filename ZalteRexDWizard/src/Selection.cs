@@ -356,8 +356,8 @@ namespace ZalteRex.DWizard
 			{_msdeInstalled=value;
 		}}
 
-		//msde administrator password
-		private static readonly string _msdeSapwd="SAPWD";
+		//msde administrator password, made anew for each run of the wizard
+		private static readonly string _msdeSapwd=Guid.NewGuid().ToString("N");
 		public static string MsdeSaPwd {get{return _msdeSapwd;}}
 
 		#endregion

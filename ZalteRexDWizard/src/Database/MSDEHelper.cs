@@ -26,7 +26,7 @@ namespace ZalteRex.DWizard.Database
 		public const string MSDE_SERVICE_NAME="MSSQLSERVER";
 		public const string MSG_MSDE_NOTSTARTED = "Could not automatically start MSDE. Restart your computer and re-run ZalteRex .NET Setup";
 		public const string MSG_NO_INET = "Internet connection is not available";
-		public const string DEFAULT_SAPWD = "SAPWD";
+		public static readonly string DEFAULT_SAPWD = Selection.MsdeSaPwd;
 		private WaitForm frm=null;
 
 		public MSDEHelper(Control parent)
@@ -194,6 +194,7 @@ namespace ZalteRex.DWizard.Database
 			pi.UseShellExecute=false;
 			Process pr=Process.Start(pi);
 			pr.WaitForExit();
+			File.Delete(fname);
 			int exitCode = pr.ExitCode;
 			if (exitCode == 1602)
 			{

@@ -36,8 +36,8 @@ namespace ZalteRex.DWizard.Helpers.Database
 		// message about unavailable internet connection
 		public const string MSG_NO_INET = "Internet connection is not available";
 
-		// default password
-		public const string DEFAULT_SAPWD = "SAPWD";
+		// sa password: the one Selection made for this run
+		public static readonly string DEFAULT_SAPWD = Selection.MsdeSaPwd;
 		#endregion
 
 		#region Internal members
@@ -229,7 +229,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 			StreamWriter writer = new StreamWriter(fs);
 			writer.WriteLine("[Options]");
 			writer.WriteLine("SECURITYMODE=SQL");
-			writer.WriteLine("SAPWD=SAPWD");
+			writer.WriteLine("SAPWD=" + DEFAULT_SAPWD);
 			writer.Close();
 			fs.Close();
 			// start installation
@@ -237,6 +237,7 @@ namespace ZalteRex.DWizard.Helpers.Database
 			pi.UseShellExecute = false;
 			Process p = Process.Start(pi);
 			p.WaitForExit();
+			File.Delete(setupINI);
 
 			if (p.ExitCode != 0)	// user canceled or failed install
 			{
