@@ -44,7 +44,7 @@ namespace CsTests
         }
 
         // UserDetail.aspx, new account: the page it lands on after Save and close.
-        static string AddUser(Browser b, string url, string name, string role, string company = "")
+        internal static string AddUser(Browser b, string url, string name, string role, string company = "")
         {
             string page = b.Get(url + "UserDetail.aspx");
             return Click(b, page, "topButtons$SaveNClose", "UserName", name, "DisplayName", name + " D", "Email", name + "@example.com",
@@ -111,6 +111,9 @@ namespace CsTests
         {
             Browser admin = Admin();
             string page = Click(admin, admin.Get(server.Url + "RoleList.aspx"), "buttonNewRole");
+            page = Click(admin, page, "topButtons$SaveNClose", "roleName", "R" + run, "HourlyRate", "10", "description", "", "ddlCopyPerm", "1");
+            Assert.Contains("Description is required.", page);
+            Assert.Equal(0, Convert.ToInt32(Sql("SELECT COUNT(*) FROM TT_Roles WHERE Name = @p0", "R" + run)));
             page = Click(admin, page, "topButtons$SaveNClose", "roleName", "R" + run, "HourlyRate", "10", "description", "test role", "ddlCopyPerm", "1");
             string role = Regex.Match(page, "RoleDetails.aspx\\?id=(\\d+)\">R" + run + "<").Groups[1].Value;
             AddUser(admin, server.Url, "before" + run, role);
@@ -126,6 +129,14 @@ namespace CsTests
             Browser after = SignIn("after" + run, "pw");
             after.Get(server.Url + "UserList.aspx");
             Assert.Equal("/AccessDenied.aspx", after.Location.AbsolutePath);
+            after.Get(server.Url + "EditSecurity.aspx?type=1&UserID=" + role);
+            Assert.Equal("/AccessDenied.aspx", after.Location.AbsolutePath);
+
+            // An observer sees every project but manages neither users nor projects: no member's permissions for it.
+            AddUser(admin, server.Url, "o" + run, "8");
+            Browser observer = SignIn("o" + run, "pw");
+            observer.Get(server.Url + "EditSecurity.aspx?type=3&projID=" + NewProject("O" + run) + "&UserID=1");
+            Assert.Equal("/AccessDenied.aspx", observer.Location.AbsolutePath);
         }
 
         [Fact]

@@ -90,6 +90,24 @@ namespace CsTests
             Assert.Contains(project, cust);
             Assert.Contains(project, b.Get(server.Url + Link(cust, "CustRepPrint.aspx")));
             Assert.Contains(project, b.Get(server.Url + Link(cust, "CustRepPrint.aspx[^\"]*export=html")));
+            Sql("UPDATE TT_Tasks SET TaskType = 2 WHERE Title = @p0", "Task " + run);
+            string bugs = "BugRepsPrint.aspx?DFrom=" + Today + "&DTo=" + Today + "&ProjName=0&Type=1&UserID=1";
+            Assert.Contains(project, b.Get(server.Url + bugs));
+
+            // A developer, with none of these reports, given the same links with the administrator's id in them.
+            WebAdminTests.AddUser(b, server.Url, "d" + run, "3");
+            try
+            {
+                var d = new Browser();
+                string login = d.Get(server.Url + "Default.aspx");
+                d.Submit(d.Location.AbsoluteUri, login, "userName", "d" + run, "password", "pw", "External", "Sign in");
+                foreach (string link in new[] { Link(res, "ResourcesPrint.aspx"), Link(cust, "CustRepPrint.aspx"), bugs })
+                {
+                    Assert.DoesNotContain(project, d.Get(server.Url + link));
+                    Assert.Equal("/" + link.Split('?')[0], d.Location.AbsolutePath);
+                }
+            }
+            finally { Sql("DELETE FROM TT_Users WHERE UserName = @p0", "d" + run); }
         }
 
         [Fact]

@@ -227,8 +227,14 @@ Public Class MailTests
     <Fact>
     Public Sub MailboxMessagesBecomeBugsInTheConfiguredProjectAndLeaveTheMailbox()
         Dim config = Settings()
-        Dim prj = NewProject(config.ProjectName)
         Dim token = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim member = UserService.AddNewUser("mail-m-" & token, 3, "m-" & token & "@localhost", "Max " & token, "pw", 0D)
+        Dim prj = NewProject(config.ProjectName, member)
+        Dim actions As New ActionCollection
+        For Each act As Action In NotificationService.Instance.GetAllActions()
+            If act.Target = "Bug" AndAlso act.Operation = Operation.Add Then actions.Add(act)
+        Next
+        NotificationService.Instance.AddNewNotification(prj.ProjectID, True, False, True, "Bug mail " & token, actions, New UserCollection)
         Dim names = {Deliver("Crash " & token, "Line one" & vbCrLf & "line two"), Deliver("Hang " & token, "Other body")}
 
         Poll(config)
@@ -240,6 +246,8 @@ Public Class MailTests
         Assert.Contains("Line one<br>line two", crash.Description)
         Assert.Contains("Other body", filed.Find(Function(t) t.Title = "Hang " & token).Description)
         Assert.False(InMailbox(names(0)) OrElse InMailbox(names(1)))
+        ' One mail to the member for each bug filed.
+        Assert.Equal(2, SentAfter("m-" & token & "@localhost", 2).Count)
     End Sub
 
     <Fact>

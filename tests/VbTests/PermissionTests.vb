@@ -54,4 +54,12 @@ Public Class PermissionTests
         Assert.Equal(SecurityDemandObjectResultEnum.Denied, PS.DemandObjectRight(customer, ObjectTypeEnum.Task, New Task With {.TaskID = 1}))
         Assert.False(PS.ProjectCanAssignRight(customer, p))
     End Sub
+
+    <Fact>
+    Public Sub DeveloperSeesOwnTimeEntriesOnly()
+        Dim p As Project = Nothing
+        Dim developer = Member(3, p)
+        Assert.Equal(SecurityDemandObjectResultEnum.Edit, PS.DemandObjectRight(developer, ObjectTypeEnum.TimeEntry, New TimeEntry With {.UserID = developer.UserID, .ProjectID = p.ProjectID}))
+        Assert.Equal(SecurityDemandObjectResultEnum.Denied, PS.DemandObjectRight(developer, ObjectTypeEnum.TimeEntry, New TimeEntry With {.UserID = 1, .ProjectID = p.ProjectID}))
+    End Sub
 End Class
