@@ -694,7 +694,7 @@ Public Class TaskService
         End If
         ' Add the task.
         Dim createException As Exception
-        Dim newTask As Task = AddNewTask(users, descr, title, _
+        AddNewTask(users, descr, title, _
             "", "", proj.ProjectID, 0, _
             TaskStatus.DefaultStatuses.Available, cat.CategoryID, _
             assigneeIDs, Nothing, True, Task.BillingTypeEnum.None, Decimal.Zero, "", 0, _

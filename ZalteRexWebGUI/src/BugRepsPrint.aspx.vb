@@ -41,7 +41,7 @@ Public Class BugRepsPrint
         UserID = ZalteRex.Web.Security.TTSecurity.GetUserID
         ProjName = Request("ProjName")
         curuser = UserService.Mapper.Find(UserID)
-        If ProjName <> "0" AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(UserService.Mapper.Find(ZalteRex.Web.Security.TTSecurity.GetUserID), ReportTypeEnum.BugReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")
+        If ProjName <> "0" AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.BugReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")
         RepType = Request("RepType")
 
         If [Type] = "1" Then

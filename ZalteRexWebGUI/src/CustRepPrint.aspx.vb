@@ -64,7 +64,7 @@ Public Class CustRepPrint
         UserID = TTSecurity.GetUserID
 
         curuser = UserService.Mapper.Find(UserID)
-        If CType(ProjName, Double) <> 0 AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(UserService.Mapper.Find(TTSecurity.GetUserID), ReportTypeEnum.CustomerReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")
+        If CType(ProjName, Double) <> 0 AndAlso Array.IndexOf(PermissionService.GetIDsArray(PermissionService.GetProjectsForReport(curuser, ReportTypeEnum.CustomerReport)), CInt(ProjName)) < 0 Then Response.Redirect("AccessDenied.aspx")
 
         If CType(ProjName, Double) <> 0 Then
             curproj = ProjectService.Mapper.Find(ProjName)
