@@ -416,7 +416,7 @@ Public Class GanttChart
 
     End Sub
     ''' <summary>
-    ''' Writes one weekday initial per day from FromDate up to but not including ToDate, with
+    ''' Writes one weekday initial per day from FromDate up to and including ToDate, with
     ''' Sundays in red. Each initial is indented weekWidth / 28, about 4 pixels, into its
     ''' column.
     ''' </summary>
@@ -429,7 +429,7 @@ Public Class GanttChart
         Dim brushText As New SolidBrush(TextColor)
         Dim x As Object = RowNamesWidth + area.Location.X + (weekWidth / 28)
         Dim dt As Date
-        For i As Integer = 0 To ToDate.Subtract(FromDate).Days - 1
+        For i As Integer = 0 To ToDate.Subtract(FromDate).Days
             dt = FromDate.AddDays(i)
             If dt.DayOfWeek = DayOfWeek.Sunday Then
                 brushText.Color = Color.Red
@@ -523,9 +523,9 @@ Public Class GanttChart
             _graph.DrawLine(SeparatorPen, startPoint_x + i * weekWidth / 7, startPoint_y, startPoint_x + i * weekWidth / 7, endPoint_y - 3)
             Dim counter As Integer = 1
             Do While counter <= 7
-                ' Thin lines stop before ToDate. The counter 7 line falls on the next Sunday's
+                ' Thin lines stop at ToDate's column. The counter 7 line falls on the next Sunday's
                 ' heavy line.
-                If FromDate.AddDays(i + counter) < ToDate Then
+                If FromDate.AddDays(i + counter) <= ToDate Then
                     _graph.DrawLine(thinSeparatorPen, CSng(startPoint_x + i * weekWidth / 7 + counter * weekWidth / 7), startPoint_y - 3 + _whiteArea_Upper.Height, CSng(startPoint_x + i * weekWidth / 7 + counter * weekWidth / 7), _whiteArea_Lower.Top)
                 End If
                 counter += 1

@@ -60,7 +60,7 @@ Public Class GanttRepImage
     End Sub
 
     Private Sub BindReport()
-        Dim daysCount As Integer = dateTo.Subtract(dateFrom).Days
+        Dim daysCount As Integer = dateTo.Subtract(dateFrom).Days + 1
         Dim rowNames As ArrayList = New ArrayList
         Dim resources As Integer
         Dim j As Integer

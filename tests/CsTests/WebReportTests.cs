@@ -128,8 +128,15 @@ namespace CsTests
         [Fact]
         public void GanttImageIsAPng()
         {
-            var (b, _, _) = LogTime();
+            var (b, project, _) = LogTime();
             Assert.StartsWith("\uFFFDPNG", b.Get(server.Url + "GanttRepImage.aspx?type=1&dFrom=" + Today + "&dTo=" + Today + "&projID=0"));
+
+            // A task that starts and ends on the range's last day is plotted, so the image isn't the "No data" one.
+            object p = Sql("SELECT ProjectID FROM TT_Projects WHERE Name = @p0", project);
+            Sql("UPDATE TT_Tasks SET StartDate = @p0, EstCompletionDate = @p0 WHERE ProjectID = @p1", DateTime.Today, p);
+            string range = DateTime.Today.AddDays(-1).ToString("M/d/yyyy", CultureInfo.InvariantCulture) + "&dTo=" + Today + "&projID=" + p;
+            Assert.NotEqual(b.Get(server.Url + "GanttRepImage.aspx?type=1&dFrom=1/1/2000&dTo=1/2/2000&projID=" + p),
+                b.Get(server.Url + "GanttRepImage.aspx?type=1&dFrom=" + range));
         }
 
         [Fact]
