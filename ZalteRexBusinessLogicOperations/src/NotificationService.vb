@@ -179,7 +179,7 @@ Public Class NotificationService
             If parent IsNot Nothing Then
                 Dim parentEntity As Object = parent.GetValue(startingEntity, Nothing)
                 ' Items attached to a task notify that task's assignees.
-                If parentEntity.GetType() Is GetType(Task) Then assignees = CType(parentEntity, Task).Assignees
+                If parentEntity IsNot Nothing AndAlso parentEntity.GetType() Is GetType(Task) Then assignees = CType(parentEntity, Task).Assignees
             End If
         End If
     End Sub
