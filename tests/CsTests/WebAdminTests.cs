@@ -28,10 +28,12 @@ namespace CsTests
             return Post(b, page, all.ToArray());
         }
 
-        Browser SignIn(string user, string password)
+        Browser SignIn(string user, string password) => SignIn(server.Url, user, password);
+
+        internal static Browser SignIn(string url, string user, string password)
         {
             var b = new Browser();
-            string login = b.Get(server.Url + "Default.aspx");
+            string login = b.Get(url + "Default.aspx");
             b.Submit(b.Location.AbsoluteUri, login, "userName", user, "password", password, "External", "Sign in");
             return b;
         }

@@ -36,12 +36,7 @@ namespace CsTests
                 "VALUES (@p0, 0, @p1, 'd', @p2, 1, 1, 0, 0, 1, 1); SELECT @@IDENTITY", p, "Task " + run, c));
             Sql("INSERT INTO TT_TaskAssignee (TaskID, UserID) VALUES (@p0, 1)", t);
             Sql("INSERT INTO TT_ProjectMembers (ProjectID, UserID, RoleID, Security) SELECT @p0, 1, RoleID, Security FROM TT_Roles WHERE RoleID = 2", p);
-            if (b == null)
-            {
-                b = new Browser();
-                string login = b.Get(server.Url + "Default.aspx");
-                b.Submit(b.Location.AbsoluteUri, login, "userName", "Administrator", "password", "admin", "External", "Sign in");
-            }
+            if (b == null) b = WebAdminTests.SignIn(server.Url, "Administrator", "admin");
             Click(b, b.Get(server.Url + "UserOptions.aspx"), "buttonApply_User"); // empties the caches of lists and permissions
 
             // The page fills the Task list in the browser for the chosen project, so the posted task may be one it
@@ -98,9 +93,7 @@ namespace CsTests
             WebAdminTests.AddUser(b, server.Url, "d" + run, "3");
             try
             {
-                var d = new Browser();
-                string login = d.Get(server.Url + "Default.aspx");
-                d.Submit(d.Location.AbsoluteUri, login, "userName", "d" + run, "password", "pw", "External", "Sign in");
+                var d = WebAdminTests.SignIn(server.Url, "d" + run, "pw");
                 foreach (string link in new[] { Link(res, "ResourcesPrint.aspx"), Link(cust, "CustRepPrint.aspx"), bugs })
                 {
                     Assert.DoesNotContain(project, d.Get(server.Url + link));
